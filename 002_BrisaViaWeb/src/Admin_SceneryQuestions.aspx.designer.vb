@@ -1,0 +1,20 @@
+Partial Public Class Admin_SceneryQuestions
+
+    '''<summary>
+    '''Repeater 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成的字段。
+    '''若要进行修改，请将字段声明从设计器文件移到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents Repeater As Global.System.Web.UI.WebControls.Repeater
+
+    '''<summary>
+    '''BrisaViaPage 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成的字段。
+    '''若要进行修改，请将字段声明从设计器文件移到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents BrisaViaPage As Global.Wuqi.Webdiyer.AspNetPager
+End Class
