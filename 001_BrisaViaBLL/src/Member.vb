@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.Text
 Imports System.Web
-Imports makeExtend.StringExt
+Imports BrisaVia.DbHelpers.StringExt
 Imports BrisaVia.DbHelpers
 
 Public Class Member

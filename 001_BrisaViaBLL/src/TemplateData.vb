@@ -329,7 +329,7 @@ Public Class TemplateData
         Html = Nothing
     End Sub
     Public Shared Function IsSysPath(ByVal Path As String) As Boolean
-        Dim SysPath() As String = {Configuration.ConfigurationManager.AppSettings("TEAdminFolder").ToLower(), Configuration.ConfigurationManager.AppSettings("TEUpFolder").ToLower(), "sys", "bin"}
+        Dim SysPath() As String = {System.Configuration.ConfigurationManager.AppSettings("TEAdminFolder").ToLower(), System.Configuration.ConfigurationManager.AppSettings("TEUpFolder").ToLower(), "sys", "bin"}
         If Not Path.EndsWith("/") Then Path = Path & "/"
         Path = HttpContext.Current.Server.MapPath(Path).ToLower
         For Each ThisPath As String In SysPath

@@ -1,5 +1,5 @@
 Imports BrisaVia.BLL
-Imports BrisaVia.BLL.StringExt
+Imports BrisaVia.DbHelpers.StringExt
 
 Partial Class Admin_LineOrderEdit
     Inherits System.Web.UI.Page

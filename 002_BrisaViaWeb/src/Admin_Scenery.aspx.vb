@@ -1,4 +1,4 @@
-Imports BrisaVia.BLL, BrisaVia.BLL.StringExt, BrisaVia.BLL.Category
+Imports BrisaVia.BLL, BrisaVia.DbHelpers.StringExt, BrisaVia.BLL.Category
 Imports System.Web.UI, System.Web.UI.WebControls
 Imports System.Text
 Partial Public Class Admin_Scenery

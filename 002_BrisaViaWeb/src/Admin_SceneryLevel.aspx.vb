@@ -1,4 +1,4 @@
-Imports BrisaVia.BLL, BrisaVia.BLL.StringExt, System.IO, System.Web.UI, System.Web.UI.WebControls
+Imports BrisaVia.BLL, BrisaVia.DbHelpers.StringExt, System.IO, System.Web.UI, System.Web.UI.WebControls
 
 Partial Public Class Admin_SceneryLevel
     Inherits Page

@@ -31,25 +31,25 @@ Public Class Admin_SceneryList
 
             ' Both actions run only on a first load and end the response with a redirect to the
             ' bare list, so the current filters are not kept.
-            If BLL.StringExt.FilterStr(Request.QueryString("act"), False) = "del" Then
+            If DbHelpers.StringExt.FilterStr(Request.QueryString("act"), False) = "del" Then
                 BLL.Admin.CheckPermissions("23") '权限检查
-                BLL.SceneryData.Del(BLL.StringExt.FilterStr(Request.QueryString("S_ID"), False))
+                BLL.SceneryData.Del(DbHelpers.StringExt.FilterStr(Request.QueryString("S_ID"), False))
                 Response.Write("<script language=""javascript"">location.href=""Admin_SceneryList.aspx"";</script>")
                 Response.End()
-            ElseIf BLL.StringExt.FilterStr(Request.QueryString("act"), False) = "edit" Then '排序保存
+            ElseIf DbHelpers.StringExt.FilterStr(Request.QueryString("act"), False) = "edit" Then '排序保存
                 BLL.Admin.CheckPermissions("22") '权限检查
 
                 Dim a() As String, i As Integer, i1 As Integer, i2 As Integer
                 ' S_ID holds comma-separated spot IDs, and each ID's new order comes from the
                 ' field S_OrderID_<id>. For example, "3, 7" becomes ["3","7"], and the fields read
                 ' are S_OrderID_3 and S_OrderID_7.
-                a = Split(BLL.StringExt.FilterStr(Request.Form("S_ID"), False).Replace(" ", ""), ",")
+                a = Split(DbHelpers.StringExt.FilterStr(Request.Form("S_ID"), False).Replace(" ", ""), ",")
                 For i = 0 To UBound(a)
                     i1 = Val(a(i))
                     i2 = Val(Request.Form("S_OrderID_" & i1))
                     ' Empty or non-numeric entries give Val 0 and are skipped. A missing order
                     ' field saves 0.
-                    If i1 > 0 Then DbHelpers.DbHelper.ExecuteNonQuery("UpDate [" & BLL.StringExt.TablePrefix & "Scenery] Set S_OrderID=" & i2 & " Where S_ID=" & i1)
+                    If i1 > 0 Then DbHelpers.DbHelper.ExecuteNonQuery("UpDate [" & DbHelpers.StringExt.TablePrefix & "Scenery] Set S_OrderID=" & i2 & " Where S_ID=" & i1)
                 Next
                 a = Nothing
                 Response.Write("<script language=""javascript"">location.href=""Admin_SceneryList.aspx"";</script>")
@@ -75,7 +75,7 @@ Public Class Admin_SceneryList
             ' The pattern needs a comma on both sides of the ID, so TID 5 matches ",5," but not
             ' ",15,".
             If TID > 0 Then sb.Append(" And S_Category Like '%,").Append(TID).Append(",%'")
-            KeyStr = BLL.StringExt.FilterStr(Request.QueryString("Key"), False)
+            KeyStr = DbHelpers.StringExt.FilterStr(Request.QueryString("Key"), False)
             Key.Text = KeyStr
             If KeyStr <> "" Then sb.Append(" And S_Name Like '%").Append(KeyStr.Replace("'", "''")).Append("%'")
             S_Tj = Val(Request.QueryString("TJ"))
@@ -103,7 +103,7 @@ Public Class Admin_SceneryList
         Else
             Orders = " Order By S_OrderID Desc,S_ID Desc"
         End If
-        Repeater.DataSource = BLL.Procedure.CommonPage("S_ID,S_Name,S_Tj,S_OrderID", "[" & BLL.StringExt.TablePrefix & "Scenery]", Where, Orders, BrisaViaPage.PageSize, BrisaViaPage.CurrentPageIndex, BrisaViaPage.RecordCount)
+        Repeater.DataSource = BLL.Procedure.CommonPage("S_ID,S_Name,S_Tj,S_OrderID", "[" & DbHelpers.StringExt.TablePrefix & "Scenery]", Where, Orders, BrisaViaPage.PageSize, BrisaViaPage.CurrentPageIndex, BrisaViaPage.RecordCount)
         Repeater.DataBind()
     End Sub
 

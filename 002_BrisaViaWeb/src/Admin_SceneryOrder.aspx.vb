@@ -24,13 +24,13 @@ Public Class Admin_SceneryOrder
         TId = Val(Request.QueryString("TId"))
         UId = Val(Request.QueryString("UId"))
         ' Unlike the spot list, a delete does not redirect. The list loads in the same request.
-        If BLL.StringExt.FilterStr(Request.QueryString("act"), False).ToLower = "del" Then
+        If DbHelpers.StringExt.FilterStr(Request.QueryString("act"), False).ToLower = "del" Then
             BLL.Admin.CheckPermissions("49") '权限检查
-            BLL.SceneryOrder.Del(BLL.StringExt.FilterStr(Request.QueryString("ID"), False))
+            BLL.SceneryOrder.Del(DbHelpers.StringExt.FilterStr(Request.QueryString("ID"), False))
         End If
         Dim searchKey As String
         Dim searchType As Integer
-        searchKey = BLL.StringExt.FilterStr(Request.QueryString("key"), False)
+        searchKey = DbHelpers.StringExt.FilterStr(Request.QueryString("key"), False)
         searchType = Val(Request.QueryString("t"))
         If searchKey.Length > 0 Then
             If searchType = 1 Then
@@ -59,7 +59,7 @@ Public Class Admin_SceneryOrder
 
     Sub BindData(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' With inner joins, an order shows only if its spot, ticket and user rows all exist.
-        Repeater.DataSource = BLL.Procedure.CommonPage("U_ID,U_Name,O_ID,O_Number,O_SceneryId,S_Name,O_TicketsId,T_Name,O_PlayDate,O_Quantity,O_FeesCount,O_BonusCount,O_Mark", "[" & BLL.StringExt.TablePrefix & "SceneryOrder] INNER JOIN [" & BLL.StringExt.TablePrefix & "Scenery] ON O_SceneryId=S_Id  INNER JOIN [" & BLL.StringExt.TablePrefix & "Tickets] On O_TicketsID=T_Id INNER JOIN [" & BLL.StringExt.TablePrefix & "User] On O_UserId=U_ID", Where, " Order By O_ID Desc", BrisaViaPage.PageSize, BrisaViaPage.CurrentPageIndex, BrisaViaPage.RecordCount)
+        Repeater.DataSource = BLL.Procedure.CommonPage("U_ID,U_Name,O_ID,O_Number,O_SceneryId,S_Name,O_TicketsId,T_Name,O_PlayDate,O_Quantity,O_FeesCount,O_BonusCount,O_Mark", "[" & DbHelpers.StringExt.TablePrefix & "SceneryOrder] INNER JOIN [" & DbHelpers.StringExt.TablePrefix & "Scenery] ON O_SceneryId=S_Id  INNER JOIN [" & DbHelpers.StringExt.TablePrefix & "Tickets] On O_TicketsID=T_Id INNER JOIN [" & DbHelpers.StringExt.TablePrefix & "User] On O_UserId=U_ID", Where, " Order By O_ID Desc", BrisaViaPage.PageSize, BrisaViaPage.CurrentPageIndex, BrisaViaPage.RecordCount)
         Repeater.DataBind()
     End Sub
 End Class

@@ -43,7 +43,7 @@ Public Class Admin_SceneryOrderEdit
                 ' A mark outside 0–3 fails the check, and the user gets the alert below.
                 If m > 3 Or m < 0 Then checks = False
                 ' Mark 1 is the only status that takes a reason. All others pass Nothing.
-                If m = 1 Then CancelReason = BLL.StringExt.FilterStr(O_CancelReason.Text, False)
+                If m = 1 Then CancelReason = DbHelpers.StringExt.FilterStr(O_CancelReason.Text, False)
             Else
                 m = dt.Rows(0)("O_Mark")
             End If

@@ -1,4 +1,4 @@
-Partial Public Class Upload
+Partial Public Class UploadPage
 
     '''<summary>
     '''BrisaViaForm 控件。

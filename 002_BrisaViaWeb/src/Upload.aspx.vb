@@ -1,6 +1,6 @@
 Imports System.Web.UI
 Imports BrisaVia.bll
-Partial Public Class Upload
+Partial Public Class UploadPage
     Inherits System.Web.UI.Page
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load

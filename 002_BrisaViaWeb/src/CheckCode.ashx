@@ -1,0 +1,1 @@
+<%@ WebHandler Language="vb" CodeBehind="CheckCode.ashx.vb" Class="BrisaVia.Web.CheckCodeImage" %>
