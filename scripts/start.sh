@@ -3,6 +3,8 @@
 # (stubs/SqlServer, port 14330 as Web.config says), Mono's FastCGI server and nginx in front.
 # BV_RESET=1 loads App_Data/BrisaVia.sql into a fresh database. Stop it with scripts/stop.sh.
 set -e
+# Close inherited descriptors (e.g. a caller's lock file) so the servers don't keep them open.
+for fd in $(ls /proc/$$/fd); do [ "$fd" -gt 2 ] && eval "exec $fd>&-" 2>/dev/null; done
 ROOT=$(cd "$(dirname "$0")/.." && pwd)
 SITE=$ROOT/002_BrisaViaWeb/src
 RUN=$ROOT/run
@@ -56,6 +58,7 @@ http {
       include /etc/nginx/fastcgi_params;
       fastcgi_param SCRIPT_FILENAME \$document_root\$fastcgi_script_name;
       fastcgi_param PATH_INFO "";
+      fastcgi_read_timeout 180s;
     }
   }
 }

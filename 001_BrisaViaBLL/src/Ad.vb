@@ -15,6 +15,8 @@ Public Class Ad
         Dim Text As String = AdText(Type, Form("A_Text"))
         If Text = "" Then Return 0
         Dim RanNum As String = StringExt.FilterStr(Form("A_RanNum"), False)
+        ' A picture advert needs a file uploaded under its A_RanNum.
+        If Type = 1 AndAlso Upload.Extraction(RanNum, Text) = "" Then Return 0
         If Type = 1 Then Upload.UpdateUp(Upload.Extraction(RanNum, Text), RanNum)
         Dim OrderId As Integer = Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select Count(A_ID) From [" & StringExt.TablePrefix & "AD] Where A_Type=" & Type)) + 1
         Dim ThisID As Integer
@@ -30,6 +32,11 @@ Public Class Ad
             Dim ThisID As Integer = Val(Item)
             Dim Text As String = AdText(Type, Form("A_Text_" & ThisID))
             If ThisID > 0 AndAlso Text <> "" Then
+                If Type = 1 Then
+                    ' A picture uploaded with the advert's own A_RanNum replaces the old file.
+                    Dim RanNum As String = Convert.ToString(DbHelper.ExecuteScalar(CommandType.Text, "Select A_RanNum From [" & StringExt.TablePrefix & "AD] Where A_ID=" & ThisID))
+                    If Upload.Extraction(RanNum, Text) <> "" Then Upload.UpdateUp(Upload.Extraction(RanNum, Text), RanNum)
+                End If
                 DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "AD] Set A_Text='" & Text & "',A_Url='" & StringExt.FilterStr(Form("A_Url_" & ThisID), False) & "',A_Description='" & StringExt.FilterStr(Form("A_Description_" & ThisID), False) & "' Where A_ID=" & ThisID & " And A_Type=" & Type)
             End If
         Next

@@ -167,12 +167,12 @@ Public Class Admin
     ''' </summary>
     Public Shared Sub UpDate(ByVal AdminId As Integer, ByVal UserName As String, ByVal UserPass As String, Optional ByVal Permissions As String = "")
         Dim SQL As New StringBuilder
-        StringExt.SetCookies("AdminName", UserName)
+        If AdminId = Val(StringExt.GetSession("AdminID")) Then StringExt.SetCookies("AdminName", UserName)
         SQL.Append("UpDate [").Append(StringExt.TablePrefix).Append("Admin] Set A_UserName='").Append(UserName).Append("'")
         If UserPass <> "" Then
 
             SQL.Append(",A_UserPass='").Append(UserPass).Append("'")
-            StringExt.SetCookies("AdminPass", UserPass)
+            If AdminId = Val(StringExt.GetSession("AdminID")) Then StringExt.SetCookies("AdminPass", UserPass)
         End If
         If Permissions <> "" Then
             SQL.Append(",A_Permissions='").Append(Permissions).Append("'")

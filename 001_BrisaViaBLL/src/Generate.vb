@@ -185,7 +185,7 @@ Public Class Generate
 
         Dim Templets As New StringBuilder
 
-        Templets.AppendLine("<%@ Page Language=""vb"" %>")
+        Templets.AppendLine("<%@ Page Language=""vb"" AutoEventWireup=""true"" %>")
         Templets.AppendLine("<%@ Import Namespace=""BrisaVia.BLL"" %>")
         Templets.AppendLine("<%@ Import Namespace=""System.data"" %>")
         Templets.AppendLine("<%@ Import Namespace=""System.data.SqlClient"" %>")
@@ -221,7 +221,7 @@ Public Class Generate
                 If endLine < i OrElse i = 0 Then
                     i = endLine
                 End If
-                TagName = Mid(Left(TagText, i - 1), startP + 8)
+                TagName = Mid(Left(TagText, i - 1), startP + 10)
                 Str1 = Left(TagText, startP - 1)
                 TagText = Mid(TagText, startP)
                 If Str1 <> "" Then
@@ -282,13 +282,13 @@ Public Class Generate
                         End If
                         Exit Do
                     Loop
-                    endP = endP + 9 + Len(TagName)
+                    endP = endP + 11 + Len(TagName)
                 End If
                 '解析标签
                 If TagName = "code" Then
                     ' The lines of a code block are copied verbatim into Page_Load.
                     Str1 = Left(TagText, endP)
-                    Strs = Split(Mid(Str1, 14, Len(Str1) - 27), vbCrLf)
+                    Strs = Split(Mid(Str1, 16, Len(Str1) - 31), vbCrLf)
                     For n = 0 To UBound(Strs)
                         Templets.AppendLine("        " & Strs(n))
                     Next
@@ -376,7 +376,7 @@ Public Class Generate
                 System.Web.HttpContext.Current.Response.End()
             End If
             endTagText = Left(TagText, startP)
-            TagText = Mid(TagText, startP + 1, Len(TagText) - startP - Len(TagName) - 10)
+            TagText = Mid(TagText, startP + 1, Len(TagText) - startP - Len(TagName) - 12)
             startP = 0
             ' Each nested brisavia tag body is hidden behind a {TagArray(n)} placeholder. This
             ' keeps GetTagAttr on the outer tag from picking up the <item>, <header> or similar
@@ -385,7 +385,7 @@ Public Class Generate
                 startP = InStr(startP + 1, TagText, "<brisavia:")
                 If startP = 0 Then Exit Do
                 midP = InStr(startP, TagText, " ")
-                Tag1 = Mid(Left(TagText, midP - 1), startP + 8)
+                Tag1 = Mid(Left(TagText, midP - 1), startP + 10)
                 startP = InStr(startP, TagText, ">")
                 If startP = 0 Then Exit Do
                 ' Self-closing nested tags have no body to hide.
@@ -502,12 +502,12 @@ Public Class Generate
         ' span lines.
         Str1 = Str1.Replace(vbCr, "<brisavia:Variable> & chr(13) & </brisavia:Variable>").Replace(vbLf, "<brisavia:Variable> & chr(10) & </brisavia:Variable>")
         If Str1.StartsWith("<brisavia:Variable> & ") = True Then
-            Str1 = Mid(Str1, 21)
+            Str1 = Mid(Str1, 23)
         Else
             Str1 = """" & Str1
         End If
         If Str1.EndsWith(" & </brisavia:Variable>") = True Then
-            Str1 = Left(Str1, Len(Str1) - 21)
+            Str1 = Left(Str1, Len(Str1) - 23)
         Else
             Str1 = Str1 & """"
         End If

@@ -13,7 +13,7 @@ Public Class HelpData
     Public Shared Function Add(ByVal H_Title As String, ByVal H_CategoryId As Integer, ByVal H_Url As String, ByVal H_Text As String, ByVal H_OrderId As Integer, ByVal H_RanNum As String) As Integer
         Upload.UpdateUp(Upload.Extraction(H_RanNum, H_Text), H_RanNum)
         Dim ThisID As Integer
-        ExecuteNonQuery(ThisID, "Insert into [" & StringExt.TablePrefix & "Help] (H_Title,H_CategoryId,H_Url,H_Text,H_OrderId,H_RanNum) values ('" & H_Title & "'," & H_CategoryId & ",'" & H_Url & "','" & H_Text & "'," & H_OrderId & ",'" & H_RanNum & "')")
+        ExecuteNonQuery(ThisID, "Insert into [" & StringExt.TablePrefix & "Help] (H_Title,H_CategoryId,H_Url,H_Text,H_OrderId,H_RanNum) values ('" & H_Title & "'," & H_CategoryId & ",'" & H_Url & "','" & H_Text.Replace("'", "''") & "'," & H_OrderId & ",'" & H_RanNum & "')")
         Return ThisID
     End Function
 
@@ -24,7 +24,7 @@ Public Class HelpData
         Else
             Upload.UpdateUp(Upload.Extraction(RanNum, H_Text), RanNum)
         End If
-        ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "Help] Set H_Title='" & H_Title & "',H_CategoryId=" & H_CategoryId & ",H_Url='" & H_Url & "',H_Text='" & H_Text & "',H_OrderId=" & H_OrderId & " Where H_ID=" & ThisID)
+        ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "Help] Set H_Title='" & H_Title & "',H_CategoryId=" & H_CategoryId & ",H_Url='" & H_Url & "',H_Text='" & H_Text.Replace("'", "''") & "',H_OrderId=" & H_OrderId & " Where H_ID=" & ThisID)
     End Sub
 
     Public Shared Sub UpDateNameOrder()

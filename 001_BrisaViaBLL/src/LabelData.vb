@@ -7,7 +7,7 @@ Public Class LabelData
     ''' <summary>
     ''' 获取数据
     ''' </summary>
-    Public Shared Sub GetData(ByVal ThisID As Integer, ByRef L_Name As String, ByRef L_Title As String, ByRef L_Text As String)
+    Public Shared Sub GetData(ByRef ThisID As Integer, ByRef L_Name As String, ByRef L_Title As String, ByRef L_Text As String)
         ' Only the name and title come from the database. The text is read from
         ' Sys/Resource/Label/<name>.html, so the file name must always follow L_Name.
         Dim tb As DataTable = DbHelpers.DbHelper.ExecuteDataset("Select L_Name,L_Title From [" & StringExt.TablePrefix & "Label] Where L_ID=" & ThisID).Tables(0)

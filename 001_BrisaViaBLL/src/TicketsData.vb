@@ -20,7 +20,7 @@ Public Class TicketsData
     End Sub
     Public Shared Sub UpDate(ByVal ThisID As Integer, ByVal T_Name As String, ByVal T_RackRate As Integer, ByVal T_Price As Integer, ByVal T_DiscountPrice As Integer, ByVal T_Bonus As Integer, ByVal T_OrderId As Integer)
         DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "Tickets] Set T_Name='" & Replace(T_Name, "'", "''") & "',T_RackRate=" & T_RackRate & ",T_Price=" & T_Price & ",T_DiscountPrice=" & T_DiscountPrice & ",T_Bonus=" & T_Bonus & ",T_OrderId=" & T_OrderId & " Where T_ID=" & ThisID)
-        UpDatePrice(ThisID)
+        UpDatePrice(GetData(ThisID, "T_SceneryID").Rows(0)(0))
     End Sub
     Public Shared Function UpDateNameOrder(ByVal ThisID As Integer, ByVal T_Name As String, ByVal T_OrderId As Integer) As Integer
         Return DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "Tickets] Set T_Name='" & Replace(T_Name, "'", "''") & "',T_OrderId=" & T_OrderId & " Where T_ID=" & ThisID)
@@ -48,6 +48,7 @@ Public Class TicketsData
             Loop
             sqlData.Close()
             DbHelper.ExecuteNonQuery("Delete From [" & StringExt.TablePrefix & "SceneryOrder] Where O_TicketsID in (" & sIDStr.ToString() & ")")
+            UpDatePrice(SID)
         End If
         sIDStr = Nothing
         Return SID

@@ -41,7 +41,7 @@ Public Class Upload
         Dim MapPathImg As String = HttpContext.Current.Server.MapPath(UpFolder)
         If Directory.Exists(MapPathImg & FloderName) = False Then Directory.CreateDirectory(MapPathImg & FloderName)
         MyFile.SaveAs(MapPathImg & FloderName & "\" & fileNewName)
-        Dim myImage As System.Drawing.Image = System.Drawing.Image.FromFile(MapPathImg & FloderName & "\" & fileNewName)
+        Dim myImage As System.Drawing.Image = System.Drawing.Image.FromFile(MapPathImg & FloderName & "/" & fileNewName)
         Dim iWidth As Single = myImage.Width
         Dim iHeight As Single = myImage.Height
         myImage.Dispose()
@@ -56,6 +56,8 @@ Public Class Upload
         Return FloderName & "/" & fileNewName
     End Function
     Public Shared Sub MakeThumbnail(ByVal originalImagePath As String, ByVal thumbnailPath As String, ByVal width As Int32, ByVal height As Int32)
+        ' System.Drawing opens and saves through libgdiplus off Windows, which takes no "\"; "/" works everywhere.
+        originalImagePath = originalImagePath.Replace("\", "/") : thumbnailPath = thumbnailPath.Replace("\", "/")
         Dim originalImage = System.Drawing.Image.FromFile(originalImagePath)
         Dim thumbnailImage As Bitmap = New Bitmap(width, height)
         Dim graph As Graphics = Graphics.FromImage(thumbnailImage)
@@ -102,6 +104,7 @@ Public Class Upload
         image.Dispose()
     End Sub
     Public Shared Sub AddShuiYinPic(ByVal Path As String)
+        Path = Path.Replace("\", "/")
         Dim bottomImg As System.Drawing.Image, topImg As System.Drawing.Image
         Dim g As System.Drawing.Graphics
         Dim iTop, iLeft As Short, iTopFile As String

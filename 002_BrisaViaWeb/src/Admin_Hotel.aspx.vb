@@ -131,6 +131,9 @@ Partial Class Admin_Hotel
                 If tb.Rows(0)("H_Parking") = 1 Then
                     H_Parking.Checked = True
                 End If
+                If tb.Rows(0)("H_Fitness") = 1 Then
+                    H_Fitness.Checked = True
+                End If
                 Dim str As String
                 ' Both the stored list and each value are wrapped in commas so that only whole
                 ' values match. For example, with stored "A,AB", item "A" finds ",A," in ",A,AB,"

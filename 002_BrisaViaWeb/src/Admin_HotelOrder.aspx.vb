@@ -53,7 +53,7 @@ Partial Class Admin_HotelOrder
             Where = Where & " And O_RoomId=" & RId
         End If
 
-        If UId > 0 Then
+        If UId <> 0 Then
             Where = Where & " And O_UserId=" & UId
         End If
 

@@ -38,9 +38,9 @@ Partial Public Class Admin_LineCategory
         If TID > 0 Then
             ArrPath = Split(TPath, ",")
             Dim I As Integer
-            ' The first two entries and the last entry of the split path are never shown, and with
-            ' fewer than four entries the loop does not run.
-            For I = 2 To UBound(ArrPath) - 1
+            ' The split path starts and ends with an empty entry; each ancestor's name links to
+            ' the list it sits in (its parent's, "?TID=" for the top level).
+            For I = 1 To UBound(ArrPath) - 1
                 NavStr = NavStr & " &gt; <a href=""?TID=" & ArrPath(I - 1) & """>"
                 ' This throws if an id in the path is missing from the cached category table.
                 NavStr = NavStr & Dt.Select("t_id=" & ArrPath(I))(0)("t_name")

@@ -33,8 +33,8 @@ Partial Public Class Admin_LineOrder
         End If
         Me.T.SelectedValue = T
         Me.Key.Text = Key
-        If SId > 0 Then Where = " And O_LineId=" & SId
-        If UId > 0 Then Where &= " And O_UserId=" & UId
+        If SId > 0 Then Where &= " And O_LineId=" & SId
+        If UId <> 0 Then Where &= " And O_UserId=" & UId
         ' Mid is 1-based, so it drops the first four characters: " And O_LineId=3" becomes "
         ' O_LineId=3", keeping a leading space.
         If Where <> "" Then Where = Mid(Where, 5)

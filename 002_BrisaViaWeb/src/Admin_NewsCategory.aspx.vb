@@ -37,11 +37,11 @@ Partial Public Class Admin_NewsCategory
         TID = Val(Request.QueryString("TID"))
         Category.NewsCategory.GetData(TID, TPID, TPath, "")
         If TID > 0 Then
-            ' Builds breadcrumbs from the comma-separated path, skipping the first two and the
-            ' last element. For a path like ",0,3,7,", it shows the name of 3 linked to TID 0,
-            ' then the name of 7 linked to TID 3. An id missing from the cached table throws.
+            ' Builds breadcrumbs from the comma-separated path, skipping the empty first and
+            ' last elements. For a path like ",3,7,", it shows the name of 3 linked to the top
+            ' level, then the name of 7 linked to TID 3. An id missing from the cached table throws.
             Dim MyTPath() As String = Split(TPath, ",")
-            For mi As Integer = 2 To UBound(MyTPath) - 1
+            For mi As Integer = 1 To UBound(MyTPath) - 1
                 Nav += " &gt; <a href=""?TID=" & MyTPath(mi - 1) & """>"
                 Nav &= NewsTable.Select("t_id=" & MyTPath(mi))(0).Item("t_name")
                 Nav += "</a> "

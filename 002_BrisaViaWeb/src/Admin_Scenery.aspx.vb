@@ -135,7 +135,7 @@ Partial Public Class Admin_Scenery
         If ThisID > 0 Then
             SceneryData.UpDate(ThisID, Name, IDate, CateID.ToString(), CityID, FilterStr(S_Add.Text, False), FilterStr(S_Nid.Value, False), FitCrowdID.ToString(), Text, FilterStr(S_TakeWay.Text, False), FilterStr(S_Traffic.Text, True), FilterStr(S_BuyNotes.Text, True), FilterStr(S_Shop.Text, True), FilterStr(S_Gourmet.Text, True), IIf(S_Tj.Checked, 1, 0), RanNum, Video, OrderID)
         Else
-            SceneryData.Add(Name, IDate, CateID.ToString(), CityID, FilterStr(S_Add.Text, False), FilterStr(S_Nid.Value, False), FitCrowdID.ToString(), Text, FilterStr(S_TakeWay.Text, False), FilterStr(S_Traffic.Text, False), FilterStr(S_BuyNotes.Text, True), FilterStr(S_Shop.Text, True), FilterStr(S_Gourmet.Text, True), IIf(S_Tj.Checked, 1, 0), RanNum, Video, OrderID)
+            SceneryData.Add(Name, IDate, CateID.ToString(), CityID, FilterStr(S_Add.Text, False), FilterStr(S_Nid.Value, False), FitCrowdID.ToString(), Text, FilterStr(S_TakeWay.Text, False), FilterStr(S_Traffic.Text, True), FilterStr(S_BuyNotes.Text, True), FilterStr(S_Shop.Text, True), FilterStr(S_Gourmet.Text, True), IIf(S_Tj.Checked, 1, 0), RanNum, Video, OrderID)
         End If
         CateID = Nothing
         Response.Write("<script>location='Admin_SceneryList.aspx';</script>")

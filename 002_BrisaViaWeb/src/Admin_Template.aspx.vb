@@ -1,7 +1,7 @@
 Imports BrisaVia.BLL
 Imports System.IO
 Imports System.Web.UI.WebControls
-Partial Class Admin_Template
+Partial Public Class Admin_Template
     Inherits System.Web.UI.Page
     Private ErrStr As String
     Public T_DefaultID, ThisID As Integer

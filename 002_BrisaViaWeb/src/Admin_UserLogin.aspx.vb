@@ -1,6 +1,6 @@
 Imports BrisaVia.BLL
 
-Partial Class Admin_UserLogin
+Partial Public Class Admin_UserLogin
     Inherits System.Web.UI.Page
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If Admin.CheckLogin() = 0 Then

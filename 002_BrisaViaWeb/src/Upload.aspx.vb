@@ -15,12 +15,12 @@ Partial Public Class UploadPage
             Catch ex As Exception
                 Response.Write("<script>parent.UpReturn('" + ex.Message + "','',")
                 Response.Write(ID)
-                Response.Write(");location='?r=" & Resize & "&t=" & Path & "';</script>")
+                Response.Write(");location='?r=" & Resize & "&t=" & Path & "&ID=" & ID & "';</script>")
                 Exit Sub
             End Try
             Response.Write("<script>parent.UpReturn('','" + strResult + "',")
             Response.Write(ID)
-            Response.Write(");location='?r=" & Resize & "&t=" & Path & "';</script>")
+            Response.Write(");location='?r=" & Resize & "&t=" & Path & "&ID=" & ID & "';</script>")
         End If
     End Sub
 

@@ -9,11 +9,7 @@ Imports System.Data.SqlClient
 ''' </summary>
 Public NotInheritable Class DbHelper
 
-    Private Shared ReadOnly Property ConnectionString As String
-        Get
-            Return ConfigurationManager.ConnectionStrings("BrisaVia").ConnectionString
-        End Get
-    End Property
+    Private Shared ReadOnly ConnectionString As String = ConfigurationManager.ConnectionStrings("BrisaVia").ConnectionString
 
     Private Shared Function NewCommand(ByVal Conn As SqlConnection, ByVal cmdType As CommandType, ByVal Sql As String, ByVal Params() As DbParameter) As SqlCommand
         Dim Cmd As New SqlCommand(Sql, Conn)

@@ -12,11 +12,7 @@ Imports System.Web
 Public Module StringExt
 
     ''' <summary>Prefix of every table name (appSettings TETablePrefix).</summary>
-    Public ReadOnly Property TablePrefix As String
-        Get
-            Return ConfigurationManager.AppSettings("TETablePrefix")
-        End Get
-    End Property
+    Public ReadOnly Property TablePrefix As String = ConfigurationManager.AppSettings("TETablePrefix")
 
     ''' <summary>Virtual path of the site root, ending in "/".</summary>
     Public ReadOnly Property WebPath As String
@@ -28,10 +24,12 @@ Public Module StringExt
         End Get
     End Property
 
+    Private ReadOnly UpFolderName As String = ConfigurationManager.AppSettings("TEUpFolder")
+
     ''' <summary>Virtual path of the upload folder (appSettings TEUpFolder), ending in "/".</summary>
     Public ReadOnly Property UpFolder As String
         Get
-            Return WebPath & ConfigurationManager.AppSettings("TEUpFolder") & "/"
+            Return WebPath & UpFolderName & "/"
         End Get
     End Property
 

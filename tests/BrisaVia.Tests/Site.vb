@@ -48,6 +48,12 @@ End Class
 Public Module InProcess
     ''' <summary>Makes HttpContext.Current a request to Url with an empty session.</summary>
     Public Sub NewRequest(Optional ByVal Query As String = "")
+        ' The site's culture (Chr of GBK codes). Settings are read before the first HttpContext,
+        ' after which Mono reads configuration from a web application's files.
+        Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("zh-CN")
+        DbHelper.ExecuteScalar(CommandType.Text, "Select " & StringExt.TablePrefix.Length)
+        AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c) & "/")
+        AppDomain.CurrentDomain.SetData(".appVPath", "/")
         Dim Context As New HttpContext(New HttpRequest("", "http://127.0.0.1/", Query), New HttpResponse(New IO.StringWriter()))
         SessionStateUtility.AddHttpSessionStateToContext(Context, New HttpSessionStateContainer("test", New SessionStateItemCollection(), New HttpStaticObjectsCollection(), 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
         HttpContext.Current = Context

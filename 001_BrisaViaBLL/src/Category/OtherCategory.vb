@@ -92,17 +92,17 @@ Namespace Category
                     ElseIf CategoryName = "helpcategory" Then
                         Sql = "Select H_ID From [" & StringExt.TablePrefix & "Help] Where H_CategoryId=" & ID
                     ElseIf CategoryName = "hotelimpression" Then
-                        Sql = "Select H_ID From [" & StringExt.TablePrefix & "HotelOrder] Where O_R_Impression Like '%," & ID & ",%'"
+                        Sql = "Select O_ID From [" & StringExt.TablePrefix & "HotelOrder] Where O_R_Impression Like '%," & ID & ",%'"
                     ElseIf CategoryName = "scenerycategory" Then
                         Sql = "Select S_ID From [" & StringExt.TablePrefix & "Scenery] Where S_Category Like '%," & ID & ",%'"
                     ElseIf CategoryName = "sceneryimpression" Then
-                        Sql = "Select S_ID From [" & StringExt.TablePrefix & "SceneryOrder] Where O_R_Impression Like '%," & ID & ",%'"
+                        Sql = "Select O_ID From [" & StringExt.TablePrefix & "SceneryOrder] Where O_R_Impression Like '%," & ID & ",%'"
                     ElseIf CategoryName = "sceneryfitcrowd" Then
                         Sql = "Select S_ID From [" & StringExt.TablePrefix & "Scenery] Where S_FitCrowd Like '%," & ID & ",%'"
                     ElseIf CategoryName = "scenerylevel" Then
                         Sql = "Select S_ID From [" & StringExt.TablePrefix & "Scenery] Where S_Level=" & ID
                     ElseIf CategoryName = "lineimpression" Then
-                        Sql = "Select L_ID From [" & StringExt.TablePrefix & "LineOrder] Where O_R_Impression Like '%," & ID & ",%'"
+                        Sql = "Select O_ID From [" & StringExt.TablePrefix & "LineOrder] Where O_R_Impression Like '%," & ID & ",%'"
                     End If
                     DataIDs = ""
                     dr = DbHelper.ExecuteReader(CommandType.Text, Sql)

@@ -1,0 +1,33 @@
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Ad_Text.aspx.vb" Inherits="BrisaVia.Web.Admin_Ad_Text" %>
+<%@ Register Assembly="AspNetPager" Namespace="Wuqi.Webdiyer" TagPrefix="webdiyer" %>
+<!DOCTYPE html>
+<html>
+<head><meta charset="utf-8" /><title>文字广告</title></head>
+<body>
+<h3>文字广告</h3>
+<p><a href="Admin_Ad_Pic.aspx">图片广告</a> | <a href="Admin_Ad_Code1.aspx">代码广告</a></p>
+<form method="post" action="Admin_Ad_Text.aspx?act=edit">
+<table border="1">
+<tr><th>编号</th><th>文字</th><th>链接地址</th><th>说明</th><th>操作</th></tr>
+<asp:Repeater ID="Repeater" runat="server"><ItemTemplate>
+<tr><td><%# Eval("A_OrderId") %><input type="hidden" name="A_ID" value="<%# Eval("A_ID") %>" /></td>
+<td><input type="text" name="A_Text_<%# Eval("A_ID") %>" value="<%# Server.HtmlEncode(Eval("A_Text")) %>" size="30" /></td>
+<td><input type="text" name="A_Url_<%# Eval("A_ID") %>" value="<%# Server.HtmlEncode(Eval("A_Url")) %>" size="30" /></td>
+<td><input type="text" name="A_Description_<%# Eval("A_ID") %>" value="<%# Server.HtmlEncode(Eval("A_Description")) %>" size="20" /></td>
+<td><a href="Admin_Ad_Text.aspx?act=del&amp;ID=<%# Eval("A_ID") %>" onclick="return confirm('确定删除？只能从最后一条开始删除。')">删除</a></td></tr>
+</ItemTemplate></asp:Repeater>
+</table>
+<input type="submit" value="保存修改" />
+</form>
+<webdiyer:AspNetPager ID="BrisaViaPage" runat="server" PageSize="20" UrlPaging="true" OnPageChanged="BindData" />
+<h4>添加文字广告（编号自动排在最后）</h4>
+<form method="post" action="Admin_Ad_Text.aspx?act=add">
+<table border="1">
+<tr><td>文字</td><td><input type="text" name="A_Text" size="40" /></td></tr>
+<tr><td>链接地址</td><td><input type="text" name="A_Url" value="http://" size="40" /></td></tr>
+<tr><td>说明</td><td><input type="text" name="A_Description" size="40" /></td></tr>
+<tr><td></td><td><input type="submit" value="添加" /></td></tr>
+</table>
+</form>
+</body>
+</html>

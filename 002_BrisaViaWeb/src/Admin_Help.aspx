@@ -1,0 +1,20 @@
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Admin_Help.aspx.vb" Inherits="BrisaVia.Web.Admin_Help" %>
+<!DOCTYPE html>
+<html>
+<head><meta charset="utf-8" /><title>帮助</title></head>
+<body>
+<h3><asp:Label ID="navIgation" runat="server" /></h3>
+<p><a href="Admin_HelpList.aspx">帮助列表</a> | <a href="Admin_HelpCategory.aspx">帮助分类</a></p>
+<form id="BrisaViaForm" runat="server">
+<asp:HiddenField ID="RanNum" runat="server" />
+<table border="1">
+<tr><td>标题</td><td><asp:TextBox ID="H_Title" runat="server" MaxLength="200" Columns="50" /></td></tr>
+<tr><td>分类</td><td><asp:DropDownList ID="H_CategoryId" runat="server" /></td></tr>
+<tr><td>链接地址</td><td><asp:TextBox ID="H_Url" runat="server" MaxLength="255" Columns="50" /> 填写链接地址后内容无效</td></tr>
+<tr><td>内容（UBB）</td><td><asp:TextBox ID="H_Text" runat="server" TextMode="MultiLine" Rows="12" Columns="80" /></td></tr>
+<tr><td>排序</td><td><asp:TextBox ID="H_OrderId" runat="server" Text="0" Columns="4" /></td></tr>
+<tr><td></td><td><asp:Button ID="Button1" runat="server" Text="保存" /></td></tr>
+</table>
+</form>
+</body>
+</html>

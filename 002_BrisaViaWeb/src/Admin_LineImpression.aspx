@@ -1,0 +1,31 @@
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Admin_LineImpression.aspx.vb" Inherits="BrisaVia.Web.Admin_LineImpression" %>
+<!DOCTYPE html>
+<html>
+<head><meta charset="utf-8" /><title>线路印象</title></head>
+<body>
+<h3>线路印象</h3>
+<form method="post" action="Admin_LineImpression.aspx?act=edit">
+<table border="1">
+  <tr><th>ID</th><th>印象名称</th><th>排序</th><th>操作</th></tr>
+<asp:Repeater ID="Repeater" runat="server"><ItemTemplate>
+  <tr><td><%# Eval("T_ID") %><input type="hidden" name="T_ID" value="<%# Eval("T_ID") %>" /></td>
+    <td><input type="text" name="T_Name_<%# Eval("T_ID") %>" value="<%# Eval("T_Name") %>" /></td>
+    <td><input type="text" name="T_OrderID_<%# Eval("T_ID") %>" value="<%# Eval("T_OrderId") %>" size="4" /></td>
+    <td><a href="Admin_LineImpression.aspx?act=del&amp;T_ID=<%# Eval("T_ID") %>" onclick="return confirm('删除印象将同时删除点评中带有该印象的订单，确定删除吗？')">删除</a></td></tr>
+</ItemTemplate></asp:Repeater>
+</table>
+<input type="submit" value="保存修改" />
+</form>
+<h4>添加印象</h4>
+<form method="post" action="Admin_LineImpression.aspx?act=add">
+<input type="hidden" name="CountRows" value="2" />
+<table>
+  <tr><th>印象名称</th><th>排序</th></tr>
+  <tr><td><input type="text" name="Name_0" /></td><td><input type="text" name="OrderID_0" value="0" size="4" /></td></tr>
+  <tr><td><input type="text" name="Name_1" /></td><td><input type="text" name="OrderID_1" value="0" size="4" /></td></tr>
+  <tr><td><input type="text" name="Name_2" /></td><td><input type="text" name="OrderID_2" value="0" size="4" /></td></tr>
+</table>
+<input type="submit" value="添加" />
+</form>
+</body>
+</html>
