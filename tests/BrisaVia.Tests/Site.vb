@@ -29,8 +29,9 @@ Public Class Browser
     ''' <summary>Posts the fields given, on top of the hidden fields of the page Html.</summary>
     Public Function Post(ByVal Path As String, ByVal Html As String, ByVal ParamArray Fields() As String) As String
         Dim Values As New Dictionary(Of String, String)
-        For Each M As Match In Regex.Matches(Html, "<input type=""hidden"" name=""([^""]+)""[^>]*value=""([^""]*)""")
-            Values(M.Groups(1).Value) = HttpUtility.HtmlDecode(M.Groups(2).Value)
+        For Each M As Match In Regex.Matches(Html, "<input [^>]*type=""hidden""[^>]*>")
+            Dim Name As Match = Regex.Match(M.Value, " name=""([^""]+)""")
+            If Name.Success Then Values(Name.Groups(1).Value) = HttpUtility.HtmlDecode(Regex.Match(M.Value, " value=""([^""]*)""").Groups(1).Value)
         Next
         For i As Integer = 0 To Fields.Length - 2 Step 2
             Values(Fields(i)) = Fields(i + 1)
