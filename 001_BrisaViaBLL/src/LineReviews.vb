@@ -62,7 +62,7 @@ Public Class LineReviews
             If PicID0 <> "" Then DbHelper.ExecuteNonQuery("Delete From [" & TablePrefix & "UpFile] Where F_ID in (" & PicID0.Substring(1) & ")")
             ArrPic = Nothing
         End If
-        DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "LineOrder] Set O_R_Rating_0=" & Rating0 & ",O_R_Rating_1=" & Rating1 & ",O_R_Rating_2=" & Rating2 & ",O_R_Rating_3=" & Rating3 & ",O_R_Text ='" & RText & "',O_R_Impression =','" & RImpression & ",',O_Mark=4,O_R_Date=GetDate(),O_R_Count=" & Rating0 + Rating1 + Rating2 + Rating3 & " Where O_ID=" & OId)
+        DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "LineOrder] Set O_R_Rating_0=" & Rating0 & ",O_R_Rating_1=" & Rating1 & ",O_R_Rating_2=" & Rating2 & ",O_R_Rating_3=" & Rating3 & ",O_R_Text ='" & RText & "',O_R_Impression ='," & RImpression & ",',O_Mark=4,O_R_Date=GetDate(),O_R_Count=" & Rating0 + Rating1 + Rating2 + Rating3 & " Where O_ID=" & OId)
         Return ""
     End Function
 

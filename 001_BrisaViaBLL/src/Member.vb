@@ -715,4 +715,106 @@ Public Class Member
         End If
         DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "User] Set U_Email='" & Email & "' Where U_ID=" & UserId)
     End Sub
+
+    '###########################################################
+    '找回密码
+    '###########################################################
+    '''<summary>
+    '''找回密码:生成一次性验证码存入U_RandCode,T=0 把带验证码的链接发到注册邮箱(Web.config 的 mailSettings),否则把验证码以短信发到注册手机
+    '''</summary>
+    '''<param name="T">0 邮箱,其他 手机</param>
+    '''<param name="EmailMobile">注册时的邮箱或手机</param>
+    '''<returns>用户ID</returns>
+    '''<remarks></remarks>
+    Public Shared Function ForgetPwdSend(ByVal T As UShort, ByVal EmailMobile As String) As Integer
+        Dim Result As DataTable
+        Dim UserId As Integer
+        Dim UserName, Code As String
+        Dim Bytes(15) As Byte
+
+        EmailMobile = FilterStr(EmailMobile, False)
+        If T = 0 AndAlso Not ReTest(EmailMobile, "email") Then
+            Throw New BrisaViaException(1, "Email不合法")
+        ElseIf T <> 0 AndAlso Not ReTest(EmailMobile, "mobile") Then
+            Throw New BrisaViaException(2, "手机号码不合法")
+        End If
+        Result = DbHelper.ExecuteDataset(CommandType.Text, "Select U_ID,U_Name From [" & TablePrefix & "User] Where U_ID>1 And " & IIf(T = 0, "U_Email", "U_Mobile") & "=@EmailMobile", New SqlParameter("@EmailMobile", EmailMobile)).Tables(0)
+        If Result.Rows.Count = 0 Then
+            Result.Dispose()
+            Throw New BrisaViaException(3, "用户不存在")
+        End If
+        UserId = Result.Rows(0)("U_ID")
+        UserName = Result.Rows(0)("U_Name").ToString()
+        Result.Dispose()
+
+        System.Security.Cryptography.RandomNumberGenerator.Create().GetBytes(Bytes)
+        If T = 0 Then
+            Code = BitConverter.ToString(Bytes).Replace("-", "").ToLower()
+        Else
+            Code = (BitConverter.ToUInt32(Bytes, 0) Mod 1000000).ToString("000000")
+        End If
+        DbHelper.ExecuteScalar(CommandType.Text, "UpDate [" & TablePrefix & "User] Set U_RandCode=@Code Where U_ID=@UserId", New SqlParameter("@Code", Code), New SqlParameter("@UserId", UserId))
+
+        If T = 0 Then
+            Dim Mail As New System.Net.Mail.MailMessage()
+            Mail.To.Add(EmailMobile)
+            Mail.SubjectEncoding = Encoding.UTF8
+            Mail.BodyEncoding = Encoding.UTF8
+            Mail.Subject = WebSet.Name & " 找回密码"
+            Mail.Body = UserName & "，您好！" & vbCrLf & "请打开下面的链接设置新密码，链接只能使用一次：" & vbCrLf &
+                HttpContext.Current.Request.Url.GetLeftPart(UriPartial.Authority) & WebPath & "UserCenter/ForgetPwd.aspx?act=forget&id=" & UserId & "&Code=" & Code
+            Dim Client As New System.Net.Mail.SmtpClient()
+            ' Mono's SmtpClient takes only the server and From from mailSettings, so the delivery
+            ' method is applied here; a pickup directory relative to the site root (App_Data/Mail) is
+            ' mapped and created.
+            Dim Smtp As System.Net.Configuration.SmtpSection = System.Configuration.ConfigurationManager.GetSection("system.net/mailSettings/smtp")
+            If Smtp IsNot Nothing AndAlso Smtp.DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.SpecifiedPickupDirectory Then
+                Dim Folder As String = Smtp.SpecifiedPickupDirectory.PickupDirectoryLocation
+                If Not System.IO.Path.IsPathRooted(Folder) Then Folder = HttpContext.Current.Server.MapPath(WebPath & Folder)
+                System.IO.Directory.CreateDirectory(Folder)
+                Client.DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.SpecifiedPickupDirectory
+                Client.PickupDirectoryLocation = Folder
+            End If
+            Try
+                Client.Send(Mail)
+            Catch ex As System.Net.Mail.SmtpException
+                Throw New BrisaViaException(4, "邮件发送失败")
+            Finally
+                Mail.Dispose()
+            End Try
+        Else
+            SmsGateway.Sms.Send(EmailMobile, WebSet.Name & " 找回密码验证码：" & Code)
+        End If
+        Return UserId
+    End Function
+
+    '''<summary>
+    '''检查找回密码的验证码
+    '''</summary>
+    '''<param name="UserId">用户ID</param>
+    '''<param name="Code">验证码</param>
+    '''<returns></returns>
+    '''<remarks></remarks>
+    Public Shared Function ForgetPwdCheck(ByVal UserId As Integer, ByVal Code As String) As Boolean
+        If UserId < 2 OrElse Code = "" Then Return False
+        Return Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select U_ID From [" & TablePrefix & "User] Where U_ID=@UserId And U_RandCode=@Code", New SqlParameter("@UserId", UserId), New SqlParameter("@Code", Code))) > 0
+    End Function
+
+    '''<summary>
+    '''找回密码:验证码正确时保存新密码并作废验证码,然后登陆
+    '''</summary>
+    '''<param name="UserId">用户ID</param>
+    '''<param name="Code">验证码</param>
+    '''<param name="Pass">新密码</param>
+    '''<remarks></remarks>
+    Public Shared Sub ForgetPwdUpDate(ByVal UserId As Integer, ByVal Code As String, ByVal Pass As String)
+        If Not ForgetPwdCheck(UserId, Code) Then
+            Throw New BrisaViaException(1, "验证码错误")
+        ElseIf Pass.Length < 6 Then
+            Throw New BrisaViaException(2, "密码最少为6位")
+        End If
+        Dim UserName As String = Convert.ToString(DbHelper.ExecuteScalar(CommandType.Text, "Select U_Name From [" & TablePrefix & "User] Where U_ID=@UserId", New SqlParameter("@UserId", UserId)))
+        DbHelper.ExecuteScalar(CommandType.Text, "UpDate [" & TablePrefix & "User] Set U_Pass=@Pass,U_RandCode='' Where U_ID=@UserId", New SqlParameter("@Pass", MD5(Pass, 32)), New SqlParameter("@UserId", UserId))
+        Login(UserName, MD5(Pass, 32), True)
+    End Sub
 End Class

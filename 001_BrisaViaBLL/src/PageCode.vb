@@ -907,7 +907,7 @@ Public Class PageCode
             "End If" & vbCrLf &
             "If Dt.Rows(0)(""O_Mark"") <> 3 Then" & vbCrLf &
             "   Dt.Dispose()" & vbCrLf &
-            "   Response.Write(""入住后才能点评！"")" & vbCrLf &
+            "   Response.Write(""取票后才能点评！"")" & vbCrLf &
             "   Exit Sub" & vbCrLf &
             "End If" & vbCrLf &
             "Dim Temp As String" & vbCrLf &

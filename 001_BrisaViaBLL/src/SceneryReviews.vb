@@ -69,7 +69,7 @@ Public Class SceneryReviews
             If QueryPicSql <> "" Then DbHelper.ExecuteNonQuery("Delete From [" & TablePrefix & "UpFile] Where F_ID in (" & QueryPicSql.Substring(1) & ")")
             SRPics = Nothing
         End If
-        DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "SceneryOrder] Set O_R_Rating_0=" & SR_R0 & ",O_R_Rating_1=" & SR_R1 & ",O_R_Rating_2=" & SR_R2 & ",O_R_Rating_3=" & SR_R3 & ",O_R_Text ='" & SR_Text & "',O_R_Impression =','" & SR_Impression & ",',O_Mark=4,O_R_Date=GetDate(),O_R_Count=" & SR_R0 + SR_R1 + SR_R2 + SR_R3 & " Where O_ID=" & OId)
+        DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "SceneryOrder] Set O_R_Rating_0=" & SR_R0 & ",O_R_Rating_1=" & SR_R1 & ",O_R_Rating_2=" & SR_R2 & ",O_R_Rating_3=" & SR_R3 & ",O_R_Text ='" & SR_Text & "',O_R_Impression ='," & SR_Impression & ",',O_Mark=4,O_R_Date=GetDate(),O_R_Count=" & SR_R0 + SR_R1 + SR_R2 + SR_R3 & " Where O_ID=" & OId)
         Return ""
     End Function
 

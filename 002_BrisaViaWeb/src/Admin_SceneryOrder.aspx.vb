@@ -50,7 +50,7 @@ Public Class Admin_SceneryOrder
         '初始化查询
         If SId > 0 Then Where = Where & " And O_SceneryId=" & SId
         If TId > 0 Then Where = Where & " And O_TicketsId=" & TId
-        If UId > 0 Then Where = Where & " And O_UserId=" & UId
+        If UId <> 0 Then Where = Where & " And O_UserId=" & UId
         ' Mid is 1-based, so starting at 5 drops " And". " And O_SceneryId=9" becomes "
         ' O_SceneryId=9".
         If Where <> "" Then Where = Mid(Where, 5)

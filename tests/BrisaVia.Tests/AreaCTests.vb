@@ -1,8 +1,14 @@
+Imports System.Net
 Imports System.Text.RegularExpressions
 Imports System.Web
 
 ''' <summary>Back office: administrators, system settings, caches, cities, feedback, notices.</summary>
 Public Class AreaCTests
+    Shared Sub New()
+        ' Read the settings before anything of System.Web does: Mono then reads them from a web application's files.
+        DbHelper.ExecuteScalar(CommandType.Text, "Select " & StringExt.TablePrefix.Length)
+    End Sub
+
     Private Shared Function Tag() As String
         Return Guid.NewGuid().ToString("N").Substring(0, 8)
     End Function
@@ -29,17 +35,17 @@ Public Class AreaCTests
         For Each M As Match In Regex.Matches(Html, "<input ([^>]*)>")
             Dim A As New Dictionary(Of String, String)
             For Each P As Match In Regex.Matches(M.Groups(1).Value, "(\w+)=""([^""]*)""")
-                A(P.Groups(1).Value) = HttpUtility.HtmlDecode(P.Groups(2).Value)
+                A(P.Groups(1).Value) = WebUtility.HtmlDecode(P.Groups(2).Value)
             Next
             If Not A.ContainsKey("name") OrElse A("name").StartsWith("__") OrElse A("type") = "submit" Then Continue For
             If (A("type") = "radio" OrElse A("type") = "checkbox") AndAlso Not A.ContainsKey("checked") Then Continue For
             F(A("name")) = If(A.ContainsKey("value"), A("value"), If(A("type") = "checkbox", "on", ""))
         Next
         For Each M As Match In Regex.Matches(Html, "<textarea[^>]* name=""([^""]+)""[^>]*>\r?\n?([\s\S]*?)</textarea>")
-            F(M.Groups(1).Value) = HttpUtility.HtmlDecode(M.Groups(2).Value)
+            F(M.Groups(1).Value) = WebUtility.HtmlDecode(M.Groups(2).Value)
         Next
         For Each M As Match In Regex.Matches(Html, "<select name=""([^""]+)""[^>]*>(?:(?!</select>)[\s\S])*?<option selected=""selected"" value=""([^""]*)""")
-            F(M.Groups(1).Value) = HttpUtility.HtmlDecode(M.Groups(2).Value)
+            F(M.Groups(1).Value) = WebUtility.HtmlDecode(M.Groups(2).Value)
         Next
         Return F
     End Function
@@ -120,9 +126,7 @@ Public Class AreaCTests
         Changed("LineReviews_6") = "3|x|0|5" : Changed("LineReviews_9") = "0" : Changed("LineReviews_10") = "0"
         Try
             SaveSettings(B, Changed)
-            InProcess.NewRequest()
-            HttpRuntime.Cache.Remove(System.Configuration.ConfigurationManager.AppSettings("TECacheName") & "_sys_linereviews")
-            Dim Stored() As String = WebCache.Sys.Read("LineReviews")
+            Dim Stored() As String = Field("Select S_LineReviews From [BV_Sysset]").Split("§"c)
             Assert.Equal(11, Stored.Length)
             Assert.Equal({"3|5", "2", "1"}, {Stored(6), Stored(9), Stored(10)})
         Finally
@@ -171,7 +175,7 @@ Public Class AreaCTests
         Dim Ids = Regex.Matches(B.Get("Admin_FeedBack.aspx?Key=" & T), "name=""F_ID"" value=""(\d+)""").Cast(Of Match).Select(Function(M) "F_ID=" & M.Groups(1).Value)
         Assert.Equal(2, Ids.Count())
         B.Get("Admin_FeedBack.aspx?act=del&" & String.Join("&", Ids))
-        Assert.DoesNotContain(T, B.Get("Admin_FeedBack.aspx?Key=" & T))
+        Assert.DoesNotContain("name=""F_ID""", B.Get("Admin_FeedBack.aspx?Key=" & T))
     End Sub
 
     <Fact>

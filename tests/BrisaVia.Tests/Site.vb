@@ -39,6 +39,25 @@ Public Class Browser
         Return Client.PostAsync(BaseUrl & Path, New FormUrlEncodedContent(Values)).Result.Content.ReadAsStringAsync().Result
     End Function
 
+    ''' <summary>Signs a member in as Member.CheckLogin does after a lost session.</summary>
+    Public Sub SignInMember(ByVal Name As String, ByVal Password As String)
+        Cookies.Add(New Cookie("UserName", Name, "/", "127.0.0.1"))
+        Cookies.Add(New Cookie("UserPass", StringExt.MD5(Password, 32), "/", "127.0.0.1"))
+    End Sub
+
+    Private Shared Generated As Boolean
+
+    ''' <summary>Generates the front end from the default template once per test run.</summary>
+    Public Shared Sub EnsureGenerated()
+        SyncLock GetType(Browser)
+            If Generated Then Return
+            Dim Admin As New Browser()
+            Admin.SignInAdmin()
+            Admin.Get("Admin_Template.aspx?act=generate")
+            Generated = True
+        End SyncLock
+    End Sub
+
     ''' <summary>Signs an administrator in as Admin.CheckLogin does after a lost session.</summary>
     Public Sub SignInAdmin(Optional ByVal Name As String = "admin", Optional ByVal Password As String = "admin888")
         Cookies.Add(New Cookie("AdminName", Name, "/", "127.0.0.1"))
@@ -47,16 +66,60 @@ Public Class Browser
 End Class
 
 Public Module InProcess
-    ''' <summary>Makes HttpContext.Current a request to Url with an empty session.</summary>
-    Public Sub NewRequest(Optional ByVal Query As String = "")
+    ''' <summary>
+    ''' Makes HttpContext.Current a request with the query string and posted form fields given
+    ''' (name, value, name, value …) and an empty session.
+    ''' </summary>
+    Public Sub NewRequest()
+        NewRequest("")
+    End Sub
+
+    Public Sub NewRequest(ByVal Query As String, ParamArray Fields() As String)
         ' The site's culture (Chr of GBK codes). Settings are read before the first HttpContext,
         ' after which Mono reads configuration from a web application's files.
         Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("zh-CN")
         DbHelper.ExecuteScalar(CommandType.Text, "Select " & StringExt.TablePrefix.Length)
         AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c) & "/")
         AppDomain.CurrentDomain.SetData(".appVPath", "/")
-        Dim Context As New HttpContext(New HttpRequest("", "http://127.0.0.1/", Query), New HttpResponse(New IO.StringWriter()))
+        Dim Body As New Text.StringBuilder
+        For i As Integer = 0 To Fields.Length - 2 Step 2
+            Body.Append(If(i = 0, "", "&")).Append(HttpUtility.UrlEncode(Fields(i))).Append("=").Append(HttpUtility.UrlEncode(Fields(i + 1)))
+        Next
+        Dim Context As New HttpContext(New PostRequest(Query, Text.Encoding.UTF8.GetBytes(Body.ToString())))
         SessionStateUtility.AddHttpSessionStateToContext(Context, New HttpSessionStateContainer("test", New SessionStateItemCollection(), New HttpStaticObjectsCollection(), 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
         HttpContext.Current = Context
     End Sub
+
+    ''' <summary>A POST of form fields to the site root, from 127.0.0.1.</summary>
+    Private Class PostRequest
+        Inherits System.Web.Hosting.SimpleWorkerRequest
+        Private ReadOnly Body() As Byte
+
+        Public Sub New(ByVal Query As String, ByVal Body() As Byte)
+            MyBase.New("/", AppDomain.CurrentDomain.BaseDirectory, "Default.aspx", Query, New IO.StringWriter())
+            Me.Body = Body
+        End Sub
+
+        Public Overrides Function GetHttpVerbName() As String
+            Return "POST"
+        End Function
+
+        Public Overrides Function GetKnownRequestHeader(ByVal index As Integer) As String
+            If index = HeaderContentType Then Return "application/x-www-form-urlencoded; charset=utf-8"
+            If index = HeaderContentLength Then Return Body.Length.ToString()
+            Return MyBase.GetKnownRequestHeader(index)
+        End Function
+
+        Public Overrides Function GetPreloadedEntityBody() As Byte()
+            Return Body
+        End Function
+
+        Public Overrides Function IsEntireEntityBodyIsPreloaded() As Boolean
+            Return True
+        End Function
+
+        Public Overrides Function GetRemoteAddress() As String
+            Return "127.0.0.1"
+        End Function
+    End Class
 End Module

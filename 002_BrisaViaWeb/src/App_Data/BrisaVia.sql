@@ -659,6 +659,9 @@ GO
 INSERT INTO [BV_Template] (T_Name, T_Folder, T_Default) VALUES ('默认模板', 'default', 1)
 GO
 
+INSERT INTO [BV_Label] (L_Name, L_Title) VALUES ('header', '页头：导航链接')
+GO
+
 INSERT INTO [BV_Admin] (A_UserName, A_UserPass, A_Permissions, A_LoginIP) VALUES ('admin', '7fef6171469e80d32c0559f88b377245', '', '')
 GO
 
