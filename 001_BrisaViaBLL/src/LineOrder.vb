@@ -74,7 +74,7 @@ StartAddOrder:
         ldt.Clear()
 
         If m_state <> "天天发团" Then
-            If ReTest(m_state & ",", "^(((0?[1-9])|(1[12]))-((0?[1-9])|([0-2][0-9])|(3[0-1])),)+$") Then
+            If ReTest(m_state & ",", "^(((0?[1-9])|(1[0-2]))-((0?[1-9])|([0-2][0-9])|(3[0-1])),)+$") Then
                 tmpST = Replace(Replace("," & m_state & ",", ",0", ","), "-0", "-")
                 If InStr(tmpST, "," & NowDate.Month & "-" & NowDate.Day & ",") = 0 Then Return 0
                 GroupCount = 1
@@ -95,10 +95,10 @@ StartAddOrder:
         End If
         If m_price = 0 Then Return 0
 
-        m_feesCount = m_price * m_adult
+        m_feesCount = CInt(m_price) * m_adult
         m_bonusCount = m_bonus * m_adult
         If CType(m_children, UShort) > 0 Then
-            m_feesCount += m_childrenprice * m_children
+            m_feesCount += CInt(m_childrenprice) * m_children
             m_bonusCount += m_childrenbonus * m_children
         End If
         '检查通过,开始执行数据库操作

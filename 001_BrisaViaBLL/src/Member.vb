@@ -254,7 +254,10 @@ Public Class Member
         SetSession("UserErrorLogin", Val(GetSession("UserErrorLogin")) + 1)
         Result = DbHelper.ExecuteDataset("Select U_ID,U_DzUserId,U_Name,U_Pass,U_Mark,U_LastLoginDate,U_LastLoginIp,U_EMail,U_Mobile,U_Phone,U_RealName From [" & TablePrefix & "User] Where " & Where).Tables(0)
         If Result.Rows.Count = 0 Then
+            ' OutLogin clears the count of failed logins, which an unknown name adds to as well.
+            Dim ErrorLogin As Object = GetSession("UserErrorLogin")
             OutLogin(True)
+            SetSession("UserErrorLogin", ErrorLogin)
             Result.Clear()
             Return "用户名不存在"
         End If

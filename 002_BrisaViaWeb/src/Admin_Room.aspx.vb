@@ -102,7 +102,7 @@ Partial Public Class Admin_Room
         Dim intSaturday As Integer = IIf(Val(R_Saturday.Text) < 1, intPrice, Val(R_Saturday.Text))
         Dim intWeekend As Integer = IIf(Val(R_Weekend.Text) < 1, intPrice, Val(R_Weekend.Text))
         ' Special prices are kept as "M-D:price|M-D:price", the form HotelOrder.Add reads.
-        Dim strSpecial As String = Replace(Replace(Trim(R_SpecialPrice.Text), vbCr, ""), vbLf, "|").Replace("§", "")
+        Dim strSpecial As String = R_SpecialPrice.Text.Trim().Replace(vbCr, "").Replace(vbLf, "|").Replace("§", "")
         If strName = "" OrElse intRackRate < 1 OrElse intPrice < 1 Then
             Response.Write("非法提交")
             Response.End()

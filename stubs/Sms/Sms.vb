@@ -15,7 +15,7 @@ Public Class Sms
     Public Shared Sub Send(ByVal Mobile As String, ByVal Text As String)
         SyncLock Lock
             IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(OutboxFile))
-            IO.File.AppendAllText(OutboxFile, Now.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & Mobile & vbTab & Text.Replace(vbCr, " ").Replace(vbLf, " ") & vbCrLf, System.Text.Encoding.UTF8)
+            IO.File.AppendAllText(OutboxFile, Now.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & Mobile & vbTab & Text.Replace(vbCr, " ").Replace(vbLf, " ") & vbCrLf, New System.Text.UTF8Encoding(False))
         End SyncLock
     End Sub
 End Class

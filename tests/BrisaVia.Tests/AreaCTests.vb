@@ -67,6 +67,7 @@ Public Class AreaCTests
         Assert.Contains("<h3>访客留言</h3>", Other.Get("Admin_FeedBack.aspx"))
         Assert.Contains("权限不足", Other.Get("Admin_MessageList.aspx"))
         Assert.Contains("权限不足", Other.Get("Admin_Admin.aspx"))
+        B.Get("Admin_AdminList.aspx?act=del&ID=" & Id)
     End Sub
 
     <Fact>
@@ -83,7 +84,7 @@ Public Class AreaCTests
     <Fact>
     Public Sub AdministratorChangesOwnNameAndPassword()
         Dim Name As String = "c" & Tag()
-        AddAdmin(SuperAdmin(), Name, "old1", "55")
+        Dim Id As Integer = AddAdmin(SuperAdmin(), Name, "old1", "55")
         Dim B As New Browser() : B.SignInAdmin(Name, "old1")
         Dim Html As String = B.Get("Admin_AdminPass.aspx")
         Assert.Contains("value=""" & Name & """", Html)
@@ -92,6 +93,7 @@ Public Class AreaCTests
         Assert.Contains("value=""" & Name & "n""", Again.Get("Admin_AdminPass.aspx"))
         Dim Old As New Browser() : Old.SignInAdmin(Name, "old1")
         Assert.Contains("top.location.href=""Admin_Login.aspx""", Old.Get("Admin_AdminPass.aspx"))
+        SuperAdmin().Get("Admin_AdminList.aspx?act=del&ID=" & Id)
     End Sub
 
     <Fact>
@@ -221,5 +223,6 @@ Public Class AreaCTests
         Assert.Equal("请填写密码", Admin.Add(Name, "", ",1,"))
         Assert.Equal("", Admin.Add(Name, StringExt.MD5("x", 32), ",1,"))
         Assert.Equal("用户名重复", Admin.Add(Name, StringExt.MD5("y", 32), ",1,"))
+        DbHelper.ExecuteNonQuery("Delete From [BV_Admin] Where A_UserName='" & Name & "'")
     End Sub
 End Class

@@ -4,6 +4,12 @@ Imports System.Text.RegularExpressions
 
 ''' <summary>Back office, hotels: categories, brands, impressions, hotels, rooms, pictures and uploads, orders, reviews, questions.</summary>
 Public Class AreaETests
+    Shared Sub New()
+        ' DbHelper reads its connection string on first use; that must come before System.Web
+        ' (Browser.Post's HtmlDecode) makes Mono read the configuration as a web application's.
+        DbHelper.ExecuteScalar(CommandType.Text, "Select 1")
+    End Sub
+
     Private Shared Function U() As String
         Return Guid.NewGuid().ToString("N").Substring(0, 8)
     End Function
@@ -213,14 +219,13 @@ Public Class AreaETests
 
     <Fact>
     Public Sub PictureOrderSwapsAndClosesUpOnDelete()
+        Dim B As New Browser() : B.SignInAdmin()
         Dim HId As Integer = NewHotel()
         Dim Ids As Integer() = Enumerable.Range(1, 4).Select(Function(i) Insert("Insert Into [BV_HotelPic] (P_H_Id,P_Pic,P_Title,P_Mark,P_OrderId) values (" & HId & ",'x/p" & i & ".jpg','图" & i & "',1," & i & ")")).ToArray()
         Dim Orders = Function() String.Join(",", Ids.Select(Function(i) Field("Select IsNull(Max(P_OrderId),0) From [BV_HotelPic] Where P_ID=" & i)))
-        NewRequest("", "P_ID", Ids(3).ToString(), "P_Title", "图4", "P_OrderId", "1")
-        HotelPic.Edit()
+        B.Post("Admin_HotelPicList.aspx?act=edit&HID=" & HId, "", "P_ID", Ids(3).ToString(), "P_Title", "图4", "P_OrderId", "1")
         Assert.Equal("4,2,3,1", Orders())
-        NewRequest()
-        HotelPic.Del(Ids(1).ToString())
+        B.Get("Admin_HotelPicList.aspx?act=del&HID=" & HId & "&P_ID=" & Ids(1))
         Assert.Equal("3,0,2,1", Orders())
     End Sub
 
@@ -271,7 +276,7 @@ Public Class AreaETests
         Dim Dropped As Integer = Insert("Insert Into [BV_HotelPic] (P_H_Id,P_UserId,P_O_Id,P_Pic,P_Title,P_OrderId,P_Preview) values (" & HId & "," & UId & "," & OId & ",'" & Pics(1) & "','模糊',2,1)")
 
         Dim Html As String = B.Get("Admin_HotelReviews.aspx?id=" & OId)
-        Dim Box As String = Regex.Match(Html, "name=""(R_Impression\$\d+)"" value=""" & Clean & """").Groups(1).Value
+        Dim Box As String = Regex.Match(Html, "name=""(R_Impression\$\d+)""[^>]*value=""" & Clean & """").Groups(1).Value
         Assert.Contains("非法提交", B.Post("Admin_HotelReviews.aspx?id=" & OId, Html, Box, Clean, "R_Text", "", "Submit1", "审核通过并发布"))
         B.Post("Admin_HotelReviews.aspx?id=" & OId, Html, Box, Clean, "R_Rating_3", "4", "R_Text", "房间很好", "P_Preview_" & Kept, "1", "P_Title_" & Kept, "海景", "Submit1", "审核通过并发布")
 

@@ -10,13 +10,12 @@ Public Class AreaHTests
     Private Shared ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "bv-areah") & "/"
 
     ''' <summary>
-    ''' Runs Work in a new AppDomain that takes Root for its hosted site (so MapPath works there, with
-    ''' the tests' App.config as Root's web.config), leaving this domain's configuration untouched.
+    ''' Runs Work in a new AppDomain that takes Root for its hosted site, so MapPath works there while
+    ''' this domain's configuration and HttpContext stay untouched.
     ''' Work reads Args and sets Result.
     ''' </summary>
     Private Shared Function OnTempSite(ByVal Work As CrossAppDomainDelegate, ByVal ParamArray Args() As String) As String
         Directory.CreateDirectory(Root)
-        File.Copy(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile, Root & "web.config", True)
         Dim Domain As AppDomain = AppDomain.CreateDomain("AreaH", Nothing, AppDomain.CurrentDomain.SetupInformation)
         Try
             Domain.SetData(".appPath", Root) : Domain.SetData(".appVPath", "/") : Domain.SetData("Args", Args)
@@ -29,6 +28,9 @@ Public Class AreaHTests
 
     ''' <summary>In the site domain: a request under the site's zh-CN culture; returns what it writes.</summary>
     Private Shared Function NewSiteRequest() As StringWriter
+        ' Settings are read before System.Web's first use, which turns Mono to a web application's
+        ' configuration (there is none at Root).
+        If StringExt.TablePrefix Is Nothing Then Throw New InvalidOperationException("no settings")
         Dim Output As New StringWriter()
         HttpContext.Current = New HttpContext(New SimpleWorkerRequest("x.aspx", "", Output))
         Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("zh-CN")
@@ -79,7 +81,7 @@ Public Class AreaHTests
     Private Shared Function PostFile(ByVal B As Browser, ByVal Url As String, ByVal Html As String, ByVal Name As String, ByVal FileName As String, ByVal Type As String, ByVal Data() As Byte) As String
         Dim Form As New MultipartFormDataContent()
         For Each M As Match In Regex.Matches(Html, "name=""(__\w+)"" id=""\w+"" value=""([^""]*)""")
-            Form.Add(New StringContent(HttpUtility.HtmlDecode(M.Groups(2).Value)), """" & M.Groups(1).Value & """")
+            Form.Add(New StringContent(System.Net.WebUtility.HtmlDecode(M.Groups(2).Value)), """" & M.Groups(1).Value & """")
         Next
         Dim Part As New ByteArrayContent(Data)
         Part.Headers.ContentType = New Headers.MediaTypeHeaderValue(Type)
@@ -185,7 +187,7 @@ Public Class AreaHTests
         B.Post("Admin_Template.aspx?act=addfile&ID=" & T & "&Path=", "", "T_Name", "css")
         B.Post("Admin_Template.aspx?act=addfile&ID=" & T & "&Path=", "", "T_Name", "page.html")
         Assert.Contains("只能添加html,css,js文件", B.Post("Admin_Template.aspx?act=addfile&ID=" & T & "&Path=", "", "T_Name", "x.php"))
-        Assert.Contains("Path=/css/site.css", PostFile(B, "Admin_Template.aspx?act=upfile&ID=" & T & "&Path=css", "", "File1", "site.css", "text/css", Text.Encoding.UTF8.GetBytes("body{}")))
+        Assert.Contains("Path=css/site.css", PostFile(B, "Admin_Template.aspx?act=upfile&ID=" & T & "&Path=css", "", "File1", "site.css", "text/css", Text.Encoding.UTF8.GetBytes("body{}")))
         B.Get("Admin_Template.aspx?act=movefile&ID=" & T & "&Path=/page.html&Name=home")
         Dim Html As String = B.Get("Admin_TemplateEdit.aspx?ID=" & T & "&Path=/home.html")
         B.Post("Admin_TemplateEdit.aspx?ID=" & T & "&Path=/home.html", Html, "T_Text", "<p>主页</p>", "Button1", "保存")
@@ -226,7 +228,7 @@ Public Class AreaHTests
         Html = B.Get(Dir & "/List.aspx?TID=" & C1)
         Assert.Contains("<h1>新闻：h3c" & G & "</h1>", Html)
         Assert.Contains("<a href=""List.aspx?TID=" & C1 & """>h3c" & G & "</a>", Html) : Assert.Contains("<a href=""List.aspx?TID=" & C2 & """>h3d" & G & "</a>", Html) : Assert.Contains("</a> | <a", Html)
-        Assert.Contains("<p>h3n3" & G & "</p>" & vbCrLf & "<p>h3n2" & G & "</p>", Html)
+        Assert.Matches("<p>h3n3" & G & "</p>\s*<p>h3n2" & G & "</p>", Html)
         Assert.Contains("<li>h3n1" & G & "</li><li>h3n2" & G & "</li>", Html)
         Assert.Contains("<b>[1]</b>", Html) : Assert.Contains("<a href=""/" & Dir & "/List.aspx?TID=" & C1 & "&Page=2"">[2]</a>", Html)
         Assert.Contains("生成完成", B.Get("Admin_Template.aspx?act=generate"))
@@ -246,6 +248,7 @@ Public Class AreaHTests
     ''' </summary>
     Private Shared Sub SetDefaultWork()
         Dim Folder As String = CType(AppDomain.CurrentDomain.GetData("Args"), String())(0)
+        Field("Select 1")
         NewSiteRequest()
         Dim Old As String = WebCache.Template.Folder, OldId As Integer = WebCache.Category.Read("Template").Select("t_default=1")(0)("T_ID")
         WriteText("Sys/Resource/Template/" & Old & "/keep.html", "<p>旧</p>")

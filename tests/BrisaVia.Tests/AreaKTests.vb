@@ -45,6 +45,12 @@ Public Class AreaKTests
         Return RoomData.Add(HotelId, Name, "大床", Price + 100, Price, If(Friday = 0, Price, Friday), If(Saturday = 0, Price, Saturday), If(Sunday = 0, Price, Sunday), Special, 25, Bonus, 1, 1, "5", "有", "独立", 0, 0)
     End Function
 
+    ''' <summary>Signs the member in for the current in-process request (Member.CheckLogin reads the session).</summary>
+    Private Shared Sub SignIn(ByVal Name As String)
+        StringExt.SetSession("UserID", CInt(Field("Select U_ID From [BV_User] Where U_Name='" & Name & "'")))
+        StringExt.SetSession("UserName", Name)
+    End Sub
+
     ''' <summary>Makes the current request a booking of the room by the member, with the fields given on top of good ones.</summary>
     Private Shared Function Book(ByVal Name As String, ByVal RoomId As Integer, ByVal Tm1 As Date, ByVal Tm2 As Date, ByVal ParamArray Fields() As String) As Integer
         Dim Values As New Dictionary(Of String, String) From {
@@ -54,7 +60,7 @@ Public Class AreaKTests
             Values(Fields(i)) = Fields(i + 1)
         Next
         InProcess.NewRequest("act=save&Id=" & RoomId, Values.SelectMany(Function(P) {P.Key, P.Value}).ToArray())
-        Assert.Equal("", Member.Login(Name, Pass))
+        SignIn(Name)
         Return HotelOrder.Add(RoomId)
     End Function
 
@@ -163,7 +169,7 @@ Public Class AreaKTests
         Assert.Contains("恭喜您提交成功", B.Post("UserCenter/HotelReviews.aspx?act=save&Id=" & Id, Html, Review))
         Assert.Contains("入住后才能点评", B.Post("UserCenter/HotelReviews.aspx?act=save&Id=" & Id, Html, Review))
         InProcess.NewRequest("act=save&Id=" & Id, Review.Concat({"R_RanNum", "20300101000000"}).ToArray())
-        Member.Login(Name, Pass)
+        SignIn(Name)
         Assert.Equal("非法提交", HotelReviews.Add(Id)) ' once per order, whatever the page
         Html = B.Get("UserCenter/HotelReviewsList.aspx")
         Assert.Contains(Text, Html) : Assert.Contains("安静" & T, Html)

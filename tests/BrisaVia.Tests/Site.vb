@@ -26,12 +26,14 @@ Public Class Browser
         Return Client.GetAsync(BaseUrl & Path).Result
     End Function
 
+    ' WebUtility, not HttpUtility: System.Web's first use turns Mono to a web application's
+    ' configuration, which DbHelper and StringExt must have read before (InProcess.NewRequest).
     ''' <summary>Posts the fields given, on top of the hidden fields of the page Html.</summary>
     Public Function Post(ByVal Path As String, ByVal Html As String, ByVal ParamArray Fields() As String) As String
         Dim Values As New Dictionary(Of String, String)
         For Each M As Match In Regex.Matches(Html, "<input [^>]*type=""hidden""[^>]*>")
             Dim Name As Match = Regex.Match(M.Value, " name=""([^""]+)""")
-            If Name.Success Then Values(Name.Groups(1).Value) = HttpUtility.HtmlDecode(Regex.Match(M.Value, " value=""([^""]*)""").Groups(1).Value)
+            If Name.Success Then Values(Name.Groups(1).Value) = WebUtility.HtmlDecode(Regex.Match(M.Value, " value=""([^""]*)""").Groups(1).Value)
         Next
         For i As Integer = 0 To Fields.Length - 2 Step 2
             Values(Fields(i)) = Fields(i + 1)
@@ -83,7 +85,7 @@ Public Module InProcess
         AppDomain.CurrentDomain.SetData(".appVPath", "/")
         Dim Body As New Text.StringBuilder
         For i As Integer = 0 To Fields.Length - 2 Step 2
-            Body.Append(If(i = 0, "", "&")).Append(HttpUtility.UrlEncode(Fields(i))).Append("=").Append(HttpUtility.UrlEncode(Fields(i + 1)))
+            Body.Append(If(i = 0, "", "&")).Append(WebUtility.UrlEncode(Fields(i))).Append("=").Append(WebUtility.UrlEncode(Fields(i + 1)))
         Next
         Dim Context As New HttpContext(New PostRequest(Query, Text.Encoding.UTF8.GetBytes(Body.ToString())))
         SessionStateUtility.AddHttpSessionStateToContext(Context, New HttpSessionStateContainer("test", New SessionStateItemCollection(), New HttpStaticObjectsCollection(), 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
