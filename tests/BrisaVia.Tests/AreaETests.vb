@@ -4,12 +4,6 @@ Imports System.Text.RegularExpressions
 
 ''' <summary>Back office, hotels: categories, brands, impressions, hotels, rooms, pictures and uploads, orders, reviews, questions.</summary>
 Public Class AreaETests
-    Shared Sub New()
-        ' DbHelper reads its connection string on first use; that must come before System.Web
-        ' (Browser.Post's HtmlDecode) makes Mono read the configuration as a web application's.
-        DbHelper.ExecuteScalar(CommandType.Text, "Select 1")
-    End Sub
-
     Private Shared Function U() As String
         Return Guid.NewGuid().ToString("N").Substring(0, 8)
     End Function

@@ -17,11 +17,13 @@ Public Class AreaHTests
     Private Shared Function OnTempSite(ByVal Work As CrossAppDomainDelegate, ByVal ParamArray Args() As String) As String
         Directory.CreateDirectory(Root)
         Dim Domain As AppDomain = AppDomain.CreateDomain("AreaH", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Dim Culture = Threading.Thread.CurrentThread.CurrentCulture
         Try
             Domain.SetData(".appPath", Root) : Domain.SetData(".appVPath", "/") : Domain.SetData("Args", Args)
             Domain.DoCallBack(Work)
             Return CStr(Domain.GetData("Result"))
         Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
             AppDomain.Unload(Domain)
         End Try
     End Function
@@ -45,21 +47,16 @@ Public Class AreaHTests
     ''' <summary>Site domain work: Args are a page name, its template text and label name/text pairs; Result is the response, NUL, the .aspx.</summary>
     Private Shared Sub GenerateWork()
         Dim Args() As String = CType(AppDomain.CurrentDomain.GetData("Args"), String())
-        Dim Culture = Threading.Thread.CurrentThread.CurrentCulture
         Dim Output As StringWriter = NewSiteRequest()
-        Try
-            For i As Integer = 2 To Args.Length - 2 Step 2
-                WriteText("Sys/Resource/Label/" & Args(i) & ".html", Args(i + 1))
-            Next
-            WriteText("Sys/Resource/Template/h/" & Args(0) & ".html", Args(1))
-            With New Generate
-                .HtmlToAspx("h/" & Args(0))
-            End With
-            HttpContext.Current.Response.Flush()
-            AppDomain.CurrentDomain.SetData("Result", Output.ToString() & vbNullChar & File.ReadAllText(Root & Args(0) & ".aspx"))
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = Culture
-        End Try
+        For i As Integer = 2 To Args.Length - 2 Step 2
+            WriteText("Sys/Resource/Label/" & Args(i) & ".html", Args(i + 1))
+        Next
+        WriteText("Sys/Resource/Template/h/" & Args(0) & ".html", Args(1))
+        With New Generate
+            .HtmlToAspx("h/" & Args(0))
+        End With
+        HttpContext.Current.Response.Flush()
+        AppDomain.CurrentDomain.SetData("Result", Output.ToString() & vbNullChar & File.ReadAllText(Root & Args(0) & ".aspx"))
     End Sub
 
     ''' <summary>Opens the engine's attribute and string helpers.</summary>

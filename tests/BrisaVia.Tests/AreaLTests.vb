@@ -166,7 +166,7 @@ Public Class AreaLTests
         For Each M As Match In Regex.Matches(Html, "name=""([^""]+)"" checked=""checked""")
             Fields.Add(M.Groups(1).Value) : Fields.Add("on")
         Next
-        Assert.Equal(6, Fields.Count)
+        Assert.Equal(8, Fields.Count)
         Assert.Contains("审核成功", Admin.Post("Admin_SceneryReviews.aspx?id=" & S.Order2, Html, Fields.ToArray()))
         Html = B.Get("Scenery/Reviews.aspx?ID=" & S.B)
         Assert.Contains(Text, Html) : Assert.Contains("壮观" & S.Tag, Html) : Assert.Contains(S.MemberName, Html)

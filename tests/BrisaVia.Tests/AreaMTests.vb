@@ -177,8 +177,8 @@ Public Class AreaMTests
         Next
         Dim Id As Integer = Book(Name, Line, Day, 1, 7, {Traveller(1, "王大", IdCard)}.Concat(Kids).ToArray())
         Assert.True(Id > 0)
-        Dim Order As DataRow = LineOrder.GetData(Id, "O_FeesCount,O_BonusCount,O_Adult,O_Children,O_Visitor").Rows(0)
-        Assert.Equal(12000 + 7 * 9999, CInt(Order("O_FeesCount")))
+        Dim Order As DataRow = LineOrder.GetData(Id, "O_FeesCount,O_BonusCount,O_Visitor").Rows(0)
+        Assert.Equal(12000 + 7 * 9999, CInt(Order("O_FeesCount"))) ' the next day's special price doesn't apply
         Assert.Equal(20 + 7 * 10, CInt(Order("O_BonusCount")))
         Dim Visitors() As String = Split(Order("O_Visitor"), "|")
         Assert.Equal(8, Visitors.Length)

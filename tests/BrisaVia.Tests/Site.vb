@@ -4,6 +4,9 @@ Imports System.Text.RegularExpressions
 Imports System.Web
 Imports System.Web.SessionState
 
+' One site and one database for all tests: generation and settings changes must not race.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Test helpers: a browser-like client for the started site (scripts/start.sh) and an
 ''' HttpContext with a session for calling the BLL in process.
@@ -87,6 +90,7 @@ Public Module InProcess
         For i As Integer = 0 To Fields.Length - 2 Step 2
             Body.Append(If(i = 0, "", "&")).Append(WebUtility.UrlEncode(Fields(i))).Append("=").Append(WebUtility.UrlEncode(Fields(i + 1)))
         Next
+        IO.File.Copy(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile, AppDomain.CurrentDomain.BaseDirectory & "web.config", True)
         Dim Context As New HttpContext(New PostRequest(Query, Text.Encoding.UTF8.GetBytes(Body.ToString())))
         SessionStateUtility.AddHttpSessionStateToContext(Context, New HttpSessionStateContainer("test", New SessionStateItemCollection(), New HttpStaticObjectsCollection(), 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
         HttpContext.Current = Context
@@ -122,6 +126,11 @@ Public Module InProcess
 
         Public Overrides Function GetRemoteAddress() As String
             Return "127.0.0.1"
+        End Function
+
+        ''' <summary>Paths map into the tests' folder, where web.config is a copy of App.config (settings read in process).</summary>
+        Public Overrides Function MapPath(ByVal VirtualPath As String) As String
+            Return IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, VirtualPath.TrimStart("/"c))
         End Function
     End Class
 End Module
