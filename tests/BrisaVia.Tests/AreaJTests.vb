@@ -1,16 +1,7 @@
 Imports System.IO
 Imports System.Text.RegularExpressions
 
-''' <summary>
-''' The tests of this class change site-wide settings (registration switches, the site switch), so
-''' they run alone, after the tests that run in parallel.
-''' </summary>
-<CollectionDefinition("AreaJ", DisableParallelization:=True)>
-Public Class AreaJCollection
-End Class
-
 ''' <summary>Front end: home, members, forgotten password, news, messages, withdrawals, feedback, help and about.</summary>
-<Collection("AreaJ")>
 Public Class AreaJTests
     Private Const Pass As String = "pass123"
 
@@ -54,13 +45,41 @@ Public Class AreaJTests
             Dim Admin As New Browser()
             Admin.SignInAdmin()
             Admin.Get("Admin_CacheClear.aspx")
-            Web.HttpRuntime.Cache.Remove("BrisaViaTests_sys_" & Column.Substring(2).ToLower())
+            For Each Key As String In Web.HttpRuntime.Cache.Cast(Of DictionaryEntry)().Select(Function(E) CStr(E.Key)).Where(Function(K) K.EndsWith("_sys_" & Column.Substring(2).ToLower())).ToList()
+                Web.HttpRuntime.Cache.Remove(Key)
+            Next
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
             Write(Old)
         End Sub
     End Class
+
+    ''' <summary>A site root of its own, whose web.config is the tests' App.config (mail settings included).</summary>
+    Private Shared ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "bv-areaj") & "/"
+
+    ''' <summary>Runs Work in an AppDomain hosting Root, with Args; returns the Result it sets.</summary>
+    Private Shared Function OnSite(ByVal Work As CrossAppDomainDelegate, ByVal ParamArray Args() As String) As String
+        Directory.CreateDirectory(Root)
+        File.Copy(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile, Root & "web.config", True)
+        Dim Domain As AppDomain = AppDomain.CreateDomain("AreaJ", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Try
+            Domain.SetData(".appPath", Root) : Domain.SetData(".appVPath", "/") : Domain.SetData("Args", Args)
+            Domain.SetData(".:!MonoAspNetHostedApp!:.", "yes") ' Mono reads Root's web.config only for a hosted application
+            Domain.DoCallBack(Work)
+            Return CStr(Domain.GetData("Result"))
+        Finally
+            AppDomain.Unload(Domain)
+        End Try
+    End Function
+
+    ''' <summary>Site domain work: the forgotten-password mail to the address Args(0); Result is the member's id.</summary>
+    Private Shared Sub SendMailWork()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("zh-CN")
+        Field("Select 1")
+        Web.HttpContext.Current = New Web.HttpContext(New Web.Hosting.SimpleWorkerRequest("x.aspx", "", New StringWriter()))
+        AppDomain.CurrentDomain.SetData("Result", CStr(BLL.Member.ForgetPwdSend(0, CType(AppDomain.CurrentDomain.GetData("Args"), String())(0))))
+    End Sub
 
     <Fact>
     Public Sub HomePageShowsTheHeaderAndTheLatestNews()
@@ -102,9 +121,8 @@ Public Class AreaJTests
         Assert.Contains("验证码错误", B.Post("UserCenter/ForgetPwd.aspx?act=send", "", "Type", "0", "EmailMobile", Name & "@example.com", "Proof", "nope"))
 
         ' By e-mail: the link in the mail leads to the new-password form; the code works once.
-        InProcess.NewRequest()
-        Dim Id As Integer = BLL.Member.ForgetPwdSend(0, Name & "@example.com")
-        Dim Mail As String = Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory & "App_Data/Mail", "*.eml").Select(Function(F) File.ReadAllText(F)).Single(Function(T) T.Contains("To: " & Name & "@"))
+        Dim Id As Integer = Val(OnSite(AddressOf SendMailWork, Name & "@example.com"))
+        Dim Mail As String = Directory.GetFiles(Root & "App_Data/Mail", "*.eml").Select(Function(F) File.ReadAllText(F)).Single(Function(T) T.Contains("To: " & Name & "@"))
         Dim Body As String = Text.Encoding.UTF8.GetString(Convert.FromBase64String(Mail.Substring(Mail.IndexOf(vbCrLf & vbCrLf)).Trim()))
         Dim Link As String = Regex.Match(Body, "UserCenter/ForgetPwd\.aspx\?act=forget&id=" & Id & "&Code=\w+").Value
         Dim Form As String = B.Get(Regex.Match(B.Get(Link), "location='/([^' ]+)").Groups(1).Value)

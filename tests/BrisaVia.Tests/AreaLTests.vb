@@ -163,8 +163,8 @@ Public Class AreaLTests
         Dim Admin As New Browser() : Admin.SignInAdmin()
         Html = Admin.Get("Admin_SceneryReviews.aspx?id=" & S.Order2)
         Dim Fields As New List(Of String) From {"R_Text", Text, "Submit1", "审核通过"}
-        For Each M As Match In Regex.Matches(Html, "name=""([^""]+)"" checked=""checked""")
-            Fields.Add(M.Groups(1).Value) : Fields.Add("on")
+        For Each M As Match In Regex.Matches(Html, "name=""([^""]+)"" checked=""checked"" value=""(\d+)""")
+            Fields.Add(M.Groups(1).Value) : Fields.Add(M.Groups(2).Value)
         Next
         Assert.Equal(8, Fields.Count)
         Assert.Contains("审核成功", Admin.Post("Admin_SceneryReviews.aspx?id=" & S.Order2, Html, Fields.ToArray()))

@@ -90,7 +90,6 @@ Public Module InProcess
         For i As Integer = 0 To Fields.Length - 2 Step 2
             Body.Append(If(i = 0, "", "&")).Append(WebUtility.UrlEncode(Fields(i))).Append("=").Append(WebUtility.UrlEncode(Fields(i + 1)))
         Next
-        IO.File.Copy(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile, AppDomain.CurrentDomain.BaseDirectory & "web.config", True)
         Dim Context As New HttpContext(New PostRequest(Query, Text.Encoding.UTF8.GetBytes(Body.ToString())))
         SessionStateUtility.AddHttpSessionStateToContext(Context, New HttpSessionStateContainer("test", New SessionStateItemCollection(), New HttpStaticObjectsCollection(), 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
         HttpContext.Current = Context
@@ -128,7 +127,7 @@ Public Module InProcess
             Return "127.0.0.1"
         End Function
 
-        ''' <summary>Paths map into the tests' folder, where web.config is a copy of App.config (settings read in process).</summary>
+        ''' <summary>Paths map into the tests' folder (cookies, settings and MapPath in process).</summary>
         Public Overrides Function MapPath(ByVal VirtualPath As String) As String
             Return IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, VirtualPath.TrimStart("/"c))
         End Function
