@@ -31,6 +31,8 @@ echo $! >"$RUN/sqlserver.pid"
 wait_for 14330 "The SQL Server stand-in"
 
 export MONO_IOMAP=all
+# Mono's per-path configuration cache hangs the server once it starts evicting (past 100 paths).
+export MONO_ASPNET_WEBCONFIG_CACHESIZE=100000
 nohup fastcgi-mono-server4 /socket=tcp:127.0.0.1:$FCGI_PORT /applications=/:"$SITE" /printlog >"$RUN/fastcgi.log" 2>&1 &
 echo $! >"$RUN/fastcgi.pid"
 wait_for $FCGI_PORT "fastcgi-mono-server4"
