@@ -18,10 +18,6 @@ Public Class AreaCTests
         Return B
     End Function
 
-    Private Shared Function Field(ByVal Sql As String) As String
-        Return DbHelper.ExecuteScalarToStr(CommandType.Text, Sql)
-    End Function
-
     ''' <summary>Adds an administrator through Admin_Admin.aspx and returns its ID.</summary>
     Private Shared Function AddAdmin(ByVal B As Browser, ByVal Name As String, ByVal Pass As String, ByVal Permissions As String) As Integer
         Dim Answer As String = B.Post("Admin_Admin.aspx", B.Get("Admin_Admin.aspx"), "UserName", Name, "UserPass", Pass, "oPass", Pass, "Permissions", Permissions, "Button1", "提交")

@@ -4,10 +4,6 @@ Imports System.Text.RegularExpressions
 
 ''' <summary>Back office: about pages, help, links, adverts.</summary>
 Public Class AreaDTests
-    Private Shared Function Field(ByVal Sql As String) As String
-        Return DbHelper.ExecuteScalarToStr(CommandType.Text, Sql)
-    End Function
-
     Private Shared Function Row(ByVal Sql As String) As String
         Return String.Join("|", DbHelper.ExecuteDataset(Sql).Tables(0).Rows(0).ItemArray)
     End Function

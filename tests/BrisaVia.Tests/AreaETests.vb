@@ -8,10 +8,6 @@ Public Class AreaETests
         Return Guid.NewGuid().ToString("N").Substring(0, 8)
     End Function
 
-    Private Shared Function Field(ByVal Sql As String) As String
-        Return DbHelper.ExecuteScalarToStr(CommandType.Text, Sql)
-    End Function
-
     Private Shared Function Insert(ByVal Sql As String) As Integer
         Dim Id As Integer
         DbHelper.ExecuteNonQuery(Id, Sql)

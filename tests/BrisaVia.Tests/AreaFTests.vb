@@ -7,10 +7,6 @@ Public Class AreaFTests
         Return Guid.NewGuid().ToString("N").Substring(0, 8)
     End Function
 
-    Private Shared Function Field(ByVal Sql As String) As String
-        Return DbHelper.ExecuteScalarToStr(CommandType.Text, Sql)
-    End Function
-
     ''' <summary>Adds categories under Pid through the category page and returns their ids.</summary>
     Private Shared Function AddCategories(ByVal B As Browser, ByVal Pid As Integer, ByVal ParamArray Names() As String) As Integer()
         Dim Fields As New List(Of String) From {"CountRows", (Names.Length - 1).ToString()}
@@ -43,10 +39,6 @@ Public Class AreaFTests
     End Function
 
     ''' <summary>The value of a server HiddenField (Mono writes its id before its name, which Browser.Post skips).</summary>
-    Private Shared Function Hidden(ByVal Html As String, ByVal Name As String) As String
-        Return Regex.Match(Html, "name=""" & Name & """ value=""([^""]*)""").Groups(1).Value
-    End Function
-
     Private Shared Function NewOrder(ByVal LineId As Integer, ByVal Mark As Integer, Optional ByVal UserId As Integer = 1) As Integer
         Dim Id As Integer
         DbHelper.ExecuteNonQuery(Id, "Insert into [BV_LineOrder] (O_LineID,O_UserId,O_StartDate,o_adult,o_children,o_contact,O_Mobile,O_Email,o_text,o_visitor,O_FeesCount,O_BonusCount,O_Mark) values (" & LineId & "," & UserId & ",'2030-05-01',2,1,'张三','13900001111','','','张三,男,',4997,50," & Mark & ")")

@@ -7,15 +7,7 @@ Public Class AreaGTests
         Return Guid.NewGuid().ToString("N").Substring(0, 8)
     End Function
 
-    Private Shared Function Field(ByVal Sql As String) As String
-        Return DbHelper.ExecuteScalarToStr(CommandType.Text, Sql)
-    End Function
-
     ''' <summary>The value of a server HiddenField (Mono writes its id before its name, which Browser.Post skips).</summary>
-    Private Shared Function Hidden(ByVal Html As String, ByVal Name As String) As String
-        Return Regex.Match(Html, "name=""" & Name & """ value=""([^""]*)""").Groups(1).Value
-    End Function
-
     ''' <summary>Adds one entry through a category page (Admin_SceneryCategory …) and returns its id.</summary>
     Private Shared Function AddCategory(ByVal B As Browser, ByVal Page As String, ByVal Name As String) As Integer
         B.Post(Page & "?act=add", "", "CountRows", "4", "Name_0", Name, "OrderID_0", "1")

@@ -70,10 +70,6 @@ Public Class AreaHTests
         End Function
     End Class
 
-    Private Shared Function Field(ByVal Sql As String) As String
-        Return DbHelper.ExecuteScalarToStr(CommandType.Text, Sql)
-    End Function
-
     ''' <summary>Posts Data as the file field Name (multipart), with the __ fields of the page Html.</summary>
     Private Shared Function PostFile(ByVal B As Browser, ByVal Url As String, ByVal Html As String, ByVal Name As String, ByVal FileName As String, ByVal Type As String, ByVal Data() As Byte) As String
         Dim Form As New MultipartFormDataContent()

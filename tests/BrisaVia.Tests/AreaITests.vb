@@ -9,10 +9,6 @@ Public Class AreaITests
         Return Id
     End Function
 
-    Private Shared Function Field(ByVal Sql As String) As String
-        Return DbHelper.ExecuteScalarToStr(CommandType.Text, Sql)
-    End Function
-
     <Fact>
     Public Sub MemberListSearchesApprovesAndDeletes()
         Dim B As New Browser() : B.SignInAdmin()

@@ -16,10 +16,6 @@ Public Class AreaJTests
         Return Name
     End Function
 
-    Private Shared Function Field(ByVal Sql As String) As String
-        Return Convert.ToString(DbHelper.ExecuteScalar(CommandType.Text, Sql))
-    End Function
-
     Private Shared Function SignedIn(ByVal Name As String) As Browser
         Browser.EnsureGenerated()
         Dim B As New Browser()

@@ -5,10 +5,6 @@
 Public Class AreaKTests
     Private Const Pass As String = "secret1"
 
-    Private Shared Function Field(ByVal Sql As String) As String
-        Return DbHelper.ExecuteScalarToStr(CommandType.Text, Sql)
-    End Function
-
     Private Shared Function Tag() As String
         Return Guid.NewGuid().ToString("N").Substring(0, 8)
     End Function

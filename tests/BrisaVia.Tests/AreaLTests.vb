@@ -16,10 +16,6 @@ Public Class AreaLTests
     ' Made once per run: the whole suite may make only a few ticket orders (the order cap).
     Private Shared ReadOnly Data As New Lazy(Of Spots)(AddressOf MakeSpots)
 
-    Private Shared Function Field(ByVal Sql As String) As String
-        Return DbHelper.ExecuteScalarToStr(CommandType.Text, Sql)
-    End Function
-
     Private Shared Function NewMember(ByVal Tag As String) As String
         Dim Name As String = "l" & Tag & Guid.NewGuid().ToString("N").Substring(0, 4)
         DbHelper.ExecuteNonQuery("Insert into [BV_User] (U_Name,U_Pass,U_Email,U_Mobile,U_Mark) values ('" & Name & "','" & StringExt.MD5(Pass, 32) & "','" & Name & "@example.com','139" & New Random().Next(10000000, 99999999) & "',1)")

@@ -8,10 +8,6 @@ Public Class AreaMTests
     Private Const Pass As String = "secret1"
     Private Const IdCard As String = "110105198001010016" ' a valid check digit
 
-    Private Shared Function Field(ByVal Sql As String) As String
-        Return DbHelper.ExecuteScalarToStr(CommandType.Text, Sql)
-    End Function
-
     Private Shared Function Tag() As String
         Return Guid.NewGuid().ToString("N").Substring(0, 8)
     End Function

@@ -133,3 +133,16 @@ Public Module InProcess
         End Function
     End Class
 End Module
+
+''' <summary>Reading the database and pages in tests.</summary>
+Public Module TestData
+    ''' <summary>The first column of the first row as text, "" when there is none.</summary>
+    Public Function Field(ByVal Sql As String) As String
+        Return DbHelper.ExecuteScalarToStr(CommandType.Text, Sql)
+    End Function
+
+    ''' <summary>The value of the input field Name (name before value) in a page.</summary>
+    Public Function Hidden(ByVal Html As String, ByVal Name As String) As String
+        Return Regex.Match(Html, "name=""" & Name & """ value=""([^""]*)""").Groups(1).Value
+    End Function
+End Module
