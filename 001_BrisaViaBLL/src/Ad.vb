@@ -1,3 +1,4 @@
+Imports System.Data.SqlClient
 Imports System.Web
 
 ''' <summary>
@@ -14,13 +15,15 @@ Public Class Ad
         Dim Form = HttpContext.Current.Request.Form
         Dim Text As String = AdText(Type, Form("A_Text"))
         If Text = "" Then Return 0
-        Dim RanNum As String = StringExt.FilterStr(Form("A_RanNum"), False)
+        Dim RanNum As String = Clean(Form("A_RanNum"))
         ' A picture advert needs a file uploaded under its A_RanNum.
         If Type = 1 AndAlso Upload.Extraction(RanNum, Text) = "" Then Return 0
         If Type = 1 Then Upload.UpdateUp(Upload.Extraction(RanNum, Text), RanNum)
-        Dim OrderId As Integer = Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select Count(A_ID) From [" & StringExt.TablePrefix & "AD] Where A_Type=" & Type)) + 1
+        Dim OrderId As Integer = Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select Count(A_ID) From [" & StringExt.TablePrefix & "AD] Where A_Type=@Type", New SqlParameter("@Type", Type))) + 1
         Dim ThisID As Integer
-        DbHelper.ExecuteNonQuery(ThisID, "Insert into [" & StringExt.TablePrefix & "AD] (A_Type,A_OrderId,A_Text,A_Url,A_RanNum,A_Description) values (" & Type & "," & OrderId & ",'" & Text & "','" & StringExt.FilterStr(Form("A_Url"), False) & "','" & RanNum & "','" & StringExt.FilterStr(Form("A_Description"), False) & "')")
+        DbHelper.ExecuteNonQuery(ThisID, "Insert into [" & StringExt.TablePrefix & "AD] (A_Type,A_OrderId,A_Text,A_Url,A_RanNum,A_Description) values (@Type,@OrderId,@Text,@Url,@RanNum,@Description)",
+            New SqlParameter("@Type", Type), New SqlParameter("@OrderId", OrderId), New SqlParameter("@Text", Text), New SqlParameter("@Url", Clean(Form("A_Url"))),
+            New SqlParameter("@RanNum", RanNum), New SqlParameter("@Description", Clean(Form("A_Description"))))
         WebCache.Category.Update(CacheNames(Type))
         Return ThisID
     End Function
@@ -28,16 +31,18 @@ Public Class Ad
     '修改(批量)
     Public Shared Sub Edit(ByVal Type As Integer)
         Dim Form = HttpContext.Current.Request.Form
-        For Each Item As String In Split(StringExt.FilterStr(Form("A_ID"), False).Replace(" ", ""), ",")
+        For Each Item As String In Split(Clean(Form("A_ID")).Replace(" ", ""), ",")
             Dim ThisID As Integer = Val(Item)
             Dim Text As String = AdText(Type, Form("A_Text_" & ThisID))
             If ThisID > 0 AndAlso Text <> "" Then
                 If Type = 1 Then
                     ' A picture uploaded with the advert's own A_RanNum replaces the old file.
-                    Dim RanNum As String = Convert.ToString(DbHelper.ExecuteScalar(CommandType.Text, "Select A_RanNum From [" & StringExt.TablePrefix & "AD] Where A_ID=" & ThisID))
+                    Dim RanNum As String = Convert.ToString(DbHelper.ExecuteScalar(CommandType.Text, "Select A_RanNum From [" & StringExt.TablePrefix & "AD] Where A_ID=@ID", New SqlParameter("@ID", ThisID)))
                     If Upload.Extraction(RanNum, Text) <> "" Then Upload.UpdateUp(Upload.Extraction(RanNum, Text), RanNum)
                 End If
-                DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "AD] Set A_Text='" & Text & "',A_Url='" & StringExt.FilterStr(Form("A_Url_" & ThisID), False) & "',A_Description='" & StringExt.FilterStr(Form("A_Description_" & ThisID), False) & "' Where A_ID=" & ThisID & " And A_Type=" & Type)
+                DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "AD] Set A_Text=@Text,A_Url=@Url,A_Description=@Description Where A_ID=@ID And A_Type=@Type",
+                    New SqlParameter("@Text", Text), New SqlParameter("@Url", Clean(Form("A_Url_" & ThisID))), New SqlParameter("@Description", Clean(Form("A_Description_" & ThisID))),
+                    New SqlParameter("@ID", ThisID), New SqlParameter("@Type", Type))
             End If
         Next
         WebCache.Category.Update(CacheNames(Type))
@@ -46,17 +51,22 @@ Public Class Ad
     '删除查询串 ID 指定的广告; 不是最后一条时返回 False
     Public Shared Function Del(ByVal Type As Integer) As Boolean
         Dim ThisID As Integer = Val(HttpContext.Current.Request.QueryString("ID"))
-        Dim Last As Integer = Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select Top 1 A_ID From [" & StringExt.TablePrefix & "AD] Where A_Type=" & Type & " Order By A_OrderId Desc"))
+        Dim Last As Integer = Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select Top 1 A_ID From [" & StringExt.TablePrefix & "AD] Where A_Type=@Type Order By A_OrderId Desc", New SqlParameter("@Type", Type)))
         If ThisID = 0 OrElse ThisID <> Last Then Return False
-        Upload.RanNumDel(Convert.ToString(DbHelper.ExecuteScalar(CommandType.Text, "Select A_RanNum From [" & StringExt.TablePrefix & "AD] Where A_ID=" & ThisID)))
-        DbHelper.ExecuteNonQuery("Delete From [" & StringExt.TablePrefix & "AD] Where A_ID=" & ThisID)
+        Upload.RanNumDel(Convert.ToString(DbHelper.ExecuteScalar(CommandType.Text, "Select A_RanNum From [" & StringExt.TablePrefix & "AD] Where A_ID=@ID", New SqlParameter("@ID", ThisID))))
+        DbHelper.ExecuteNonQuery("Delete From [" & StringExt.TablePrefix & "AD] Where A_ID=@ID", New SqlParameter("@ID", ThisID))
         WebCache.Category.Update(CacheNames(Type))
         Return True
     End Function
 
-    ' Code adverts keep their HTML as typed (quotes doubled for SQL); the others are filtered.
+    ' Code adverts keep their HTML as typed; the others are filtered.
     Private Shared Function AdText(ByVal Type As Integer, ByVal Text As String) As String
-        If Type = 2 Then Return Trim(Text).Replace("'", "''")
-        Return StringExt.FilterStr(Text, False)
+        If Type = 2 Then Return Trim(Text)
+        Return Clean(Text)
+    End Function
+
+    ' FilterStr doubles single quotes for SQL literals; a parameter takes the text as it is.
+    Private Shared Function Clean(ByVal Text As String) As String
+        Return StringExt.FilterStr(Text, False).Replace("''", "'")
     End Function
 End Class

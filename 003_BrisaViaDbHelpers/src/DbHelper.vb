@@ -23,18 +23,18 @@ Public NotInheritable Class DbHelper
     End Function
 
     ''' <summary>Runs the statements and returns the number of rows they changed.</summary>
-    Public Shared Function ExecuteNonQuery(ByVal Sql As String) As Integer
+    Public Shared Function ExecuteNonQuery(ByVal Sql As String, ByVal ParamArray Params() As DbParameter) As Integer
         Using Conn As New SqlConnection(ConnectionString)
             Conn.Open()
-            Return NewCommand(Conn, CommandType.Text, Sql, Nothing).ExecuteNonQuery()
+            Return NewCommand(Conn, CommandType.Text, Sql, Params).ExecuteNonQuery()
         End Using
     End Function
 
     ''' <summary>Runs an INSERT and hands its new identity value back in NewId.</summary>
-    Public Shared Function ExecuteNonQuery(ByRef NewId As Integer, ByVal Sql As String) As Integer
+    Public Shared Function ExecuteNonQuery(ByRef NewId As Integer, ByVal Sql As String, ByVal ParamArray Params() As DbParameter) As Integer
         Using Conn As New SqlConnection(ConnectionString)
             Conn.Open()
-            Dim Reader As SqlDataReader = NewCommand(Conn, CommandType.Text, Sql & ";Select SCOPE_IDENTITY()", Nothing).ExecuteReader()
+            Dim Reader As SqlDataReader = NewCommand(Conn, CommandType.Text, Sql & ";Select SCOPE_IDENTITY()", Params).ExecuteReader()
             If Reader.Read() AndAlso Not Reader.IsDBNull(0) Then NewId = Convert.ToInt32(Reader(0))
             Reader.Close()
             Return Reader.RecordsAffected
