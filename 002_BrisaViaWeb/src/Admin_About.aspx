@@ -1,7 +1,15 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Admin_About.aspx.vb" Inherits="BrisaVia.Web.Admin_About" %>
 <!DOCTYPE html>
 <html>
-<head><meta charset="utf-8" /><title>关于我们</title></head>
+<head><meta charset="utf-8" /><title>关于我们</title><script>
+// The text is edited as UBB; stored text is HTML, turned back here as the editor would.
+window.addEventListener('load', function () {
+  var t = document.getElementById('A_Text');
+  t.value = t.value.replace(/<br \/>/g, '\n').replace(/<img src="([^"]*)"[^>]*>/g, '[img]$1[/img]')
+    .replace(/<(\/?)(b|u|i|s|sup|sub)>/g, '[$1$2]').replace(/&lt;/g, '<').replace(/&gt;/g, '>').replace(/&amp;/g, '&');
+});
+</script>
+</head>
 <body>
 <h3><asp:Label ID="navIgation" runat="server" /></h3>
 <p><a href="Admin_AboutList.aspx">关于我们列表</a></p>

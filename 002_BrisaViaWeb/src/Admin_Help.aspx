@@ -1,7 +1,15 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Admin_Help.aspx.vb" Inherits="BrisaVia.Web.Admin_Help" %>
 <!DOCTYPE html>
 <html>
-<head><meta charset="utf-8" /><title>帮助</title></head>
+<head><meta charset="utf-8" /><title>帮助</title><script>
+// The text is edited as UBB; stored text is HTML, turned back here as the editor would.
+window.addEventListener('load', function () {
+  var t = document.getElementById('H_Text');
+  t.value = t.value.replace(/<br \/>/g, '\n').replace(/<img src="([^"]*)"[^>]*>/g, '[img]$1[/img]')
+    .replace(/<(\/?)(b|u|i|s|sup|sub)>/g, '[$1$2]').replace(/&lt;/g, '<').replace(/&gt;/g, '>').replace(/&amp;/g, '&');
+});
+</script>
+</head>
 <body>
 <h3><asp:Label ID="navIgation" runat="server" /></h3>
 <p><a href="Admin_HelpList.aspx">帮助列表</a> | <a href="Admin_HelpCategory.aspx">帮助分类</a></p>

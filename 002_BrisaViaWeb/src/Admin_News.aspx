@@ -12,6 +12,14 @@ function UpReturn(err, path, id) {
   document.getElementById('Preview').src = '<%= StringExt.UpFolder %>' + path;
 }
 </script>
+<script>
+// The text is edited as UBB; stored text is HTML, turned back here as the editor would.
+window.addEventListener('load', function () {
+  var t = document.getElementById('N_Text');
+  t.value = t.value.replace(/<br \/>/g, '\n').replace(/<img src="([^"]*)"[^>]*>/g, '[img]$1[/img]')
+    .replace(/<(\/?)(b|u|i|s|sup|sub)>/g, '[$1$2]').replace(/&lt;/g, '<').replace(/&gt;/g, '>').replace(/&amp;/g, '&');
+});
+</script>
 </head>
 <body>
 <h3><asp:Label ID="navIgation" runat="server" /></h3>
