@@ -9,10 +9,6 @@ Public Class AreaCTests
         DbHelper.ExecuteScalar(CommandType.Text, "Select " & StringExt.TablePrefix.Length)
     End Sub
 
-    Private Shared Function Tag() As String
-        Return Guid.NewGuid().ToString("N").Substring(0, 8)
-    End Function
-
     Private Shared Function SuperAdmin() As Browser
         Dim B As New Browser() : B.SignInAdmin()
         Return B

@@ -5,10 +5,6 @@
 Public Class AreaKTests
     Private Const Pass As String = "secret1"
 
-    Private Shared Function Tag() As String
-        Return Guid.NewGuid().ToString("N").Substring(0, 8)
-    End Function
-
     ''' <summary>A verified member with a mobile; returns the name (password Pass).</summary>
     Private Shared Function NewMember() As String
         Dim Name As String = "k" & Tag()

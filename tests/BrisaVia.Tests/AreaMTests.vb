@@ -8,10 +8,6 @@ Public Class AreaMTests
     Private Const Pass As String = "secret1"
     Private Const IdCard As String = "110105198001010016" ' a valid check digit
 
-    Private Shared Function Tag() As String
-        Return Guid.NewGuid().ToString("N").Substring(0, 8)
-    End Function
-
     ''' <summary>A verified member; returns the name (password Pass).</summary>
     Private Shared Function NewMember() As String
         Dim Name As String = "m" & Tag()

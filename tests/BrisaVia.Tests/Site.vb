@@ -136,6 +136,11 @@ End Module
 
 ''' <summary>Reading the database and pages in tests.</summary>
 Public Module TestData
+    ''' <summary>A fresh 8-character tag, to keep each test's names its own.</summary>
+    Public Function Tag() As String
+        Return Guid.NewGuid().ToString("N").Substring(0, 8)
+    End Function
+
     ''' <summary>The first column of the first row as text, "" when there is none.</summary>
     Public Function Field(ByVal Sql As String) As String
         Return DbHelper.ExecuteScalarToStr(CommandType.Text, Sql)
