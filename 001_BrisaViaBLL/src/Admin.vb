@@ -104,7 +104,7 @@ Public Class Admin
 		Str = Replace(Str, "|", "｜")
 		Str = Replace(Str, "§", "")
 		Str = Replace(Str, "%20", "")
-		Str = Replace(Str, "'", "''")
+		Str = Replace(Str, "'", ChrW(&H2019))
 		Str = Replace(Str, """", Chr(-24143))
 		Str = Replace(Str, " ", " ")
 		Str = Replace(Str, vbTab, " ")

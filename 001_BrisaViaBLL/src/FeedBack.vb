@@ -10,7 +10,7 @@ Public Class FeedBack
         Dim Text As String = StringExt.FilterStr(HttpContext.Current.Request.Form("F_Text"), False)
         Dim Contact As String = StringExt.FilterStr(HttpContext.Current.Request.Form("F_Contact"), False)
         If Type = "" OrElse Text = "" OrElse Contact = "" Then Return "非法提交"
-        DbHelpers.DbHelper.ExecuteNonQuery("Insert into [" + StringExt.TablePrefix + "FeedBack] (F_Type,F_Text,F_Contact,F_IP) values ('" & Type & "','" & Text & "','" & Contact & "','" & SqlLiteral(StringExt.GetIP) & "')")
+        DbHelpers.DbHelper.ExecuteNonQuery("Insert into [" + StringExt.TablePrefix + "FeedBack] (F_Type,F_Text,F_Contact,F_IP) values ('" & SqlLiteral(Type) & "','" & SqlLiteral(Text) & "','" & SqlLiteral(Contact) & "','" & SqlLiteral(StringExt.GetIP) & "')")
         Return ""
     End Function
 

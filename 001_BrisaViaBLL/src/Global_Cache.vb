@@ -262,8 +262,8 @@ Namespace WebCache
         ''' <param name="Str">项目值</param>
         Public Shared Sub Write(ByVal Name As String, ByVal Str As String)
             ' The update has no Where clause, so it writes the column in every Sysset row.
-            ' Text values reach here through FilterStr, which has already doubled single quotes.
-            DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "Sysset] Set [S_" & Replace(Name, "]", "]]") & "]='" & Str & "'")
+            ' Single quotes are doubled so the value stays inside the string literal.
+            DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "Sysset] Set [S_" & Replace(Name, "]", "]]") & "]='" & Replace(Str, "'", "''") & "'")
             ' The cache is cleared only after the write returns, so a failed update leaves the
             ' old cached value. LCase matches the key that Read builds.
             HttpContext.Current.Cache.Remove(ConfigurationManager.AppSettings("TECacheName") & "_sys_" & LCase(Name))

@@ -22,7 +22,7 @@ Public Class NewsReviews
                 If Time1 < Val(WebCache.Sys.Read("WebSet")(13)) Then Return "请" & WebCache.Sys.Read("WebSet")(13) & "秒后再点评。"
             End If
         End If
-        DbHelper.ExecuteNonQuery("Insert Into [" & TablePrefix & "NewsReviews] (R_UserID,R_NewsID,R_Text,R_Ip) Values (" & LID & "," & NewsID & ",'" & R_Text & "','" & IP.Replace("'", "''") & "')")
+        DbHelper.ExecuteNonQuery("Insert Into [" & TablePrefix & "NewsReviews] (R_UserID,R_NewsID,R_Text,R_Ip) Values (" & LID & "," & NewsID & ",'" & R_Text.Replace("'", "''") & "','" & IP.Replace("'", "''") & "')")
         Return ""
     End Function
 

@@ -28,9 +28,12 @@ Public Class Questions
     '更新
     Public Shared Sub UpDate(ByVal AdId As Integer, ByVal Q As String, ByVal A As String)
         If Q = "" OrElse A = "" Then Exit Sub
-        ' Q and A come already quoted for SQL: every caller passes them through FilterStr.
-        DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "Questions] Set Q_Questions='" & Q & "',Q_Answers='" & A & "',Q_ADate=GetDate() Where Q_ID=" & AdId)
+        DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "Questions] Set Q_Questions='" & Literal(Q) & "',Q_Answers='" & Literal(A) & "',Q_ADate=GetDate() Where Q_ID=" & AdId)
     End Sub
+    Private Shared Function Literal(ByVal Value As String) As String
+        If Value Is Nothing Then Return ""
+        Return Value.Replace("'", "''")
+    End Function
     Public Shared Sub Del(ByVal AdId As String)
         AdId = StringExt.FilterStr(Replace(AdId, " ", ""), False)
         Dim Ids() As String = Split(AdId, ",")

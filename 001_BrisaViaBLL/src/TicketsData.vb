@@ -11,7 +11,7 @@ Public Class TicketsData
     End Function
     Public Shared Function Add(ByVal SID As Integer, ByVal T_Name As String, ByVal T_RackRate As Integer, ByVal T_Price As Integer, ByVal T_DiscountPrice As Integer, ByVal T_Bonus As Integer, ByVal T_OrderId As Integer) As Integer
         Dim k As Integer
-        DbHelper.ExecuteNonQuery(k, "Insert into [" & StringExt.TablePrefix & "Tickets] (T_SceneryID,T_Name,T_RackRate,T_Price,T_DiscountPrice,T_Bonus,T_OrderId) values (" & SID & ",'" & T_Name & "'," & T_RackRate & "," & T_Price & "," & T_DiscountPrice & "," & T_Bonus & "," & T_OrderId & ")")
+        DbHelper.ExecuteNonQuery(k, "Insert into [" & StringExt.TablePrefix & "Tickets] (T_SceneryID,T_Name,T_RackRate,T_Price,T_DiscountPrice,T_Bonus,T_OrderId) values (" & SID & ",'" & Replace(T_Name, "'", "''") & "'," & T_RackRate & "," & T_Price & "," & T_DiscountPrice & "," & T_Bonus & "," & T_OrderId & ")")
         UpDatePrice(SID)
         Return k
     End Function
@@ -19,11 +19,11 @@ Public Class TicketsData
         DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "Scenery] Set S_MinPrice=(Select Min(T_Price) From [" & StringExt.TablePrefix & "Tickets] Where T_SceneryID=" & SID & "),S_MaxPrice=(Select Max(T_Price) From [" & StringExt.TablePrefix & "Tickets] Where T_SceneryID=" & SID & "),S_MinBonus=(Select Min(T_Bonus) From [" & StringExt.TablePrefix & "Tickets] Where T_SceneryID=" & SID & "),S_MaxBonus=(Select Max(T_Bonus) From [" & StringExt.TablePrefix & "Tickets] Where T_SceneryID=" & SID & "),S_MinDiscountPrice=(Select Min(T_DiscountPrice) From [" & StringExt.TablePrefix & "Tickets] Where T_SceneryID=" & SID & "),S_MaxDiscountPrice=(Select Max(T_DiscountPrice) From [" & StringExt.TablePrefix & "Tickets] Where T_SceneryID=" & SID & "),S_MinRackRate=(Select Min(T_RackRate) From [" & StringExt.TablePrefix & "Tickets] Where T_SceneryID=" & SID & "),S_MaxRackRate=(Select Max(T_RackRate) From [" & StringExt.TablePrefix & "Tickets] Where T_SceneryID=" & SID & ") Where S_ID=" & SID)
     End Sub
     Public Shared Sub UpDate(ByVal ThisID As Integer, ByVal T_Name As String, ByVal T_RackRate As Integer, ByVal T_Price As Integer, ByVal T_DiscountPrice As Integer, ByVal T_Bonus As Integer, ByVal T_OrderId As Integer)
-        DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "Tickets] Set T_Name='" & T_Name & "',T_RackRate=" & T_RackRate & ",T_Price=" & T_Price & ",T_DiscountPrice=" & T_DiscountPrice & ",T_Bonus=" & T_Bonus & ",T_OrderId=" & T_OrderId & " Where T_ID=" & ThisID)
+        DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "Tickets] Set T_Name='" & Replace(T_Name, "'", "''") & "',T_RackRate=" & T_RackRate & ",T_Price=" & T_Price & ",T_DiscountPrice=" & T_DiscountPrice & ",T_Bonus=" & T_Bonus & ",T_OrderId=" & T_OrderId & " Where T_ID=" & ThisID)
         UpDatePrice(GetData(ThisID, "T_SceneryID").Rows(0)(0))
     End Sub
     Public Shared Function UpDateNameOrder(ByVal ThisID As Integer, ByVal T_Name As String, ByVal T_OrderId As Integer) As Integer
-        Return DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "Tickets] Set T_Name='" & T_Name & "',T_OrderId=" & T_OrderId & " Where T_ID=" & ThisID)
+        Return DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "Tickets] Set T_Name='" & Replace(T_Name, "'", "''") & "',T_OrderId=" & T_OrderId & " Where T_ID=" & ThisID)
     End Function
     Public Shared Function Count(ByVal SID As Integer) As Integer
         Return Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select Count(T_ID) From [" & StringExt.TablePrefix & "Tickets] Where T_SceneryID=" & SID))

@@ -34,15 +34,16 @@ Public Module StringExt
     End Property
 
     ''' <summary>
-    ''' Cleans form input for storing: trims, drops the "§" and "|" separators, doubles single
-    ''' quotes for SQL literals, turns double quotes into ”. With KeepLines line breaks become
-    ''' "&lt;br /&gt;", else they are removed and runs of spaces collapse to one.
+    ''' Cleans form input for storing: trims, drops the "§" and "|" separators, turns single
+    ''' quotes into ’ and double quotes into ”, so no quote is left to end a SQL literal. With
+    ''' KeepLines line breaks become "&lt;br /&gt;", else they are removed and runs of spaces
+    ''' collapse to one.
     ''' </summary>
     <Extension()>
     Public Function FilterStr(ByVal Str As String, Optional ByVal KeepLines As Boolean = False) As String
         If String.IsNullOrEmpty(Str) Then Return ""
         Str = Str.Trim().Replace(vbNullChar, "").Replace("|", "｜").Replace("§", "").Replace("%20", "")
-        Str = Str.Replace("'", "''").Replace("""", ChrW(&H201D)).Replace(vbTab, " ")
+        Str = Str.Replace("'", ChrW(&H2019)).Replace("""", ChrW(&H201D)).Replace(vbTab, " ")
         If KeepLines Then
             Str = Str.Replace(vbCrLf, "<br />").Replace(vbLf, "<br />").Replace(vbCr, "<br />")
             While Str.Contains("   ") OrElse Str.Contains("<br /><br /><br />")

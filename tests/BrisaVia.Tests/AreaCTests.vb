@@ -50,7 +50,9 @@ Public Class AreaCTests
     Public Sub NewAdministratorLogsInWithItsPermissionsAndIsRefusedOthers()
         Dim B As Browser = SuperAdmin(), Name As String = "c" & Tag()
         Assert.Contains("非法提交", B.Post("Admin_Admin.aspx", B.Get("Admin_Admin.aspx"), "UserName", "", "UserPass", "x", "oPass", "x", "Button1", "提交"))
-        Dim Id As Integer = AddAdmin(B, Name, "pw1", "55,63")
+        Dim Id As Integer = AddAdmin(B, Name, "pw'1", "55,63")
+        ' The password is stored and checked through the same quote rule.
+        InProcess.NewRequest() : Assert.True(Admin.AdminLogin(Name, "pw'1"))
         Dim Html As String = B.Get("Admin_Admin.aspx?ID=" & Id)
         Assert.Contains("value=""63"" checked=""checked""", Html)
         B.Post("Admin_Admin.aspx?ID=" & Id, Html, "UserName", Name & "b", "UserPass", "pw2", "oPass", "pw2", "Permissions", "55", "Button1", "提交")
@@ -96,6 +98,7 @@ Public Class AreaCTests
         Changed("WebSet_5") = "预留" & Tag() : Changed("WebContact_3") = "O'Neil Road " & Tag() : Changed("WebSet_11") = If(Before("WebSet_11") = "1", "0", "1")
         Try
             SaveSettings(B, Changed)
+            Changed("WebContact_3") = Changed("WebContact_3").Replace("'", "’")
             Assert.Equal(Changed, FormFields(B.Get("Admin_Sysset.aspx")))
             B.Get("Admin_CacheClear.aspx")
             Assert.Equal(Changed, FormFields(B.Get("Admin_Sysset.aspx")))
@@ -160,12 +163,14 @@ Public Class AreaCTests
     <Fact>
     Public Sub FeedbackIsListedSearchedByTypeAndDeleted()
         Dim B As Browser = SuperAdmin(), T As String = Tag()
-        DbHelper.ExecuteNonQuery("Insert into [BV_FeedBack] (F_Type,F_Text,F_Contact,F_IP) values ('建议','房间很好" & T & "','a@example.com','127.0.0.9')")
+        DbHelper.ExecuteNonQuery("Insert into [BV_FeedBack] (F_Type,F_Text,F_Contact,F_IP) values ('建议','房间很好it" & ChrW(&H2019) & "s" & T & "','a@example.com','127.0.0.9')")
         DbHelper.ExecuteNonQuery("Insert into [BV_FeedBack] (F_Type,F_Text,F_Contact,F_IP) values ('投诉','早餐太少" & T & "','b@example.com','127.0.0.9')")
         Dim Html As String = B.Get("Admin_FeedBack.aspx?Key=" & T)
-        Assert.Contains("房间很好" & T, Html) : Assert.Contains("早餐太少" & T, Html)
+        Assert.Contains("房间很好it’s" & T, Html) : Assert.Contains("早餐太少" & T, Html)
+        ' An apostrophe is stored as ’ by FilterStr, and a search typed with ' finds it.
+        Assert.Contains("房间很好it’s" & T, B.Get("Admin_FeedBack.aspx?Key=" & Uri.EscapeDataString("it's" & T)))
         Html = B.Get("Admin_FeedBack.aspx?Type=" & Uri.EscapeDataString("投诉") & "&Key=" & T)
-        Assert.DoesNotContain("房间很好" & T, Html) : Assert.Contains("早餐太少" & T, Html)
+        Assert.DoesNotContain("房间很好it’s" & T, Html) : Assert.Contains("早餐太少" & T, Html)
         Dim Ids = Regex.Matches(B.Get("Admin_FeedBack.aspx?Key=" & T), "name=""F_ID"" value=""(\d+)""").Cast(Of Match).Select(Function(M) "F_ID=" & M.Groups(1).Value)
         Assert.Equal(2, Ids.Count())
         B.Get("Admin_FeedBack.aspx?act=del&" & String.Join("&", Ids))
@@ -189,9 +194,9 @@ Public Class AreaCTests
         Dim All As String = Regex.Match(Html, "name=""M_Title_(\d+)"" value=""群发" & T).Groups(1).Value
         B.Post("Admin_MessageList.aspx?act=edit", Html, "M_ID", One & "," & All, "M_Title_" & One, "单发改" & T, "M_OrderID_" & One, "1", "M_Title_" & All, "群发" & T, "M_OrderID_" & All, "0")
         Html = B.Get("Admin_Message.aspx?ID=" & All)
-        B.Post("Admin_Message.aspx?ID=" & All, Html, "M_Title", "群发改" & T, "M_Text", "通知二", "M_OrderID", "0", "Button1", "提交")
+        B.Post("Admin_Message.aspx?ID=" & All, Html, "M_Title", "群发改it's" & T, "M_Text", "通知二", "M_OrderID", "0", "Button1", "提交")
         Html = B.Get("Admin_MessageList.aspx")
-        Assert.Contains("value=""单发改" & T, Html) : Assert.Contains("name=""M_OrderID_" & One & """ value=""1""", Html) : Assert.Contains("value=""群发改" & T, Html)
+        Assert.Contains("value=""单发改" & T, Html) : Assert.Contains("name=""M_OrderID_" & One & """ value=""1""", Html) : Assert.Contains("value=""群发改it’s" & T, Html)
         B.Get("Admin_MessageList.aspx?act=del&M_ID=" & One & "," & All)
         Assert.DoesNotContain(T, B.Get("Admin_MessageList.aspx"))
     End Sub

@@ -123,13 +123,13 @@ Public Class AreaETests
         Dim Cat As String = Field("Select T_ID From [BV_HotelCategory] Where T_Name='类" & N & "'")
         Dim Html As String = B.Get("Admin_Hotel.aspx")
         Assert.Contains("非法提交", B.Post("Admin_Hotel.aspx", Html, "H_Name", "海风" & N, "H_CityId", City, "H_CategoryId", Cat, "H_Text", "", "Button1", "保存"))
-        B.Post("Admin_Hotel.aspx", Html, "H_Name", "海风" & N, "H_CityId", City, "H_CategoryId", Cat, "H_Text", "临海", "H_Fitness", "on", "H_TJ", "on", "Button1", "保存")
+        B.Post("Admin_Hotel.aspx", Html, "H_Name", "海风" & N, "H_CityId", City, "H_CategoryId", Cat, "H_Text", "It's临海", "H_Fitness", "on", "H_TJ", "on", "Button1", "保存")
         Dim Id As String = Field("Select H_ID From [BV_Hotel] Where H_Name='海风" & N & "'")
 
         ' The edit form shows the stored flags, so saving it again keeps them.
         Html = B.Get("Admin_Hotel.aspx?ID=" & Id)
         Assert.Matches("name=""H_Fitness"" checked=""checked""", Html)
-        B.Post("Admin_Hotel.aspx?ID=" & Id, Html, "H_Name", "海风大" & N, "H_CityId", City, "H_CategoryId", Cat, "H_Text", "临海", "H_Fitness", "on", "H_TJ", "on", "Button1", "保存")
+        B.Post("Admin_Hotel.aspx?ID=" & Id, Html, "H_Name", "海风大" & N, "H_CityId", City, "H_CategoryId", Cat, "H_Text", "It's临海", "H_Fitness", "on", "H_TJ", "on", "Button1", "保存")
         Assert.Equal("海风大" & N & "|1|1", Field("Select H_Name+'|'+Cast(H_Fitness As nvarchar(9))+'|'+Cast(H_Tj As nvarchar(9)) From [BV_Hotel] Where H_ID=" & Id))
 
         Assert.Contains("海风大" & N, B.Get("Admin_HotelList.aspx?CID=" & City & "&TID=" & Cat & "&Key=" & N & "&TJ=1"))
@@ -286,7 +286,7 @@ Public Class AreaETests
         Assert.Contains("能带宠物吗" & N, B.Get("Admin_HotelQuestions.aspx"))
         B.Post("Admin_HotelQuestions.aspx?act=save&ID=" & Q2, "", "Q_Questions", "能带宠物吗" & N, "Q_Answers", "")
         B.Post("Admin_HotelQuestions.aspx?act=save&ID=" & Q1, "", "Q_Questions", "有停车场吗" & N, "Q_Answers", "有，免费。" & vbCrLf & "It's free.")
-        Assert.Equal("有，免费。<br />It's free.", Field("Select Q_Answers From [BV_Questions] Where Q_ID=" & Q1))
+        Assert.Equal("有，免费。<br />It’s free.", Field("Select Q_Answers From [BV_Questions] Where Q_ID=" & Q1))
         Assert.Equal("", Field("Select Q_Answers From [BV_Questions] Where Q_ID=" & Q2))
         Assert.DoesNotContain("能带宠物吗" & N, B.Get("Admin_HotelQuestions.aspx?act=del&Q_ID=" & Q2))
     End Sub

@@ -87,10 +87,10 @@ Public Class AreaGTests
         Html = B.Get("Admin_Scenery.aspx?ID=" & Lake)
         Assert.Contains("value=""湖" & U & """", Html)
         B.Post("Admin_Scenery.aspx?ID=" & Lake, Html, "S_Name", "Tom's 湖" & U, "S_CityID", City, "S_Level", Level.ToString(), CatBox, Cat.ToString(), "S_Text", "介绍", "S_Tj", "on", "Button1", "保存")
-        Assert.Equal("Tom's 湖" & U & "|1", Field("Select S_Name+'|'+Cast(S_Tj as nvarchar) From [BV_Scenery] Where S_ID=" & Lake))
+        Assert.Equal("Tom’s 湖" & U & "|1", Field("Select S_Name+'|'+Cast(S_Tj as nvarchar) From [BV_Scenery] Where S_ID=" & Lake))
 
         Html = B.Get("Admin_SceneryList.aspx?CID=" & City & "&TID=" & Cat & "&TJ=1")
-        Assert.Contains("Tom's 湖" & U, Html) : Assert.DoesNotContain("园" & U, Html)
+        Assert.Contains("Tom’s 湖" & U, Html) : Assert.DoesNotContain("园" & U, Html)
         Assert.Contains("园" & U, B.Get("Admin_SceneryList.aspx?Key=" & Uri.EscapeDataString("园" & U)))
         B.Post("Admin_SceneryList.aspx?act=edit", "", "S_ID", Lake & "," & Park, "S_OrderID_" & Lake, "7", "S_OrderID_" & Park, "8")
         Html = B.Get("Admin_SceneryList.aspx?CID=" & City)
@@ -114,7 +114,7 @@ Public Class AreaGTests
         Html = B.Get("Admin_Tickets.aspx?ID=" & Child)
         Assert.Contains("value=""50""", Html)
         Assert.Contains("Admin_TicketsList.aspx?ID=" & Spot, B.Post("Admin_Tickets.aspx?ID=" & Child, Html, "T_Name", "Kid's " & U, "T_RackRate", "70", "T_Price", "60", "T_DiscountPrice", "55", "T_Bonus", "3", "T_OrderId", "2", "Button1", "保存"))
-        Assert.Equal("Kid's " & U & "|60", Field("Select T_Name+'|'+Cast(T_Price as nvarchar) From [BV_Tickets] Where T_ID=" & Child))
+        Assert.Equal("Kid’s " & U & "|60", Field("Select T_Name+'|'+Cast(T_Price as nvarchar) From [BV_Tickets] Where T_ID=" & Child))
 
         B.Post("Admin_TicketsList.aspx?act=edit", "", "T_ID", Adult & "," & Child, "T_Name_" & Adult, "全价" & U, "T_OrderID_" & Adult, "9", "T_Name_" & Child, "半价" & U, "T_OrderID_" & Child, "1")
         Html = B.Get("Admin_TicketsList.aspx?ID=" & Spot)

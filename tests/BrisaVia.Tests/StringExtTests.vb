@@ -2,7 +2,7 @@ Public Class StringExtTests
     <Fact>
     Public Sub FilterStrKeepsOrDropsLineBreaksAndEscapesQuotes()
         Assert.Equal("", StringExt.FilterStr(Nothing))
-        Assert.Equal("it''s a " & ChrW(&H201D) & "b" & ChrW(&H201D) & " c", StringExt.FilterStr("  it's a ""b""" & vbCrLf & "   c  ", False))
+        Assert.Equal("it" & ChrW(&H2019) & "s a " & ChrW(&H201D) & "b" & ChrW(&H201D) & " c", StringExt.FilterStr("  it's a ""b""" & vbCrLf & "   c  ", False))
         Assert.Equal("a<br />b<br /><br />c", StringExt.FilterStr("a" & vbCrLf & "b" & vbCrLf & vbCrLf & vbCrLf & vbCrLf & "c", True))
         Assert.Equal("x｜y", StringExt.FilterStr("x|§y"))
     End Sub
