@@ -6,7 +6,7 @@
 window.addEventListener('load', function () {
   var t = document.getElementById('H_Text');
   t.value = t.value.replace(/<br \/>/g, '\n').replace(/<img src="([^"]*)"[^>]*>/g, '[img]$1[/img]')
-    .replace(/<(\/?)(b|u|i|s|sup|sub)>/g, '[$1$2]').replace(/&lt;/g, '<').replace(/&gt;/g, '>').replace(/&amp;/g, '&');
+    .replace(/<(\/?)(b|u|i|s|sup|sub)>/g, '[$1$2]').replace(/<hr \/>/g, '[hr/]').replace(/&nbsp;/g, ' ').replace(/&lt;/g, '<').replace(/&gt;/g, '>').replace(/&amp;/g, '&');
 });
 </script>
 </head>

@@ -17,7 +17,7 @@ function SetRate(i, v) { document.getElementById('R_Rating_' + i).value = v; }
 <asp:HiddenField ID="R_Rating_0" runat="server" /><asp:HiddenField ID="R_Rating_1" runat="server" />
 <asp:HiddenField ID="R_Rating_2" runat="server" /><asp:HiddenField ID="R_Rating_3" runat="server" />
 <table border="1">
-<% Dim Names() As String = {"卫生", "服务", "设施", "位置"} %>
+<% Dim Names() As String = {"位置", "设施", "服务", "卫生"} %>
 <% For i As Integer = 0 To 3 %>
 <tr><td><%= Names(i) %>评分</td><td><select id="Rate_<%= i %>" onchange="SetRate(<%= i %>, this.value)">
 <option value="1">1</option><option value="2">2</option><option value="3">3</option><option value="4">4</option><option value="5">5</option></select></td></tr>

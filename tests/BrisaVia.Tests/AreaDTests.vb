@@ -12,6 +12,15 @@ Public Class AreaDTests
         Return Head & Guid.NewGuid().ToString("N").Substring(0, 8)
     End Function
 
+    ''' <summary>The text area Name of an edit form as the browser leaves it after the page's load script: each of the page's .replace(/pattern/g, 'text') run on it.</summary>
+    Private Shared Function EditText(ByVal Html As String, ByVal Name As String) As String
+        Dim Text As String = WebUtility.HtmlDecode(Regex.Match(Html, "<textarea[^>]* name=""" & Name & """[^>]*>\r?\n?([\s\S]*?)</textarea>").Groups(1).Value)
+        For Each M As Match In Regex.Matches(Html, "\.replace\(/((?:\\/|[^/])+)/g, '([^']*)'\)")
+            Text = Regex.Replace(Text, M.Groups(1).Value, M.Groups(2).Value.Replace("\n", vbLf))
+        Next
+        Return Text
+    End Function
+
     ''' <summary>Uploads a small PNG through the upload iframe page (Upload.aspx?r=RanNum&amp;ID=n) and returns the path it hands to parent.UpReturn.</summary>
     Private Shared Function UploadPicture(ByVal B As Browser, ByVal RanNum As String, ByVal Id As Integer) As String
         Dim Url As String = "Upload.aspx?r=" & RanNum & "&ID=" & Id
@@ -83,10 +92,10 @@ Public Class AreaDTests
         Dim T As String = NewName("帮助")
         Dim Html As String = B.Get("Admin_Help.aspx")
         Assert.Contains("非法提交", B.Post("Admin_Help.aspx", Html, "H_Title", T, "H_CategoryId", Cat, "H_Url", "not a url", "Button1", "保存"))
-        B.Post("Admin_Help.aspx", Html, "H_Title", T & "付款", "H_CategoryId", Cat, "H_Text", "It's easy", "Button1", "保存")
+        B.Post("Admin_Help.aspx", Html, "H_Title", T & "付款", "H_CategoryId", Cat, "H_Text", "It's  easy[hr/]end", "Button1", "保存")
         B.Post("Admin_Help.aspx", Html, "H_Title", T & "退款", "H_CategoryId", CatB, "H_Url", "http://example.com/refund", "Button1", "保存")
         Dim Id As String = Field("Select H_ID From [BV_Help] Where H_Title='" & T & "付款'")
-        Assert.Equal("It's&nbsp;easy", Field("Select H_Text From [BV_Help] Where H_ID=" & Id))
+        Assert.Equal("It's&nbsp;&nbsp;easy<hr />end", Field("Select H_Text From [BV_Help] Where H_ID=" & Id))
         Dim List As String = B.Get("Admin_HelpList.aspx?TID=" & Cat)
         Assert.Contains(T & "付款", List)
         Assert.DoesNotContain(T & "退款", List)
@@ -94,7 +103,9 @@ Public Class AreaDTests
         B.Post("Admin_HelpList.aspx?act=edit", "", "H_ID", Id, "H_Title_" & Id, T & "支付", "H_OrderID_" & Id, "4")
         Assert.Equal(T & "支付|4", Row("Select H_Title,H_OrderId From [BV_Help] Where H_ID=" & Id))
         Html = B.Get("Admin_Help.aspx?ID=" & Id)
-        B.Post("Admin_Help.aspx?ID=" & Id, Html, "H_Title", T & "支付", "H_Text", "It's easy", "H_OrderId", "4", "H_CategoryId", CatB, "Button1", "保存")
+        B.Post("Admin_Help.aspx?ID=" & Id, Html, "H_Title", T & "支付", "H_Text", EditText(Html, "H_Text"), "H_OrderId", "4", "H_CategoryId", CatB, "Button1", "保存")
+        ' Saved again unchanged from the edit form, the text stays as it was.
+        Assert.Equal("It's&nbsp;&nbsp;easy<hr />end", Field("Select H_Text From [BV_Help] Where H_ID=" & Id))
         Assert.Equal(CatB, Field("Select H_CategoryId From [BV_Help] Where H_ID=" & Id))
         B.Get("Admin_HelpList.aspx?act=del&H_ID=" & Id)
         Assert.Equal("0", Field("Select Count(*) From [BV_Help] Where H_ID=" & Id))

@@ -61,7 +61,7 @@ Public Class AreaMTests
         Html = B.Get("Line/Show.aspx?id=" & Isle)
         Assert.Contains("Booking.aspx?Id=" & Isle & """", Html) : Assert.Contains("Favorites.aspx?id=" & Isle & """", Html)
         Assert.Contains("Reviews.aspx?ID=" & Isle & """", Html) : Assert.Contains("Questions.aspx?ID=" & Isle & """", Html)
-        Assert.Contains("<td>一,三</td>", Html) : Assert.Contains("第一天<br>第二天", Html)
+        Assert.Contains("<td>一,三</td>", Html) : Assert.Contains("<h4>第1天 第一天</h4>" & vbLf & "<p>游湖</p>" & vbLf & "<h4>第2天 第二天</h4>" & vbLf & "<p>登山</p>", Html)
         Assert.Contains("src=""/UpFile/2030-1/m.jpg""", Html) : Assert.DoesNotContain("待审" & T, Html)
         Assert.Contains("参数错误", B.Get("Line/Show.aspx?id=0"))
         Assert.Contains("暂无点评", B.Get("Line/Reviews.aspx?ID=" & Isle))
