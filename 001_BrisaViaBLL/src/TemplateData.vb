@@ -232,7 +232,7 @@ Public Class TemplateData
         If Not IO.Directory.Exists(ThisPath) Then Exit Sub
         Dim HaveGenerate As Boolean
         HaveGenerate = (WebCache.Template.Folder = Folder.ToLower)
-        Dim SafeMime As String = "|image/x-icon|image/jpeg|image/gif|image/bmp|image/gif|image/pjpeg|image/swf|video/avi|application/x-javascript|text/css|text/html|"
+        Dim SafeMime As String = "|image/x-icon|image/jpeg|image/gif|image/bmp|image/png|image/pjpeg|image/swf|video/avi|application/x-javascript|text/javascript|text/css|text/html|"
         Dim Html As New Generate
         Dim ThisFile As HttpPostedFile
         Dim FileName As String

@@ -181,6 +181,9 @@ Public Class AreaHTests
         B.Post("Admin_Template.aspx?act=addfile&ID=" & T & "&Path=", "", "T_Name", "page.html")
         Assert.Contains("只能添加html,css,js文件", B.Post("Admin_Template.aspx?act=addfile&ID=" & T & "&Path=", "", "T_Name", "x.php"))
         Assert.Contains("Path=css/site.css", PostFile(B, "Admin_Template.aspx?act=upfile&ID=" & T & "&Path=css", "", "File1", "site.css", "text/css", Text.Encoding.UTF8.GetBytes("body{}")))
+        ' Pictures and scripts as today's browsers send them.
+        Assert.Contains("Path=/logo.png", PostFile(B, "Admin_Template.aspx?act=upfile&ID=" & T & "&Path=", "", "File1", "logo.png", "image/png", {137, 80, 78, 71}))
+        Assert.Contains("Path=/site.js", PostFile(B, "Admin_Template.aspx?act=upfile&ID=" & T & "&Path=", "", "File1", "site.js", "text/javascript", Text.Encoding.UTF8.GetBytes("var a;")))
         B.Get("Admin_Template.aspx?act=movefile&ID=" & T & "&Path=/page.html&Name=home")
         Dim Html As String = B.Get("Admin_TemplateEdit.aspx?ID=" & T & "&Path=/home.html")
         B.Post("Admin_TemplateEdit.aspx?ID=" & T & "&Path=/home.html", Html, "T_Text", "<p>主页</p>", "Button1", "保存")
