@@ -153,7 +153,7 @@ Public Class AreaJTests
         Assert.Contains("第二页", B.Get("News/Show.aspx?Id=" & Id & "&Page=2"))
         Assert.Contains("非法提交", B.Post("News/Reviews.aspx?act=save&Id=" & Id, "", "R_Text", ""))
         Assert.Contains("点评成功", B.Post("News/Reviews.aspx?act=save&Id=" & Id, "", "R_Text", "It's 好"))
-        Assert.Contains("It&#39;s 好", B.Get("News/Reviews.aspx?Id=" & Id))
+        Assert.Contains("It’s 好", B.Get("News/Reviews.aspx?Id=" & Id))
     End Sub
 
     <Fact>
@@ -198,7 +198,7 @@ Public Class AreaJTests
         Dim B As New Browser()
         Assert.Contains("非法提交", B.Post("FeedBack.aspx?act=save", "", "F_Type", "建议", "F_Text", "J反馈" & Tag, "F_Contact", ""))
         Assert.Contains("感谢您的反馈", B.Post("FeedBack.aspx?act=save", "", "F_Type", "建议", "F_Text", "J反馈" & Tag & " it's", "F_Contact", "j@example.com"))
-        Assert.Equal("J反馈" & Tag & " it's", Field("Select F_Text From [BV_FeedBack] Where F_Text Like 'J反馈" & Tag & "%'"))
+        Assert.Equal("J反馈" & Tag & " it’s", Field("Select F_Text From [BV_FeedBack] Where F_Text Like 'J反馈" & Tag & "%'"))
 
         Dim Cid, HelpId, AboutId As Integer
         DbHelper.ExecuteNonQuery(Cid, "Insert into [BV_OtherCategory] (T_Name,T_Type) values ('J帮助类" & Tag & "',1)")
@@ -276,5 +276,26 @@ Public Class AreaJTests
         End Using
         Assert.Equal("", Try_("150"))
         Assert.Equal("100", Field("Select U_Bonus From [BV_User] Where U_Name='" & Name & "'"))
+    End Sub
+
+    <Fact>
+    Public Sub RejectedWithdrawalIsCorrectedAndSentAgain()
+        Dim Name As String = NewMember(Bonus:=300)
+        Dim Uid As String = Field("Select U_ID From [BV_User] Where U_Name='" & Name & "'")
+        Dim B As Browser = SignedIn(Name)
+        Dim Fields() As String = {"BankName", "招商银行", "KardName", "张三", "KardID", "6225880123456789", "CardId", "110105199003071239", "Mobile", "13900000001"}
+        Assert.Contains("提现申请已提交", B.Post("UserCenter/Withdraw.aspx?act=save", "", Fields.Concat({"Money", "150"}).ToArray()))
+        Dim Id As String = Field("Select W_ID From [BV_Withdraw] Where W_UserId=" & Uid)
+        Dim Admin As New Browser() : Admin.SignInAdmin()
+        Admin.Post("Admin_Withdraw.aspx?Id=" & Id, Admin.Get("Admin_Withdraw.aspx?Id=" & Id), "W_Mark", "1", "W_RejectReason", "账号不符", "Button1", "保存")
+        Assert.Contains("账号不符 <a href=""Withdraw.aspx?id=" & Id & """>", B.Get("UserCenter/Withdraw.aspx"))
+        Dim Page As String = B.Get("UserCenter/Withdraw.aspx?id=" & Id)
+        Assert.Contains("action=""Withdraw.aspx?act=edit&amp;id=" & Id & """", Page) : Assert.Contains("name=""Money"" value=""150""", Page)
+        Assert.Contains("提现金额错误", B.Post("UserCenter/Withdraw.aspx?act=edit&id=" & Id, "", Fields.Concat({"Money", "50"}).ToArray()))
+        Assert.Contains("提现申请已提交", B.Post("UserCenter/Withdraw.aspx?act=edit&id=" & Id, "", Fields.Concat({"Money", "200"}).ToArray()))
+        ' Pending again, and the bonus follows the larger amount: 300 - 200.
+        Assert.Contains("<tr><td>200</td><td>张三</td>", B.Get("UserCenter/Withdraw.aspx"))
+        Assert.Equal("100", Field("Select U_Bonus From [BV_User] Where U_ID=" & Uid))
+        Assert.Matches("<td>200</td>[\s\S]*?<td>待处理</td>", Admin.Get("Admin_WithdrawList.aspx?UserId=" & Uid))
     End Sub
 End Class
