@@ -168,16 +168,16 @@ Public Class Admin
     Public Shared Sub UpDate(ByVal AdminId As Integer, ByVal UserName As String, ByVal UserPass As String, Optional ByVal Permissions As String = "")
         Dim SQL As New StringBuilder
         If AdminId = Val(StringExt.GetSession("AdminID")) Then StringExt.SetCookies("AdminName", UserName)
-        SQL.Append("UpDate [").Append(StringExt.TablePrefix).Append("Admin] Set A_UserName='").Append(UserName).Append("'")
+        SQL.Append("UpDate [").Append(StringExt.TablePrefix).Append("Admin] Set A_UserName=@UserName")
         If UserPass <> "" Then
 
-            SQL.Append(",A_UserPass='").Append(UserPass).Append("'")
+            SQL.Append(",A_UserPass=@UserPass")
             If AdminId = Val(StringExt.GetSession("AdminID")) Then StringExt.SetCookies("AdminPass", UserPass)
         End If
         If Permissions <> "" Then
-            SQL.Append(",A_Permissions='").Append(Permissions).Append("'")
+            SQL.Append(",A_Permissions=@Permissions")
         End If
-        DbHelper.ExecuteNonQuery(SQL.ToString & " Where A_ID=" & AdminId)
+        DbHelper.ExecuteNonQuery(SQL.ToString & " Where A_ID=" & AdminId, New SqlParameter("@UserName", UserName), New SqlParameter("@UserPass", UserPass), New SqlParameter("@Permissions", Permissions))
     End Sub
 
     ''' <summary>
@@ -187,9 +187,9 @@ Public Class Admin
         If UserName = "" Then Return "请填写用户名"
         If UserPass = "" Then Return "请填写密码"
         Dim Ouery As Integer = 1
-        If Convert.ToInt32(DbHelper.ExecuteScalar(Ouery, "Select A_ID From [" & StringExt.TablePrefix & "Admin] Where A_UserName='" & UserName & "'")) > 0 Then Return "用户名重复"
-        DbHelper.ExecuteNonQuery("Insert into [" & StringExt.TablePrefix & "Admin] (A_UserName,A_UserPass,A_Permissions) values ('" & _
-                                    UserName & "','" & UserPass & "','" & Permissions & "')")
+        If Convert.ToInt32(DbHelper.ExecuteScalar(Ouery, "Select A_ID From [" & StringExt.TablePrefix & "Admin] Where A_UserName=@UserName", New SqlParameter("@UserName", UserName))) > 0 Then Return "用户名重复"
+        DbHelper.ExecuteNonQuery("Insert into [" & StringExt.TablePrefix & "Admin] (A_UserName,A_UserPass,A_Permissions) values (" & _
+                                    "@UserName,@UserPass,@Permissions)", New SqlParameter("@UserName", UserName), New SqlParameter("@UserPass", UserPass), New SqlParameter("@Permissions", Permissions))
         Return ""
     End Function
 

@@ -15,7 +15,7 @@ Public Class BonusData
     ''' <returns></returns>
     Public Shared Function GetData(ByVal ThisID As Integer, Optional ByVal ReturnFields As String = "") As DataTable
         If ReturnFields = "" Then ReturnFields = "*"
-        Return DbHelper.ExecuteDataset("SELECT " & ReturnFields & " FROM [" & StringExt.TablePrefix & "BonusDetails] WHERE N_ID=" & ThisID).Tables(0)
+        Return DbHelper.ExecuteDataset("SELECT " & ReturnFields & " FROM [" & StringExt.TablePrefix & "BonusDetails] WHERE B_ID=" & ThisID).Tables(0)
     End Function
 
 	''' <summary>

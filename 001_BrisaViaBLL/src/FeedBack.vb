@@ -18,7 +18,7 @@ Public Class FeedBack
     ''' »ñÈ¡IPµØÖ·ÉÏ´Î·´À¡ÈÕÆÚ
     ''' </summary>
     Public Shared Function IPGetLastDate() As String
-        Dim str As String = Convert.ToString(DbHelpers.DbHelper.ExecuteScalar(CommandType.Text, "Select F_Date From [" & StringExt.TablePrefix & "FeedBack] Where F_Ip='" & SqlLiteral(StringExt.GetIP()) & "'"))
+        Dim str As String = Convert.ToString(DbHelpers.DbHelper.ExecuteScalar(CommandType.Text, "Select Top 1 F_Date From [" & StringExt.TablePrefix & "FeedBack] Where F_Ip='" & SqlLiteral(StringExt.GetIP()) & "' Order By F_ID Desc"))
         If str = "" Then str = "2000-1-1"
         Return str
     End Function

@@ -315,7 +315,7 @@ Public Class Generate
                         Else
                             Str1 = "AppendLine"
                         End If
-                        If Strs(n).StartsWith("{$") AndAlso Strs(n).EndsWith("$}") Then
+                        If Strs(n).StartsWith("{$") AndAlso Strs(n).EndsWith("$}") AndAlso InStr(2, Strs(n), "{$") = 0 Then
                             Templets.AppendLine("        BrisaViaStr." & Str1 & "(" & Mid(Strs(n), 3, Len(Strs(n)) - 4) & ")")
                         Else
                             Strs(n) = Strs(n).Replace("""", """""").Replace("</script>", "</"" & ""script>")
@@ -945,10 +945,10 @@ Public Class Generate
         TemplateStr.AppendLine("  End If")
 
         TemplateStr.Append(FirstPage).Append(" = ").Append(FirstPage).Append(".Replace(""{@url@}"",").Append(PageUrl).AppendLine(")")
-        TemplateStr.Append(PrevPage).Append(" = ").Append(PrevPage).Append(".Replace(""{@url@}"",IIf(PageID>1,").Append(PageUrl).Append(" & ").Append(PageStr).Append(" & (").Append(PageID).Append(" - 1),").Append(PageUrl).AppendLine("))")
+        TemplateStr.Append(PrevPage).Append(" = ").Append(PrevPage).Append(".Replace(""{@url@}"",IIf(").Append(PageID).Append(">1,").Append(PageUrl).Append(" & ").Append(PageStr).Append(" & (").Append(PageID).Append(" - 1),").Append(PageUrl).AppendLine("))")
         TemplateStr.Append(CurrentPage).Append(" = ").Append(CurrentPage).Append(".Replace(""{@url@}"",").Append(PageUrl).Append(" & ").Append(PageStr).Append(" & ").Append(PageID).AppendLine(")")
         TemplateStr.Append(CurrentPage).Append(" = ").Append(CurrentPage).Append(".Replace(""{@page@}"",").Append(PageID).AppendLine(")")
-        TemplateStr.Append(NextPage).Append(" = ").Append(NextPage).Append(".Replace(""{@url@}"",IIf(PageID<").Append(PageCount).Append(",").Append(PageUrl).Append(" & ").Append(PageStr).Append(" & (").Append(PageID).Append(" + 1),").Append(PageUrl).Append(" & ").Append(PageStr).Append(" & ").Append(PageCount).AppendLine("))")
+        TemplateStr.Append(NextPage).Append(" = ").Append(NextPage).Append(".Replace(""{@url@}"",IIf(").Append(PageID).Append("<").Append(PageCount).Append(",").Append(PageUrl).Append(" & ").Append(PageStr).Append(" & (").Append(PageID).Append(" + 1),").Append(PageUrl).Append(" & ").Append(PageStr).Append(" & ").Append(PageCount).AppendLine("))")
         TemplateStr.Append(LastPage).Append(" = ").Append(LastPage).Append(".Replace(""{@url@}"",").Append(PageUrl).Append(" & ").Append(PageStr).Append(" & ").Append(PageCount).AppendLine(")")
         TemplateStr.Append(ContentHead).Append(" = ").Append(ContentHead).Append(".Replace(""{@currentpage@}"",").Append(PageID).AppendLine(")")
         TemplateStr.Append(ContentFoot).Append(" = ").Append(ContentFoot).Append(".Replace(""{@currentpage@}"",").Append(PageID).AppendLine(")")

@@ -214,7 +214,7 @@ Namespace WebCache
                     ' VarType reports DBNull as "Null", so a null column becomes an empty
                     ' attribute value.
                     If VarType(odata.Rows(i)(ii)).ToString() <> "Null" Then
-                        Str.Append(Replace(odata.Rows(i)(ii).ToString, "&nbsp;", " "))
+                        Str.Append(System.Security.SecurityElement.Escape(Replace(odata.Rows(i)(ii).ToString, "&nbsp;", " ")))
                     End If
                     Str.Append(""" ")
                 Next

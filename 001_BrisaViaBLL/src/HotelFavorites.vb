@@ -36,7 +36,7 @@ Public Class HotelFavorites
             strID = strID.Remove(0, 1)
             SqlStr = " Where F_Type=0 And F_ID in (" & strID.ToString & ")"
             If UserId > 0 Then SqlStr &= " And F_UserId=" & UserId
-            ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "Hotel] Set H_Favorites=H_Favorites-1 Where H_ID in (Select F_Adid From [" & StringExt.TablePrefix & "Favorites]" & SqlStr & ")")
+            ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "Hotel] Set H_Favorites=H_Favorites-(Select Count(F_ID) From [" & StringExt.TablePrefix & "Favorites]" & SqlStr & " And F_Adid=H_ID) Where H_ID in (Select F_Adid From [" & StringExt.TablePrefix & "Favorites]" & SqlStr & ")")
             ExecuteNonQuery("Delete From [" & StringExt.TablePrefix & "Favorites]" & SqlStr)
         End If
         strID = Nothing

@@ -50,7 +50,7 @@ Public Class HotelReviews
                 If Pics(k) <> "" Then
                     If HttpContext.Current.Request.Form("R_Pic_Title_" & k) IsNot Nothing Then
                         FPic = StringExt.FilterStr(HttpContext.Current.Request.Form("R_Pic_Title_" & k), False)
-                        FId = Val(DbHelpers.DbHelper.ExecuteScalar(CommandType.Text, "Select F_ID From [" & StringExt.TablePrefix & "UpFile] Where F_RanNum = '" & R_RanNum & "' And F_Dy=0 And F_Name='" & Pics(k) & "'").ToString)
+                        FId = Val(DbHelpers.DbHelper.ExecuteScalar(CommandType.Text, "Select F_ID From [" & StringExt.TablePrefix & "UpFile] Where F_RanNum = @RanNum And F_Dy=0 And F_Name=@Pic", New SqlClient.SqlParameter("@RanNum", R_RanNum), New SqlClient.SqlParameter("@Pic", Pics(k))).ToString)
                         If FPic <> "" AndAlso FId > 0 Then
                             FIDs &= "," & FId
                             Count += 1
@@ -65,8 +65,8 @@ Public Class HotelReviews
                                 End If
                             End If
                             sql = "Insert Into [" & StringExt.TablePrefix & "HotelPic] (P_H_Id,P_UserId,P_O_Id,P_Pic,P_Title,P_OrderId,P_Preview) values (" & _
-                                              HId & "," & UserID & "," & OId & ",'" & Pics(k) & "','" & FPic & "'," & Count & "," & CPreview & ")"
-                            DbHelpers.DbHelper.ExecuteNonQuery(sql)
+                                              HId & "," & UserID & "," & OId & ",@Pic,@Title," & Count & "," & CPreview & ")"
+                            DbHelpers.DbHelper.ExecuteNonQuery(sql, New SqlClient.SqlParameter("@Pic", Pics(k)), New SqlClient.SqlParameter("@Title", FPic))
                         End If
                     End If
                 End If
@@ -81,10 +81,10 @@ Public Class HotelReviews
                                                         ",O_R_Rating_1=" & R_Rating_1 & _
                                                         ",O_R_Rating_2=" & R_Rating_2 & _
                                                         ",O_R_Rating_3=" & R_Rating_3 & _
-                                                        ",O_R_Text ='" & R_Text & "'" & _
-                                                        ",O_R_Impression ='," & R_Impression & ",',O_Mark=4,O_R_Date=GetDate()" & _
+                                                        ",O_R_Text =@Text" & _
+                                                        ",O_R_Impression =@Impression,O_Mark=4,O_R_Date=GetDate()" & _
                                                         ",O_R_Count=" & R_Rating_0 + R_Rating_1 + R_Rating_2 + R_Rating_3 & _
-                                                        " Where O_ID=" & OId)
+                                                        " Where O_ID=" & OId, New SqlClient.SqlParameter("@Text", R_Text), New SqlClient.SqlParameter("@Impression", "," & R_Impression & ","))
         Return ""
     End Function
     Public Shared Function Count(ByVal Where As String) As Integer

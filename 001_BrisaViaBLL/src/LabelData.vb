@@ -89,7 +89,8 @@ Public Class LabelData
             ' notice.
             If L_ID > 0 AndAlso StringExt.ReTest(L_Name, "^(\w+)$") = True Then
                 OldName = Convert.ToString(DbHelpers.DbHelper.ExecuteScalar(CommandType.Text, "Select L_Name From [" & StringExt.TablePrefix & "Label] Where L_ID=" & L_ID))
-                If OldName <> "" Then
+                ' A name that another label already holds is refused, as Add refuses it.
+                If OldName <> "" AndAlso (OldName = L_Name OrElse Convert.ToInt32(DbHelpers.DbHelper.ExecuteScalar(CommandType.Text, "Select L_ID From [" & StringExt.TablePrefix & "Label] Where L_Name=@Name", New SqlParameter("@Name", L_Name))) = 0) Then
                     DbHelpers.DbHelper.ExecuteNonQuery("UpDate [" + StringExt.TablePrefix + "Label] Set L_Name='" & L_Name & "',L_Title='" & If(L_Title, "").Replace("'", "''") & "' Where L_ID=" & L_ID)
                     If OldName <> L_Name Then
                         NewFile = System.Web.HttpContext.Current.Server.MapPath(StringExt.WebPath + "Sys/Resource/Label/" & L_Name & ".html")
@@ -107,11 +108,13 @@ Public Class LabelData
     ''' 修改记录
     ''' </summary>
     Public Shared Sub Edit(ByVal ThisID As Integer, ByVal L_Name As String, ByVal L_Title As String, ByVal L_Text As String)
-        ' An empty name makes this call do nothing.
+        ' An empty name, one that is not made of word characters, or one that another label
+        ' holds makes this call do nothing.
         If L_Name.Trim() = "" Then Exit Sub
         L_Name = L_Name.ToLower()
+        If StringExt.ReTest(L_Name, "^(\w+)$") = False Then Exit Sub
         Dim OldName As String = Convert.ToString(DbHelpers.DbHelper.ExecuteScalar(CommandType.Text, "Select L_Name From [" & StringExt.TablePrefix & "Label] Where L_ID=" & ThisID))
-        If OldName <> "" Then
+        If OldName <> "" AndAlso (OldName = L_Name OrElse Convert.ToInt32(DbHelpers.DbHelper.ExecuteScalar(CommandType.Text, "Select L_ID From [" & StringExt.TablePrefix & "Label] Where L_Name=@Name", New SqlParameter("@Name", L_Name))) = 0) Then
             DbHelpers.DbHelper.ExecuteNonQuery("UpDate [" + StringExt.TablePrefix + "Label] Set L_Name='" & L_Name.Replace("'", "''") & "',L_Title='" & If(L_Title, "").Replace("'", "''") & "' Where L_ID=" & ThisID)
             If OldName <> L_Name Then
                 Dim NewFile As String = System.Web.HttpContext.Current.Server.MapPath(StringExt.WebPath + "Sys/Resource/Label/" & L_Name & ".html")

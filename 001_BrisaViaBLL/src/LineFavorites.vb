@@ -41,7 +41,7 @@ Public Class LineFavorites
             If UserId > 0 Then
                 SqlStr &= " And F_UserId=" & UserId
             End If
-            DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "Line] Set L_Favorites=L_Favorites-1 Where L_ID in (Select F_Adid From [" & TablePrefix & "Favorites]" & SqlStr & ")")
+            DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "Line] Set L_Favorites=L_Favorites-(Select Count(F_ID) From [" & TablePrefix & "Favorites]" & SqlStr & " And F_Adid=L_ID) Where L_ID in (Select F_Adid From [" & TablePrefix & "Favorites]" & SqlStr & ")")
 
             DbHelper.ExecuteNonQuery("Delete From [" & TablePrefix & "Favorites]" & SqlStr)
         End If

@@ -96,10 +96,10 @@ StartAddOrder:
         If m_price = 0 Then Return 0
 
         m_feesCount = CInt(m_price) * m_adult
-        m_bonusCount = m_bonus * m_adult
+        m_bonusCount = CInt(m_bonus) * m_adult
         If CType(m_children, UShort) > 0 Then
             m_feesCount += CInt(m_childrenprice) * m_children
-            m_bonusCount += m_childrenbonus * m_children
+            m_bonusCount += CInt(m_childrenbonus) * m_children
         End If
         '检查通过,开始执行数据库操作
         GetSession("UserID")

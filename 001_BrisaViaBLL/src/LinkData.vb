@@ -18,7 +18,7 @@ Public Class LinkData
     '添加友情连接
     Public Shared Function Add(ByVal L_Name As String, ByVal L_Type As Integer, ByVal L_Url As String, ByVal L_Logo As String, ByVal L_OrderId As Integer,ByVal L_RanNum As String) As Integer
         Dim lid As Integer
-        DbHelper.ExecuteNonQuery(lid, "Insert into [" & TablePrefix & "Link] (L_Name,L_Type,L_Url,L_Logo,L_OrderId,L_RanNum) values ('" & L_Name & "'," & L_Type & ",'" & L_Url & "','" & L_Logo & "'," & L_OrderId & ",'" & L_RanNum & "')")
+        DbHelper.ExecuteNonQuery(lid, "Insert into [" & TablePrefix & "Link] (L_Name,L_Type,L_Url,L_Logo,L_OrderId,L_RanNum) values (@Name," & L_Type & ",@Url,@Logo," & L_OrderId & ",@RanNum)", New SqlClient.SqlParameter("@Name", L_Name), New SqlClient.SqlParameter("@Url", L_Url), New SqlClient.SqlParameter("@Logo", L_Logo), New SqlClient.SqlParameter("@RanNum", L_RanNum))
         If L_Type = 0 Then
             WebCache.Category.Update("textlink")
         Else
@@ -29,8 +29,10 @@ Public Class LinkData
     '编辑友情连接
     Public Shared Function UpDate(ByVal ThisID As Integer, ByVal L_Name As String, ByVal L_Type As Integer, ByVal L_Url As String, ByVal L_Logo As String, ByVal L_OrderId As Integer) As Integer
         Dim Str As String = ""
-        If L_Logo <> Nothing Then Str = ",L_Logo='" & L_Logo & "'"
-        Return DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "Link] Set L_Name='" & L_Name & "',L_Type=" & L_Type & ",L_Url='" & L_Url & "'" & Str & ",L_OrderId=" & L_OrderId & " Where L_ID=" & ThisID)
+        If L_Logo <> Nothing Then Str = ",L_Logo=@Logo"
+        UpDate = DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "Link] Set L_Name=@Name,L_Type=" & L_Type & ",L_Url=@Url" & Str & ",L_OrderId=" & L_OrderId & " Where L_ID=" & ThisID, New SqlClient.SqlParameter("@Name", L_Name), New SqlClient.SqlParameter("@Url", L_Url), New SqlClient.SqlParameter("@Logo", If(L_Logo, "")))
+        WebCache.Category.Update("textlink")
+        WebCache.Category.Update("piclink")
     End Function
     '删除指定的ID数组对应的友情连接(单个或多个)
     Public Shared Sub Del()

@@ -690,7 +690,7 @@ Public Class Member
         Result = Nothing
         If UserMoney < Money Then Return "余额不足"
 
-        DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "User] Set U_Bonus=U_Bonus-" & Money & " Where U_ID=" & UserId)
+        If DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "User] Set U_Bonus=U_Bonus-" & Money & " Where U_ID=" & UserId & " And U_Bonus>=" & Money) = 0 Then Return "余额不足"
         DbHelper.ExecuteNonQuery("Insert into [" & TablePrefix & "Withdraw] (W_UserId,W_Money,W_BankName,W_KardName,W_KardID,W_CardId,W_Mobile,W_Bak) values (" & UserId & "," & Money & ",'" & WithdrawBank & "','" & RealName & "','" & BankId & "','" & CardId & "','" & Mobile & "','" & Bak & "')")
         Return ""
     End Function
@@ -708,13 +708,16 @@ Public Class Member
         ElseIf UserId < 2 Then
             Throw New BrisaViaException(3, "用户不存在")
         End If
-        Result = GetData("u_randcode", UserId)
+        Result = GetData("u_randcode,u_pass", UserId)
 
         If Result Is Nothing Then
             Throw New BrisaViaException(3, "用户不存在")
         ElseIf Result("u_randcode") = "" Then
             Result = Nothing
             Throw New BrisaViaException(4, "用户已激活,请在会员中心更换")
+        ElseIf Result("u_pass") <> MD5(FilterStr(HttpContext.Current.Request.Form("Pass"), False), 32) Then
+            Result = Nothing
+            Throw New BrisaViaException(5, "密码错误")
         End If
         DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "User] Set U_Email='" & Email & "' Where U_ID=" & UserId)
     End Sub

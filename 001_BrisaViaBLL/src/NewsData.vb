@@ -46,18 +46,21 @@ Public Class NewsData
 			Dim dr As SqlClient.SqlDataReader = DbHelper.ExecuteReader(CommandType.Text, SqlStr_Table)
 			Dim FilePath As String
 			Dim FolderStr As Short
-			Do While dr.Read()
-				Upload.RanNumDel(dr.Item("N_RanNum"))
-				If dr.Item("N_PreviewPic").ToString <> "" Then
-					FilePath = System.Web.HttpContext.Current.Server.MapPath(UpFolder & dr.Item("N_PreviewPic"))
-					For FolderStr = 0 To 10
-						If IO.File.Exists(FormatPic(FilePath, Chr(97 + FolderStr))) Then
-							IO.File.Delete(FormatPic(FilePath, Chr(97 + FolderStr)))
-						End If
-					Next
-				End If
-			Loop
-			dr.Close()
+			Try
+				Do While dr.Read()
+					Upload.RanNumDel(dr.Item("N_RanNum"))
+					If dr.Item("N_PreviewPic").ToString <> "" Then
+						FilePath = System.Web.HttpContext.Current.Server.MapPath(UpFolder & dr.Item("N_PreviewPic"))
+						For FolderStr = 0 To 10
+							If IO.File.Exists(FormatPic(FilePath, Chr(97 + FolderStr))) Then
+								IO.File.Delete(FormatPic(FilePath, Chr(97 + FolderStr)))
+							End If
+						Next
+					End If
+				Loop
+			Finally
+				dr.Close()
+			End Try
 			DbHelper.ExecuteNonQuery("Delete From [" & TablePrefix & "News] Where N_ID in (" & SqlStr.ToString & ")")
 			DbHelper.ExecuteNonQuery("Delete From [" & TablePrefix & "NewsReviews] Where R_NewsId in (" & SqlStr.ToString & ")")
 		End If

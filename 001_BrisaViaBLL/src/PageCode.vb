@@ -638,6 +638,7 @@ Public Class PageCode
             "P1 = Val(Request.QueryString(""P1""))" & vbCrLf &
             "P2 = Val(Request.QueryString(""P2""))" & vbCrLf &
             "Level = Val(Request.QueryString(""l""))" & vbCrLf &
+            "Fitcrowd = Val(Request.QueryString(""f""))" & vbCrLf &
             "OrderId = Val(Request.QueryString(""o""))" & vbCrLf &
             "'拼写条件与排序" & vbCrLf &
             "Dim Where = """", OrderBy As String" & vbCrLf &

@@ -40,7 +40,9 @@ Public Class Questions
         Dim i As Integer
         For i = 0 To UBound(Ids)
             If Val(Ids(i)) = 0 Then Erase Ids : Exit Sub
+            Ids(i) = CInt(Val(Ids(i)))
         Next
+        AdId = Join(Ids, ",")
         Erase Ids
         DbHelper.ExecuteNonQuery("Delete From [" & StringExt.TablePrefix & "Questions] Where Q_ID in (" & AdId & ")")
     End Sub

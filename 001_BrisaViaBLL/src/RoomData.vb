@@ -52,7 +52,11 @@ Public Class RoomData
         Erase Ids
         If RIDs.ToString = "" Then Exit Sub
         RIDs.Remove(0, 1)
+        Dim Hotels As DataTable = DbHelper.ExecuteDataset("Select Distinct R_HotelID From [" & StringExt.TablePrefix & "Room] Where R_Id in (" & RIDs.ToString & ")").Tables(0)
         DbHelper.ExecuteNonQuery("Delete From [" & StringExt.TablePrefix & "Room] Where R_Id in (" & RIDs.ToString & ")")
+        For Each Hotel As DataRow In Hotels.Rows
+            UpDateHotelPrice(Hotel("R_HotelID"))
+        Next
         Dim rst As SqlDataReader = DbHelper.ExecuteReader(CommandType.Text, "Select O_ID From [" & StringExt.TablePrefix & "HotelOrder] Where O_RoomID In (" & RIDs.ToString & ")")
         While rst.Read
             DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "HotelPic] Set P_UserId=1,P_O_ID=0 Where P_O_ID=" & rst("O_ID"))

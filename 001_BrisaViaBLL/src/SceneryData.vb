@@ -44,14 +44,17 @@ Public Class SceneryData
         Dim rst As SqlDataReader
         Dim MyFile As String
         rst = DbHelper.ExecuteReader(CommandType.Text, "Select P_Pic From [" & StringExt.TablePrefix & "SceneryPic] Where P_S_Id in (" & SID & ")")
-        While rst.Read
-            MyFile = HttpContext.Current.Server.MapPath(StringExt.UpFolder & rst("P_Pic").ToString)
-            If File.Exists(MyFile) Then File.Delete(MyFile)
-            For j = 0 To 10
-                If File.Exists(StringExt.FormatPic(MyFile, Chr(97 + j))) Then File.Delete(StringExt.FormatPic(MyFile, Chr(97 + j)))
-            Next
-        End While
-        rst.Close()
+        Try
+            While rst.Read
+                MyFile = HttpContext.Current.Server.MapPath(StringExt.UpFolder & rst("P_Pic").ToString)
+                If File.Exists(MyFile) Then File.Delete(MyFile)
+                For j = 0 To 10
+                    If File.Exists(StringExt.FormatPic(MyFile, Chr(97 + j))) Then File.Delete(StringExt.FormatPic(MyFile, Chr(97 + j)))
+                Next
+            End While
+        Finally
+            rst.Close()
+        End Try
         rst = DbHelper.ExecuteReader(CommandType.Text, "Select S_RanNum From [" & StringExt.TablePrefix & "Scenery] Where S_ID in (" & SID & ")")
         While rst.Read
             Upload.RanNumDel(CStr(rst("S_RanNum")))

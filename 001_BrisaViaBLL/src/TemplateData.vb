@@ -14,7 +14,7 @@ Public Class TemplateData
         If Folder = "" OrElse Name = "" Then Return "模板名或目录为空"
         Dim ThisTable As DataTable = WebCache.Category.Read("Template")
         Dim ThisId As Integer
-        If ThisTable.Select("t_name='" & Name & "' or t_folder='" & Folder & "'").Length > 0 Then
+        If ThisTable.Select("t_name='" & Name.Replace("'", "''") & "' or t_folder='" & Folder.Replace("'", "''") & "'").Length > 0 Then
             ThisTable = Nothing
             Return "模板名或目录重复"
         End If
@@ -66,7 +66,7 @@ Public Class TemplateData
             ThisTable = Nothing
             Return "参数错误"
         End If
-        If ThisTable.Select("t_name='" & Name & "'").Length = 0 Then
+        If ThisTable.Select("t_name='" & Name.Replace("'", "''") & "'").Length = 0 Then
             DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "Template] Set T_Name='" & Name.Replace("'", "''") & "' Where T_ID=" & ThisID)
             ThisTable.Select("t_id=" & ThisID)(0).Item("T_Name") = Name
             ThisTable = Nothing
@@ -169,6 +169,7 @@ Public Class TemplateData
         TemlateDTrow = Nothing
 
         Dim ThisPath As String = HttpContext.Current.Server.MapPath(WebPath() & "Sys/Resource/Template/" & Path & "/" & Name)
+        If Not IsInFolder(ThisPath, HttpContext.Current.Server.MapPath(WebPath() & "Sys/Resource/Template/" & Path)) Then Return "非法路径"
         If IsFile Then
             If File.Exists(ThisPath) Then Return "文件已存在"
             WriteFile("Sys/Resource/Template/" & Path & "/" & Name, "")
@@ -229,7 +230,7 @@ Public Class TemplateData
 
     Public Shared Sub UpFile(ByRef Path As String, ByRef Folder As String)
         Dim ThisPath As String = HttpContext.Current.Server.MapPath(WebPath() & "Sys/Resource/Template/" & Folder & "/" & Path & "/")
-        If Not IO.Directory.Exists(ThisPath) Then Exit Sub
+        If Not IO.Directory.Exists(ThisPath) OrElse Not IsInFolder(ThisPath, HttpContext.Current.Server.MapPath(WebPath() & "Sys/Resource/Template/")) Then Exit Sub
         Dim HaveGenerate As Boolean
         HaveGenerate = (WebCache.Template.Folder = Folder.ToLower)
         Dim SafeMime As String = "|image/x-icon|image/jpeg|image/gif|image/bmp|image/png|image/pjpeg|image/swf|video/avi|application/x-javascript|text/javascript|text/css|text/html|"
@@ -238,7 +239,7 @@ Public Class TemplateData
         Dim FileName As String
         For I As Integer = 0 To Web.HttpContext.Current.Request.Files.Count - 1
             ThisFile = HttpContext.Current.Request.Files(I)
-            FileName = Mid(ThisFile.FileName, InStrRev(ThisFile.FileName, "\") + 1)
+            FileName = Mid(ThisFile.FileName, InStrRev(ThisFile.FileName.Replace("/", "\"), "\") + 1)
             If ThisFile.FileName <> "" AndAlso ReTest(FileName, "\.(ico|jpg|jpeg|bmp|gif|png|swf|avi|js|css|html)$") AndAlso InStr(SafeMime, "|" & ThisFile.ContentType.ToLower & "|") > 0 Then
                 If IO.File.Exists(ThisPath & FileName) Then Continue For
                 ThisFile.SaveAs(ThisPath & FileName)
@@ -256,7 +257,7 @@ Public Class TemplateData
     End Sub
 
     Public Shared Function MoveFile(ByRef Path As String, ByRef Folder As String, ByRef Name As String) As String
-        If Not ReTest(Name, "^\w+$") OrElse (Path <> "" AndAlso Not ReTest(Path, "^(\/?[\w]+)+\.([a-zA-z]+)$") AndAlso Not ReTest(Path, "^(\/?[\w]+)+$")) Then Return "非法操作"
+        If Not ReTest(Name, "^\w+$") OrElse (Path <> "" AndAlso Not ReTest(Path, "^(\/?[\w]+)+\.([a-zA-Z]+)$") AndAlso Not ReTest(Path, "^(\/?[\w]+)+$")) Then Return "非法操作"
         Dim PathSaveString As String
         Dim TypeString As String
         Dim ThisFullPath As String
@@ -269,7 +270,8 @@ Public Class TemplateData
         PathSaveString = Left(Path, InStrRev(Path, "/"))
 
         Dim OriginalPath As String = HttpContext.Current.Server.MapPath(WebPath() & "Sys/Resource/Template/" & Folder & "/" & Path)
-        If ReTest(Path, "^(\/?[\w]+)+\.([a-zA-z]+)$") Then
+        If Not IsInFolder(OriginalPath, HttpContext.Current.Server.MapPath(WebPath() & "Sys/Resource/Template/")) Then Return "非法操作"
+        If ReTest(Path, "^(\/?[\w]+)+\.([a-zA-Z]+)$") Then
             TypeString = Mid(Path, InStrRev(Path, ".")).ToLower
             Dim NewPath As String = HttpContext.Current.Server.MapPath(WebPath() & "Sys/Resource/Template/" & Folder & "/" & PathSaveString & Name & TypeString)
             If File.Exists(OriginalPath) Then

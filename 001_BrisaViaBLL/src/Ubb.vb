@@ -3,8 +3,8 @@ Imports System.Text.RegularExpressions
 Public Class Ubb
 
     Protected Shared NC As RegexOptions = RegexOptions.IgnoreCase
-    Protected Shared cnum As Integer
-    Protected Shared TempArray() As String
+    <ThreadStatic> Protected Shared cnum As Integer
+    <ThreadStatic> Protected Shared TempArray() As String
     Protected Shared emotPath As String = "../xheditor_emot/"
     Public Shared Function ubb2html(ByVal sUbb As String)
         If IsNothing(sUbb) OrElse IsDBNull(sUbb) OrElse sUbb = "" Then
@@ -76,7 +76,7 @@ Public Class Ubb
 
     Protected Shared Function ReplaceImg(ByVal m As Match) As String
         Dim a As String
-        Dim c As String = "<img src=""" + FilterUrl(m.Groups(5).Value) + """ alt=""" + m.Groups(1).Value + """"
+        Dim c As String = "<img src=""" + FilterUrl(m.Groups(5).Value) + """ alt=""" + m.Groups(1).Value.Replace("""", "&quot;") + """"
         a = If(m.Groups(4).Value <> "", m.Groups(4).Value, If(Not IsNumeric(m.Groups(2).Value), m.Groups(2).Value, ""))
         If IsNumeric(m.Groups(2).Value) Then
             c = c + " width=""" + m.Groups(2).Value + """"

@@ -15,13 +15,15 @@ Public Class Upload
     End Function
     Public Shared Function Up(ByVal MyFile As System.Web.HttpPostedFile, ByVal RanNum As String) As String
         Dim MyFileName As String = Up(MyFile, RanNum, "", "jpg|jpeg|bmp|gif|png|swf|avi|wmv|avi|wma|mp3|mid")
-        AddShuiYinPic(HttpContext.Current.Server.MapPath(UpFolder & MyFileName))
+        If MyFileName.EndsWith(".jpg") Then AddShuiYinPic(HttpContext.Current.Server.MapPath(UpFolder & MyFileName))
         Return MyFileName
     End Function
     Private Shared Function Up(ByVal MyFile As System.Web.HttpPostedFile, ByVal RanNum As String, ByVal Type As String, ByVal AllowType As String) As String
         If RanNum.Length < 14 OrElse RanNum.Length > 18 Then Throw New Exception("随机码错误")
         If MyFile.FileName.Length = 0 Then Throw New Exception("请上传文件")
-        Dim fileNewName As String = GetRanNum() & ".jpg"
+        ' Pictures are kept as .jpg; other allowed files (audio, video, flash) keep their own type.
+        Dim IsImage As Boolean = ReTest(MyFile.FileName, "\.(jpg|jpeg|bmp|gif|png)$")
+        Dim fileNewName As String = GetRanNum() & If(IsImage, ".jpg", LCase(Mid(MyFile.FileName, InStrRev(MyFile.FileName, "."))))
         Type = Type.ToLower
         Dim ImgMx As Single, ImgMn As Single, ImgSmx As Single, ImgSmn As Single
         Select Case Type
@@ -41,10 +43,13 @@ Public Class Upload
         Dim MapPathImg As String = HttpContext.Current.Server.MapPath(UpFolder)
         If Directory.Exists(MapPathImg & FloderName) = False Then Directory.CreateDirectory(MapPathImg & FloderName)
         MyFile.SaveAs(MapPathImg & FloderName & "\" & fileNewName)
-        Dim myImage As System.Drawing.Image = System.Drawing.Image.FromFile(MapPathImg & FloderName & "/" & fileNewName)
-        Dim iWidth As Single = myImage.Width
-        Dim iHeight As Single = myImage.Height
-        myImage.Dispose()
+        Dim myImage As System.Drawing.Image = Nothing, iWidth, iHeight As Single
+        If IsImage Then
+            myImage = System.Drawing.Image.FromFile(MapPathImg & FloderName & "/" & fileNewName)
+            iWidth = myImage.Width
+            iHeight = myImage.Height
+            myImage.Dispose()
+        End If
         If ImgSmx > 0 AndAlso ImgSmn > 0 AndAlso (iWidth < ImgSmx OrElse iHeight < ImgSmn) Then
             myImage.Dispose()
             If IO.File.Exists(MapPathImg & FloderName & "\" & fileNewName) Then File.Delete(MapPathImg & FloderName & "\" & fileNewName)
@@ -99,6 +104,8 @@ Public Class Upload
 
         g.DrawString(shuiYinWord, f, b, 15, 15)
         g.Dispose()
+        f.Dispose()
+        b.Dispose()
 
         image.Save(Path_sy)
         image.Dispose()
@@ -112,6 +119,7 @@ Public Class Upload
         iLeft = Val(UpSet(0))
         iTop = Val(UpSet(1))
         iTopFile = HttpContext.Current.Server.MapPath(WebPath & UpSet(2))
+        If File.Exists(iTopFile) = False Then Exit Sub
         bottomImg = System.Drawing.Image.FromFile(Path)
         topImg = System.Drawing.Image.FromFile(iTopFile)
         If iLeft < 1 OrElse iTop < 1 OrElse iLeft > bottomImg.Width OrElse iTop > bottomImg.Height OrElse topImg.Height > bottomImg.Height OrElse topImg.Width > bottomImg.Width OrElse File.Exists(iTopFile) = False Then
@@ -239,16 +247,19 @@ Public Class Upload
         Picstr = "," & Picstr & ","
         FileStr = "" : delid = ""
         myReader = DbHelper.ExecuteReader(CommandType.Text, "Select F_ID,F_Name From [" & TablePrefix & "UpFile] Where F_RanNum = '" & Replace(RanNum, "'", "''") & "'")
-        While myReader.Read
-            If InStr(Picstr, "," & myReader("F_Name") & ",") = 0 Then
-                delid = delid & "," & myReader("F_ID")
-                Dim mapPath As String = HttpContext.Current.Server.MapPath(UpFolder & myReader("F_Name"))
-                If IO.File.Exists(mapPath) Then IO.File.Delete(mapPath)
-            Else
-                FileStr = FileStr & "," & myReader("F_Name")
-            End If
-        End While
-        myReader.Close()
+        Try
+            While myReader.Read
+                If InStr(Picstr, "," & myReader("F_Name") & ",") = 0 Then
+                    delid = delid & "," & myReader("F_ID")
+                    Dim mapPath As String = HttpContext.Current.Server.MapPath(UpFolder & myReader("F_Name"))
+                    If IO.File.Exists(mapPath) Then IO.File.Delete(mapPath)
+                Else
+                    FileStr = FileStr & "," & myReader("F_Name")
+                End If
+            End While
+        Finally
+            myReader.Close()
+        End Try
         If delid <> "" Then DbHelper.ExecuteNonQuery("Delete From [" & TablePrefix & "UpFile] Where F_ID in (" & Mid(delid, 2) & ")")
         DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "UpFile] Set F_Dy=1 Where F_RanNum = '" & Replace(RanNum, "'", "''") & "'")
         If FileStr <> "" Then FileStr = Mid(FileStr, 2)

@@ -26,12 +26,12 @@ Public Class Admin_AboutList
                 Context.Response.Write("<script>location='Admin_AboutList.aspx';</script>")
                 Context.Response.End()
             End If
-            ' Val makes ThisID numeric, so the filter holds only digits; id 0 lists the rows whose
-            ' A_PId is 0.
-            ThisID = Val(Request.QueryString("id"))
-            Where = "A_PId=" & ThisID
-            BrisaViaPage.RecordCount = AboutData.Count(Where)
         End If
+        ' Val makes ThisID numeric, so the filter holds only digits; id 0 lists the rows whose
+        ' A_PId is 0. It is set on every request, as BindData needs it.
+        ThisID = Val(Request.QueryString("id"))
+        Where = "A_PId=" & ThisID
+        BrisaViaPage.RecordCount = AboutData.Count(Where)
     End Sub
 
     Public Sub BindData(ByVal sender As Object, ByVal e As EventArgs)

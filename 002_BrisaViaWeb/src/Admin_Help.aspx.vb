@@ -59,6 +59,7 @@ Public Class Admin_Help
     ''' Button1 Click
     ''' </summary>
     Protected Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click
+        Admin.CheckPermissions(If(ThisID > 0, "34", "33"))
         Dim U_Title As String, U_CategoryId As Integer, U_Url As String, U_Text As String
 
         U_Title = StringExt.FilterStr(H_Title.Text, False)

@@ -180,6 +180,7 @@ Partial Class Admin_Hotel
     ''' reached through Me.
     ''' </summary>
     Protected Sub Button1_Click(sender As Object, e As System.EventArgs) Handles Button1.Click
+        Admin.CheckPermissions(If(ThisID > 0, "9", "8"))
         Dim H_Name As String, H_CityId As Integer, H_CityName As String = "", H_CategoryId As Integer, H_CategoryName As String = "",
         H_Text As String, H_BrandId As Integer, H_BrandName As String = "", H_BrandEn As String = "",
         H_Video As String, H_OrderId As Integer, sRanNum As String

@@ -47,6 +47,7 @@ Partial Public Class Admin_HotelReviews
 
             Me.Repeater.DataSource = Procedure.DataList("Select P_ID,P_Title,P_Pic,P_Preview From [" & StringExt.TablePrefix & "HotelPic] Where P_O_ID=" & ThisID, 0)
             Me.Repeater.DataBind()
+            CType(Me.Repeater.DataSource, SqlClient.SqlDataReader).Close()
         End If
     End Sub
 

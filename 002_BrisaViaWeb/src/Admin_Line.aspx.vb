@@ -89,6 +89,7 @@ Partial Public Class Admin_Line
     End Sub
 
     Protected Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click
+        Admin.CheckPermissions(If(ThisID > 0, "28", "27"))
         Dim L_RanNum As String
         ' In edit mode the RanNum comes from the stored row, so the posted hidden field cannot
         ' change it.

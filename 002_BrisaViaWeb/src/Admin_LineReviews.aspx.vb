@@ -50,6 +50,7 @@ Partial Class Admin_LineReviews
 
             Repeater.DataSource = Procedure.DataList("Select P_ID,P_Title,P_Pic,P_Preview From [" & StringExt.TablePrefix & "LinePic] Where P_O_ID=" & ThisID, 0)
             Repeater.DataBind()
+            CType(Repeater.DataSource, SqlClient.SqlDataReader).Close()
 
         End If
 

@@ -46,6 +46,7 @@ Partial Class Admin_Link
     End Sub
 
     Protected Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click
+        Admin.CheckPermissions(If(ThisID > 0, "37", "36"))
         Dim L_Type As Integer = IIf(Val(Me.L_Type.SelectedValue) = 0, 0, 1)
         Dim L_Name As String = StringExt.FilterStr(Me.L_Name.Text, False)
         Dim L_Url As String = StringExt.FilterStr(Me.L_Url.Text, False)

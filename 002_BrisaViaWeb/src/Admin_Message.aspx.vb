@@ -60,6 +60,7 @@ Partial Class Admin_Message
     End Sub
 
     Protected Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click
+        Admin.CheckPermissions(If(ThisId > 0, "64", "63"))
         Dim Text As String = FilterStr(M_Text.Text, True)
         Dim Title As String = FilterStr(M_Title.Text, False)
         If Title = "" Then

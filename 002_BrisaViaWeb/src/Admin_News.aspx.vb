@@ -51,6 +51,7 @@ Partial Public Class Admin_News
     End Sub
 
     Protected Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
+        Admin.CheckPermissions(If(ThisID > 0, "5", "4"))
         Dim ThisU As Integer
         Dim ThisR, ThisO, ThisPath, ThisPic, ThisTitle, ThisShuoming, ThisUrl, ThisText As String
         If ThisID > 0 Then '判断是修改还是添加

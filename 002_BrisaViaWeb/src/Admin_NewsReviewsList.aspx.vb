@@ -18,7 +18,7 @@ Public Class Admin_NewsReviewsList
         Dim U_Id As Integer = CInt(Val(Request.QueryString("Uid")))
         Dim N_Id As Integer = CInt(Val(Request.QueryString("Nid")))
         If U_Id > 1 Then Where = " And R_UserId=" & U_Id
-        If N_Id > 0 Then Where = " And R_NewsId=" & N_Id
+        If N_Id > 0 Then Where &= " And R_NewsId=" & N_Id
         ' Mid(Where, 6) drops the leading " And " for Count. BindData instead appends Where as it
         ' is, after its join condition.
         BrisaViaPage.RecordCount = NewsReviews.Count(CStr(IIf(Where <> "", Mid(Where, 6), "")))

@@ -93,6 +93,7 @@ Partial Public Class Admin_Room
 
 
     Protected Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click
+        Admin.CheckPermissions(If(ThisID > 0, "19", "18"))
         ' RoomData quotes the texts itself, so they are only trimmed here.
         Dim strName As String = Trim(R_Name.Text)
         Dim intRackRate As Integer = Val(R_RackRate.Text)

@@ -24,10 +24,9 @@ Partial Public Class Admin_RoomList
 
         If ThisAct = "del" Then
             Admin.CheckPermissions("20")
-            ' Del reads the room ids from QueryString R_ID; the hotel's price range is then
-            ' recounted from the rooms left.
+            ' Del reads the room ids from QueryString R_ID and recounts the hotel's price range
+            ' from the rooms left.
             RoomData.Del()
-            RoomData.UpDateHotelPrice(ThisID)
             Response.Write("<script>location='?ID=" & ThisID & "';</script>")
             Response.End()
         ElseIf ThisAct = "edit" Then

@@ -86,6 +86,7 @@ Partial Public Class Admin_Scenery
     ''' to the list.
     ''' </summary>
     Protected Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click
+        Admin.CheckPermissions(If(ThisID > 0, "22", "21"))
         Dim i As Integer
         Dim Name As String = FilterStr(S_Name.Text, False)
         Dim CityID As Integer = Val(S_CityID.SelectedValue), Ip As String = ""

@@ -46,6 +46,7 @@ Partial Class Admin_SceneryReviews
 
             Repeater.DataSource = Procedure.DataList("Select P_ID,P_Title,P_Pic,P_Preview From [" & StringExt.TablePrefix & "SceneryPic] Where P_O_ID=" & ThisID, 0)
             Repeater.DataBind()
+            CType(Repeater.DataSource, SqlClient.SqlDataReader).Close()
         End If
     End Sub
 

@@ -50,7 +50,7 @@ Partial Public Class Admin_Template
         ' Path must be either a folder path of word segments, such as "css/img", or such a path
         ' ending in an extension, such as "css/site.css". Anything else resets to the template
         ' root.
-        If Path <> "" AndAlso (Not Path.ReTest("^(\/?[\w]+)+\.([a-zA-z]+)$")) AndAlso (Not Path.ReTest("^(\/?[\w]+)+$")) Then
+        If Path <> "" AndAlso (Not Path.ReTest("^(\/?[\w]+)+\.([a-zA-Z]+)$")) AndAlso (Not Path.ReTest("^(\/?[\w]+)+$")) Then
             Path = ""
         End If
         ' One leading and one trailing slash are stripped so Path joins as Folder + "/" + Path.

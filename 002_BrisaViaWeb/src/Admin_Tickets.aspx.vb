@@ -83,6 +83,7 @@ Partial Public Class Admin_Tickets
 
 
     Protected Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click
+        Admin.CheckPermissions(If(ThisID > 0, "25", "24"))
         Dim strName As String = StringExt.FilterStr(T_Name.Text, False)
         ' Val returns a Double that is rounded to Integer, so "12.6" is stored as 13.
         Dim intRackRate As Integer = Val(T_RackRate.Text)

@@ -160,7 +160,7 @@ Partial Class Admin_Sysset
 		' Any value below 2 is stored as 1. Threshold 9 is then pushed above threshold 10, so 0
 		' and 1 become 1 and 2.
 		If Val(HotelReviews_10.Text)<2 Then HotelReviews_10.Text=1
-		If Val(HotelReviews_9.Text) <= HotelReviews_10.Text Then HotelReviews_9.Text = HotelReviews_10.Text + 1
+		If Val(HotelReviews_9.Text) <= Val(HotelReviews_10.Text) Then HotelReviews_9.Text = Val(HotelReviews_10.Text) + 1
 		' Stored counts are recalculated only when either threshold differs from the cached one.
 		' The cache must be read here, before the Write below replaces it.
 		If Not (Val(HotelReviews_9.Text) = Val(WebCache.Sys.Read("HotelReviews")(9)) AndAlso Val(HotelReviews_10.Text) = Val(WebCache.Sys.Read("HotelReviews")(10))) Then
@@ -185,7 +185,7 @@ Partial Class Admin_Sysset
         Next
 		If Reviews<>"" Then Reviews = Reviews.Substring (1)
 		If Val(SceneryReviews_10.Text)<2 Then SceneryReviews_10.Text=1
-		If Val(SceneryReviews_9.Text) <= SceneryReviews_10.Text Then SceneryReviews_9.Text = SceneryReviews_10.Text + 1
+		If Val(SceneryReviews_9.Text) <= Val(SceneryReviews_10.Text) Then SceneryReviews_9.Text = Val(SceneryReviews_10.Text) + 1
 		If Not (Val(SceneryReviews_9.Text) = Val(WebCache.Sys.Read("SceneryReviews")(9)) AndAlso Val(SceneryReviews_10.Text) = Val(WebCache.Sys.Read("SceneryReviews")(10))) Then
 			' Same recount as for hotels, with all three updates in one batch.
 			DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "Scenery] Set S_Reviewss=(Select COUNT(*) From [" & StringExt.TablePrefix & "SceneryOrder] Where O_SceneryID=S_ID And O_Mark=5);UpDate [" & StringExt.TablePrefix & "Scenery] Set S_HaoPing=(Select COUNT(O_ID) From [" & StringExt.TablePrefix & "SceneryOrder] Where O_SceneryID=S_ID And O_Mark=5 And O_R_Count>" & Val(SceneryReviews_9.Text) - 1 & "),S_ZhongPing=(Select COUNT(O_ID) From [" & StringExt.TablePrefix & "SceneryOrder] Where O_SceneryID=S_ID And O_Mark=5 And O_R_Count>" & Val(SceneryReviews_10.Text) - 1 & " And O_R_Count<" & Val(SceneryReviews_9.Text) & ") Where S_Reviewss>0;UpDate [" & StringExt.TablePrefix & "Scenery] Set S_ChaPing=S_Reviewss-S_HaoPing-S_ZhongPing Where S_Reviewss>0")
@@ -201,7 +201,7 @@ Partial Class Admin_Sysset
         Next
 		If Reviews<>"" Then Reviews = Reviews.Substring (1)
 		If Val(LineReviews_10.Text)<2 Then LineReviews_10.Text=1
-		If Val(LineReviews_9.Text) <= LineReviews_10.Text Then LineReviews_9.Text = LineReviews_10.Text + 1
+		If Val(LineReviews_9.Text) <= Val(LineReviews_10.Text) Then LineReviews_9.Text = Val(LineReviews_10.Text) + 1
 		If Not (Val(LineReviews_9.Text) = Val(WebCache.Sys.Read("LineReviews")(9)) AndAlso Val(LineReviews_10.Text) = Val(WebCache.Sys.Read("LineReviews")(10))) Then
 			' Same recount as for hotels, with all three updates in one batch.
 			DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "Line] Set L_Reviewss=(Select COUNT(*) From [" & StringExt.TablePrefix & "LineOrder] Where O_LineID=L_ID And O_Mark=5);UpDate [" & StringExt.TablePrefix & "Line] Set L_HaoPing=(Select COUNT(O_ID) From [" & StringExt.TablePrefix & "LineOrder] Where O_LineID=L_ID And O_Mark=5 And O_R_Count>" & Val(LineReviews_9.Text) - 1 & "),L_ZhongPing=(Select COUNT(O_ID) From [" & StringExt.TablePrefix & "LineOrder] Where O_LineID=L_ID And O_Mark=5 And O_R_Count>" & Val(LineReviews_10.Text) - 1 & " And O_R_Count<" & Val(LineReviews_9.Text) & ") Where L_Reviewss>0;UpDate [" & StringExt.TablePrefix & "Line] Set L_ChaPing=L_Reviewss-L_HaoPing-L_ZhongPing Where L_Reviewss>0")

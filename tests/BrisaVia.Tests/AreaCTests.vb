@@ -121,11 +121,14 @@ Public Class AreaCTests
         Dim Before As Dictionary(Of String, String) = FormFields(B.Get("Admin_Sysset.aspx"))
         Dim Changed As New Dictionary(Of String, String)(Before)
         Changed("LineReviews_6") = "3|x|0|5" : Changed("LineReviews_9") = "0" : Changed("LineReviews_10") = "0"
+        Changed("HotelReviews_9") = "2" : Changed("HotelReviews_10") = "3 分"
         Try
             SaveSettings(B, Changed)
             Dim Stored() As String = Field("Select S_LineReviews From [BV_Sysset]").Split("§"c)
             Assert.Equal(11, Stored.Length)
             Assert.Equal({"3|5", "2", "1"}, {Stored(6), Stored(9), Stored(10)})
+            Stored = Field("Select S_HotelReviews From [BV_Sysset]").Split("§"c)
+            Assert.Equal({"4", "3"}, {Stored(9), Stored(10)})
         Finally
             SaveSettings(B, Before)
         End Try

@@ -107,6 +107,13 @@ Public Class AreaDTests
         ' Saved again unchanged from the edit form, the text stays as it was.
         Assert.Equal("It's&nbsp;&nbsp;easy<hr />end", Field("Select H_Text From [BV_Help] Where H_ID=" & Id))
         Assert.Equal(CatB, Field("Select H_CategoryId From [BV_Help] Where H_ID=" & Id))
+        ' An administrator who may only add articles is refused an edit posted back from the form.
+        Dim Adder As String = "d" & Tag()
+        B.Post("Admin_Admin.aspx", B.Get("Admin_Admin.aspx"), "UserName", Adder, "UserPass", "pw", "oPass", "pw", "Permissions", "33", "Button1", "提交")
+        Dim AddOnly As New Browser() : AddOnly.SignInAdmin(Adder, "pw")
+        Assert.Contains("权限不足", AddOnly.Post("Admin_Help.aspx?ID=" & Id, AddOnly.Get("Admin_Help.aspx"), "H_Title", T & "改", "H_CategoryId", Cat, "H_Text", "x", "Button1", "保存"))
+        Assert.Equal(T & "支付", Field("Select H_Title From [BV_Help] Where H_ID=" & Id))
+        B.Get("Admin_AdminList.aspx?act=del&ID=" & Field("Select A_ID From [BV_Admin] Where A_UserName='" & Adder & "'"))
         B.Get("Admin_HelpList.aspx?act=del&H_ID=" & Id)
         Assert.Equal("0", Field("Select Count(*) From [BV_Help] Where H_ID=" & Id))
         ' Deleting a category deletes the articles filed under it.
@@ -117,12 +124,19 @@ Public Class AreaDTests
     End Sub
 
     <Fact>
+    Public Sub AnImagesAltTextKeepsItsQuotesInsideTheAttribute()
+        Assert.Equal("<img src=""/a.jpg"" alt=""say &quot;hi&quot;"" />", Ubb.ubb2html("[img=say ""hi""]/a.jpg[/img]"))
+    End Sub
+
+    <Fact>
     Public Sub TextAndLogoLinksAreAddedSearchedEditedAndDeleted()
         Dim B As New Browser() : B.SignInAdmin()
         Dim N As String = NewName("友链")
         Dim Html As String = B.Get("Admin_Link.aspx?T=0")
         Assert.Contains("非法提交", B.Post("Admin_Link.aspx?T=0", Html, "L_Name", N, "L_Type", "0", "L_Url", "example.com", "Button1", "保存"))
-        B.Post("Admin_Link.aspx?T=0", Html, "L_Name", N & "文字", "L_Type", "0", "L_Url", "http://example.com/a", "Button1", "保存")
+        B.Post("Admin_Link.aspx?T=0", Html, "L_Name", N & "文字", "L_Type", "0", "L_Url", "http://example.com/a?x=1&y=2", "Button1", "保存")
+        ' The site's cache file of text links stays well-formed XML with the "&" of the address.
+        Assert.Contains("http://example.com/a?x=1&y=2", XDocument.Parse(B.Get("Sys/Resource/Cache/textlink.xml")).Root.ToString(SaveOptions.DisableFormatting).Replace("&amp;", "&"))
         Html = B.Get("Admin_Link.aspx?T=1")
         Dim RanNum As String = Regex.Match(Html, "name=""RanNum""[^>]*value=""(\d+)""").Groups(1).Value
         Dim Logo As String = UploadPicture(B, RanNum, 0)
@@ -137,6 +151,7 @@ Public Class AreaDTests
         Assert.Contains(N & "文字", B.Get("Admin_TextLinkList.aspx?Key=" & Uri.EscapeDataString(N)))
         B.Post("Admin_TextLinkList.aspx?act=edit", "", "L_ID", TextId, "L_Name_" & TextId, N & "改名", "L_Url_" & TextId, "http://example.com/c", "L_OrderID_" & TextId, "9")
         Assert.Equal(N & "改名|http://example.com/c|9", Row("Select L_Name,L_Url,L_OrderId From [BV_Link] Where L_ID=" & TextId))
+        Assert.Contains(N & "改名", B.Get("Sys/Resource/Cache/textlink.xml"))
         B.Get("Admin_TextLinkList.aspx?act=del&L_ID=" & TextId)
         B.Get("Admin_PicLinkList.aspx?act=del&L_ID=" & PicId)
         Assert.Equal("0", Field("Select Count(*) From [BV_Link] Where L_ID In (" & TextId & "," & PicId & ")"))

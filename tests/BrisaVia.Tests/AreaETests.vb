@@ -204,7 +204,26 @@ Public Class AreaETests
             Using Pic As New Bitmap(SiteFile(Msg))
                 Assert.True(Pic.GetPixel(384, 286).B < 180 AndAlso Pic.GetPixel(20, 20).B > 190)
             End Using
+            ' A sound file, also allowed, keeps its own type.
+            Dim Sound As String = Client.PostAsync(Browser.BaseUrl & "Admin_Upload1.ashx?r=" & RanNum, New MultipartFormDataContent() From {{New ByteArrayContent({73, 68, 51, 3}), "file", "a.mp3"}}).Result.Content.ReadAsStringAsync().Result
+            Assert.True(IO.File.Exists(SiteFile(Regex.Match(Sound, "^\{'err':'','msg':'/UpFile/([^']+\.mp3)'\}$").Groups(1).Value)), Sound)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub APictureStaysAsItIsWhenTheWatermarkFileIsMissing()
+        InProcess.NewRequest()
+        Dim Key As String = System.Configuration.ConfigurationManager.AppSettings("TECacheName") & "_sys_upset"
+        Dim Path As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, U() & ".jpg"), Bytes() As Byte = Picture(400, 300)
+        IO.File.WriteAllBytes(Path, Bytes)
+        Try
+            Web.HttpContext.Current.Cache(Key) = {"10", "10", "Sys/Images/" & U() & ".png", "3", "0", "0", "90", "0"}
+            Global.BrisaVia.BLL.Upload.AddShuiYinPic(Path)
+            Assert.Equal(Bytes, IO.File.ReadAllBytes(Path))
+        Finally
+            Web.HttpContext.Current.Cache.Remove(Key)
+            IO.File.Delete(Path)
+        End Try
     End Sub
 
     <Fact>

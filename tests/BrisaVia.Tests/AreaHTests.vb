@@ -143,6 +143,8 @@ Public Class AreaHTests
         B.Get("Admin_NewsReviewsList.aspx?act=del&ID=" & R1)
         Html = B.Get("Admin_NewsReviewsList.aspx?Nid=" & N)
         Assert.DoesNotContain("r1" & G, Html) : Assert.Contains("r2" & G, Html)
+        ' Both filters apply together: another member wrote none of this article's comments.
+        Assert.DoesNotContain("r2" & G, B.Get("Admin_NewsReviewsList.aspx?Uid=999999&Nid=" & N))
         B.Get("Admin_NewsList.aspx?act=del&N_ID=" & N)
         Assert.Equal("0", Field("Select Count(*) From [BV_NewsReviews] Where R_ID=" & R2))
     End Sub
@@ -159,6 +161,9 @@ Public Class AreaHTests
         Dim Html As String = B.Get("Admin_LabelList.aspx?Key=" & G)
         Assert.Contains("value=""h2a" & G & """", Html) : Assert.Contains("value=""h2b" & G & """", Html)
         B.Post("Admin_LabelList.aspx?act=edit", "", "L_ID", A, "L_Name_" & A, "h2c" & G, "L_Title_" & A, "丙")
+        ' A name another label holds is refused.
+        B.Post("Admin_LabelList.aspx?act=edit", "", "L_ID", Bb, "L_Name_" & Bb, "h2c" & G, "L_Title_" & Bb, "乙")
+        Assert.Equal("h2b" & G, Field("Select L_Name From [BV_Label] Where L_ID=" & Bb))
         Html = B.Get("Admin_LabelEdit.aspx?ID=" & A)
         Assert.Contains("value=""h2c" & G & """", Html) : Assert.Contains("&lt;b&gt;甲&lt;/b&gt;", Html)
         B.Post("Admin_LabelEdit.aspx?ID=" & A, Html, "L_Name", "h2c" & G, "L_Title", "丙", "L_Text", "<i>丙</i>", "Button1", "保存")
@@ -313,6 +318,13 @@ Public Class AreaHTests
         Assert.Contains("If i_1 <> E_1 Then", Aspx)
         Assert.Contains("BrisaViaStr.Append(""错误标签"")", Aspx)
         Assert.DoesNotContain("brisavia:", Aspx)
+    End Sub
+
+    <Fact>
+    Public Sub APagerUsesItsOwnPageNumberAndALastLineOfTwoValuesStaysText()
+        Dim Aspx As String = OnTempSite(AddressOf GenerateWork, "Tail", "<brisavia:pager PageCount=""3"" PageID=""2""><prevpage>p</prevpage><nextpage>n</nextpage></brisavia:pager>" & vbCrLf & "{$1$} of {$3$}").Split(vbNullChar)(1)
+        Assert.Contains("IIf(PageID_1>1,", Aspx) : Assert.Contains("IIf(PageID_1<PageCount_1,", Aspx)
+        Assert.Contains("BrisaViaStr.Append("""" & 1 & "" of "" & 3 & """")", Aspx)
     End Sub
 
     <Fact>

@@ -38,7 +38,9 @@ Public Class AreaITests
     Public Sub BonusHistoryListsAMembersEntriesAndFiltersByType()
         Dim B As New Browser() : B.SignInAdmin()
         Dim Id As Integer = NewMember()
-        DbHelper.ExecuteNonQuery("Insert into [BV_BonusDetails] (B_UserId,B_Type,B_BonusCount) values (" & Id & ",7,123457)")
+        Dim Entry As Integer
+        DbHelper.ExecuteNonQuery(Entry, "Insert into [BV_BonusDetails] (B_UserId,B_Type,B_BonusCount) values (" & Id & ",7,123457)")
+        Assert.Equal(123457, CInt(BonusData.GetData(Entry, "B_BonusCount").Rows(0)(0)))
         DbHelper.ExecuteNonQuery("Insert into [BV_BonusDetails] (B_UserId,B_Type,B_BonusCount) values (" & Id & ",2,765432)")
         Dim Html As String = B.Get("Admin_UserDetails.aspx?Uid=" & Id)
         Assert.Contains("123457", Html) : Assert.Contains("765432", Html)

@@ -131,6 +131,12 @@ Public Class AreaJTests
         ' By mobile: the code the SMS gateway recorded.
         InProcess.NewRequest()
         Assert.Equal(Id, BLL.Member.ForgetPwdSend(1, Mobile))
+        ' While the code is pending, the e-mail is changed only with the account's password.
+        InProcess.NewRequest("ID=" & Id, "Email", "n" & Name & "@example.com", "Pass", "wrongpass")
+        Assert.Throws(Of BrisaViaException)(Sub() BLL.Member.ChangeEmail())
+        InProcess.NewRequest("ID=" & Id, "Email", "n" & Name & "@example.com", "Pass", "mailpass1")
+        BLL.Member.ChangeEmail()
+        Assert.Equal("n" & Name & "@example.com", Field("Select U_Email From [BV_User] Where U_ID=" & Id))
         Dim Code As String = Regex.Match(File.ReadAllLines(SmsGateway.Sms.OutboxFile).Last(Function(L) L.Contains(vbTab & Mobile & vbTab)), "(\d{6})$").Value
         Assert.Contains("请输入", B.Get("UserCenter/ForgetPwd.aspx?id=" & Id))
         Assert.Contains("验证码错误", B.Post("UserCenter/ForgetPwd.aspx?act=forget&id=" & Id, "", "Code", If(Code = "000000", "111111", "000000")))

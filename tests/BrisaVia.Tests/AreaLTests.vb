@@ -10,7 +10,7 @@ Public Class AreaLTests
     ''' <summary>Two spots in a new city, three tickets, a member and that member's two orders.</summary>
     Private Class Spots
         Public Tag, MemberName As String
-        Public City, Category, Level, Imp1, Imp2, A, B, A1, A2, B1, Order1, Order2 As Integer
+        Public City, Category, Level, Crowd, Imp1, Imp2, A, B, A1, A2, B1, Order1, Order2 As Integer
     End Class
 
     ' Made once per run: the whole suite may make only a few ticket orders (the order cap).
@@ -40,11 +40,13 @@ Public Class AreaLTests
         S.City = AddCategory(Admin, "Admin_City.aspx", "City", "景城" & S.Tag)
         S.Category = AddCategory(Admin, "Admin_SceneryCategory.aspx", "OtherCategory", "山水" & S.Tag)
         S.Level = AddCategory(Admin, "Admin_SceneryLevel.aspx", "OtherCategory", "五A" & S.Tag)
+        S.Crowd = AddCategory(Admin, "Admin_SceneryFitCrowd.aspx", "OtherCategory", "亲子" & S.Tag)
         S.Imp1 = AddCategory(Admin, "Admin_SceneryImpression.aspx", "OtherCategory", "壮观" & S.Tag)
         S.Imp2 = AddCategory(Admin, "Admin_SceneryImpression.aspx", "OtherCategory", "清静" & S.Tag)
         Dim Columns As String = "Insert into [BV_Scenery] (S_Name,S_Level,S_Category,S_CityID,S_Add,S_Text,S_TakeWay,S_BuyNotes) values ('"
         DbHelper.ExecuteNonQuery(S.A, Columns & "瀑布" & S.Tag & "'," & S.Level & ",'," & S.Category & ",'," & S.City & ",'山路1号','瀑布介绍','凭短信取票','儿童免票')")
         DbHelper.ExecuteNonQuery(S.B, Columns & "古镇" & S.Tag & "'," & S.Level & ",'," & S.Category & ",'," & S.City & ",'水街2号','古镇介绍','凭身份证取票','无')")
+        DbHelper.ExecuteNonQuery("UpDate [BV_Scenery] Set S_Fitcrowd='," & S.Crowd & ",' Where S_ID=" & S.A)
         S.A1 = AddTicket(Admin, S.A, "成人票" & S.Tag, 100, 80, 70, 5)
         S.A2 = AddTicket(Admin, S.A, "学生票" & S.Tag, 70, 60, 50, 2)
         S.B1 = AddTicket(Admin, S.B, "门票" & S.Tag, 40, 30, 25, 1)
@@ -70,6 +72,8 @@ Public Class AreaLTests
         Html = B.Get("Scenery/List.aspx?CID=" & S.City & "&TID=" & S.Category & "&l=" & S.Level & "&P2=50&o=2")
         Assert.DoesNotContain("Show.aspx?id=" & S.A & """", Html) : Assert.Contains("Show.aspx?id=" & S.B & """", Html)
         Assert.Contains("value=""" & S.City & """ selected>", Html)
+        Html = B.Get("Scenery/List.aspx?Key=" & S.Tag & "&f=" & S.Crowd)
+        Assert.Contains("Show.aspx?id=" & S.A & """", Html) : Assert.DoesNotContain("Show.aspx?id=" & S.B & """", Html)
         Html = B.Get("Scenery/Show.aspx?id=" & S.A)
         Assert.Contains("景城" & S.Tag, Html)
         Assert.Contains("Booking.aspx?Id=" & S.A1 & """", Html) : Assert.Contains("Booking.aspx?Id=" & S.A2 & """", Html)

@@ -167,11 +167,12 @@ Public Class AreaMTests
         For i As Integer = 2 To 8
             Kids.Add({"o_realname_" & i, "王小" & "一二三四五六七八"(i - 1), "o_sex_" & i, If(i Mod 2 = 0, "女", "?"), "o_ischildren_" & i, "1", "o_idcard_" & i, IdCard})
         Next
+        DbHelper.ExecuteNonQuery("UpDate [BV_Line] Set L_ChildrenBonus=10000 Where L_ID=" & Line)
         Dim Id As Integer = Book(Name, Line, Day, 1, 7, {Traveller(1, "王大", IdCard)}.Concat(Kids).ToArray())
         Assert.True(Id > 0)
         Dim Order As DataRow = LineOrder.GetData(Id, "O_FeesCount,O_BonusCount,O_Visitor").Rows(0)
         Assert.Equal(12000 + 7 * 9999, CInt(Order("O_FeesCount"))) ' the next day's special price doesn't apply
-        Assert.Equal(20 + 7 * 10, CInt(Order("O_BonusCount")))
+        Assert.Equal(20 + 7 * 10000, CInt(Order("O_BonusCount")))
         Dim Visitors() As String = Split(Order("O_Visitor"), "|")
         Assert.Equal(8, Visitors.Length)
         Assert.Equal("王大,男," & IdCard, Visitors(0))

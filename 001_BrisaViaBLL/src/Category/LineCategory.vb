@@ -29,7 +29,7 @@ Namespace Category
                         NewCategoryRow = CategoryTable.NewRow
                         NewCategoryRow("T_ID") = ID
                         NewCategoryRow("T_Pid") = PID
-                        NewCategoryRow("T_Path") = Path & ID
+                        NewCategoryRow("T_Path") = Path & ID & ","
                         NewCategoryRow("T_Name") = Name
                         NewCategoryRow("T_OrderId") = OrderID
                         NewCategoryRow("T_Top") = Top

@@ -36,7 +36,7 @@ Namespace Category
                     dr = dt.NewRow
                     dr("T_ID") = ID
                     dr("T_Pid") = PID
-                    dr("T_Path") = Path & ID
+                    dr("T_Path") = Path & ID & ","
                     dr("T_Name") = str
                     dr("T_OrderId") = Order
                     dt.Rows.Add(dr)
