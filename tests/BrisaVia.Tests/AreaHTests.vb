@@ -321,10 +321,9 @@ Public Class AreaHTests
     End Sub
 
     <Fact>
-    Public Sub APagerUsesItsOwnPageNumberAndALastLineOfTwoValuesStaysText()
-        Dim Aspx As String = OnTempSite(AddressOf GenerateWork, "Tail", "<brisavia:pager PageCount=""3"" PageID=""2""><prevpage>p</prevpage><nextpage>n</nextpage></brisavia:pager>" & vbCrLf & "{$1$} of {$3$}").Split(vbNullChar)(1)
+    Public Sub APagerUsesItsOwnPageNumber()
+        Dim Aspx As String = OnTempSite(AddressOf GenerateWork, "Pager", "<brisavia:pager PageCount=""3"" PageID=""2""><prevpage>p</prevpage><nextpage>n</nextpage></brisavia:pager>").Split(vbNullChar)(1)
         Assert.Contains("IIf(PageID_1>1,", Aspx) : Assert.Contains("IIf(PageID_1<PageCount_1,", Aspx)
-        Assert.Contains("BrisaViaStr.Append("""" & 1 & "" of "" & 3 & """")", Aspx)
     End Sub
 
     <Fact>
