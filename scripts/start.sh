@@ -6,7 +6,7 @@ set -e
 # Close inherited descriptors (e.g. a caller's lock file) so the servers don't keep them open.
 for fd in $(ls /proc/$$/fd); do [ "$fd" -gt 2 ] && eval "exec $fd>&-" 2>/dev/null; done
 ROOT=$(cd "$(dirname "$0")/.." && pwd)
-SITE=$ROOT/002_BrisaViaWeb/src
+SITE=$ROOT/BrisaViaWeb/src
 RUN=$ROOT/run
 PORT=${BV_PORT:-8080}
 FCGI_PORT=${BV_FCGI_PORT:-9000}

@@ -64,10 +64,10 @@ Public Class AreaETests
     ''' <summary>The site root, where the uploads are kept.</summary>
     Private Shared Function SiteFile(ByVal UpPath As String) As String
         Dim Dir As New IO.DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        While Not IO.Directory.Exists(IO.Path.Combine(Dir.FullName, "002_BrisaViaWeb"))
+        While Not IO.Directory.Exists(IO.Path.Combine(Dir.FullName, "BrisaViaWeb"))
             Dir = Dir.Parent
         End While
-        Return IO.Path.Combine(Dir.FullName, "002_BrisaViaWeb", "src", "UpFile", UpPath)
+        Return IO.Path.Combine(Dir.FullName, "BrisaViaWeb", "src", "UpFile", UpPath)
     End Function
 
     <Fact>
