@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Admin_Ad_Pic1.aspx.vb" Inherits="BrisaVia.Web.Admin_Ad_Pic" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Admin_Ad_Pic.aspx.vb" Inherits="BrisaVia.Web.Admin_Ad_Pic" %>
 <%@ Register Assembly="AspNetPager" Namespace="Wuqi.Webdiyer" TagPrefix="webdiyer" %>
 <!DOCTYPE html>
 <html>

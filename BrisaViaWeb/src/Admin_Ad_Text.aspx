@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Ad_Text.aspx.vb" Inherits="BrisaVia.Web.Admin_Ad_Text" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Admin_Ad_Text.aspx.vb" Inherits="BrisaVia.Web.Admin_Ad_Text" %>
 <%@ Register Assembly="AspNetPager" Namespace="Wuqi.Webdiyer" TagPrefix="webdiyer" %>
 <!DOCTYPE html>
 <html>

@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Admin.aspx.vb" Inherits="BrisaVia.Web.Admin_Admin" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Admin_Admin.aspx.vb" Inherits="BrisaVia.Web.Admin_Admin" %>
 <!DOCTYPE html>
 <html>
 <head><meta charset="utf-8" /><title>管理员</title></head>

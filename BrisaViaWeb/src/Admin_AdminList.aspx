@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="AdminList.aspx.vb" Inherits="BrisaVia.Web.Admin_AdminList" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Admin_AdminList.aspx.vb" Inherits="BrisaVia.Web.Admin_AdminList" %>
 <%@ Register Assembly="AspNetPager" Namespace="Wuqi.Webdiyer" TagPrefix="webdiyer" %>
 <!DOCTYPE html>
 <html>

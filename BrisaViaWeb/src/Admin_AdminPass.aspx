@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="AdminPass.aspx.vb" Inherits="BrisaVia.Web.Admin_AdminPass" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Admin_AdminPass.aspx.vb" Inherits="BrisaVia.Web.Admin_AdminPass" %>
 <!DOCTYPE html>
 <html>
 <head><meta charset="utf-8" /><title>修改密码</title></head>

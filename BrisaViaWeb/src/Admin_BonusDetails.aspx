@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="BonusDetails.aspx.vb" Inherits="BrisaVia.Web.Admin_BonusDetails" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Admin_BonusDetails.aspx.vb" Inherits="BrisaVia.Web.Admin_BonusDetails" %>
 <%@ Register Assembly="AspNetPager" Namespace="Wuqi.Webdiyer" TagPrefix="webdiyer" %>
 <!DOCTYPE html>
 <html>

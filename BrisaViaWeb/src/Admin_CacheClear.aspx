@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="CacheClear.aspx.vb" Inherits="BrisaVia.Web.Admin_CacheClear" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Admin_CacheClear.aspx.vb" Inherits="BrisaVia.Web.Admin_CacheClear" %>
 <!DOCTYPE html>
 <html>
 <head><meta charset="utf-8" /><title>清除缓存</title></head>

@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="City.aspx.vb" Inherits="BrisaVia.Web.Admin_City" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Admin_City.aspx.vb" Inherits="BrisaVia.Web.Admin_City" %>
 <!DOCTYPE html>
 <html>
 <head><meta charset="utf-8" /><title>城市管理</title></head>

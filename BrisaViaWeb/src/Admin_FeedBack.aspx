@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="FeedBack.aspx.vb" Inherits="BrisaVia.Web.Admin_FeedBack" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Admin_FeedBack.aspx.vb" Inherits="BrisaVia.Web.Admin_FeedBack" %>
 <%@ Register Assembly="AspNetPager" Namespace="Wuqi.Webdiyer" TagPrefix="webdiyer" %>
 <!DOCTYPE html>
 <html>

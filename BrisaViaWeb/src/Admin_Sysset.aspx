@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Sysset.aspx.vb" Inherits="BrisaVia.Web.Admin_Sysset" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Admin_Sysset.aspx.vb" Inherits="BrisaVia.Web.Admin_Sysset" %>
 <!DOCTYPE html>
 <html>
 <head><meta charset="utf-8" /><title>系统设置</title></head>
