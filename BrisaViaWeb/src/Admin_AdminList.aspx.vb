@@ -18,7 +18,7 @@ Public Class Admin_AdminList
         Dim TmpKey As String = StringExt.FilterStr(Request.QueryString("Key"), False)
         Key.Value = TmpKey
         If TmpKey <> "" Then Where = Where & " And A_UserName Like '%" & TmpKey.Replace("'", "''") & "%'"
-        BrisaViaPage.RecordCount = Convert.ToInt32(Admin.Count(Where))
+        BrisaViaPage.RecordCount = Admin.Count(Where)
     End Sub
 
     Public Sub BindData(ByVal sender As Object, ByVal e As System.EventArgs)

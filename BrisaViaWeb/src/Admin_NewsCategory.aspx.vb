@@ -4,7 +4,6 @@ Imports System.Web.UI.WebControls
 Imports System.Data
 Imports System.Data.OleDb
 Imports System.Data.SqlClient
-Imports BrisaVia.DbHelpers.DBUtility
 Imports BrisaVia.BLL
 Partial Public Class Admin_NewsCategory
     Inherits System.Web.UI.Page

@@ -31,7 +31,7 @@ Partial Public Class Admin_Template
             Case "edit"
                 ErrStr = TemplateData.Edit(ThisID, Request.Form("Edit_T_Name").FilterStr.Replace("&nbsp;", "").ToLower)
             Case "generate"
-                TemplateData.GenerateAll(Server.MapPath("" + WebPath + "Sys/Resource/Template/" + WebCache.Template.Folder + "/"))
+                TemplateData.GenerateAll(Server.MapPath(WebPath + "Sys/Resource/Template/" + WebCache.Template.Folder + "/"))
                 ErrStr = "生成完成"
         End Select
         If ErrStr <> "" Then js.Text = "<script language=""javascript"">alert('" + ErrStr + "');</script>"
@@ -56,7 +56,7 @@ Partial Public Class Admin_Template
         ' One leading and one trailing slash are stripped so Path joins as Folder + "/" + Path.
         If Path.StartsWith("/") Then Path = Mid(Path, 2)
         If Path.EndsWith("/") Then Path = Left(Path, Len(Path) - 1)
-        If Path <> "" AndAlso TemplateData.IsSysPath("" + WebPath + Path) Then '禁止访问系统文件夹
+        If Path <> "" AndAlso TemplateData.IsSysPath(WebPath + Path) Then '禁止访问系统文件夹
             Response.Write("<script language=""javascript"">alert('非法路径！');</script>")
             Response.End()
         End If
@@ -84,14 +84,14 @@ Partial Public Class Admin_Template
                 End If
         End Select
         '绑定文件数据
-        Dim CurPath As String = Server.MapPath("" + WebPath + "Sys/Resource/Template/" + Folder + "/" + Path)
+        Dim CurPath As String = Server.MapPath(WebPath + "Sys/Resource/Template/" + Folder + "/" + Path)
         ' A missing folder falls back to the template root, and addfile is skipped in that case.
         If Directory.Exists(CurPath) = False Then
             js.Text = "<script>alert('文件夹不存在！');</script>"
-            CurPath = Server.MapPath("" + WebPath + "Sys/Resource/Template/" + Folder + "")
+            CurPath = Server.MapPath(WebPath + "Sys/Resource/Template/" + Folder)
             Path = ""
         ElseIf act = "addfile" Then
-            ErrStr = TemplateData.AddFile(Request.Form("T_Name").FilterStr.Replace("&nbsp;", ""), "" + Folder + "/" + Path)
+            ErrStr = TemplateData.AddFile(Request.Form("T_Name").FilterStr.Replace("&nbsp;", ""), Folder + "/" + Path)
             If ErrStr <> "" Then js.Text = "<script language=""javascript"">alert('" + ErrStr + "');</script>"
         End If
         Dim RowNum As Integer
@@ -109,7 +109,7 @@ Partial Public Class Admin_Template
             RowNum += 1
             DR = DF.NewRow()
             DR("T_ID") = RowNum
-            DR("T_FilePath") = "" + Path + "/" + d.Name
+            DR("T_FilePath") = Path + "/" + d.Name
             DR("T_Name") = d.Name
             DR("T_Ext") = ""
             DF.Rows.Add(DR)
@@ -123,7 +123,7 @@ Partial Public Class Admin_Template
             RowNum += 1
             DR = DT.NewRow()
             DR("T_ID") = RowNum
-            DR("T_FilePath") = "" + Path + "/" + f.Name
+            DR("T_FilePath") = Path + "/" + f.Name
             ' "index.html" gives the name "index" and the extension ".html".
             DR("T_Name") = Left(f.Name, Len(f.Name) - Len(f.Extension))
             DR("T_Ext") = f.Extension.ToLower

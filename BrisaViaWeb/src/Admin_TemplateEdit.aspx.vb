@@ -65,7 +65,7 @@ Partial Class Admin_TemplateEdit
                     .Dispose()
                 End With
             Else
-                FileCopy(Server.MapPath("" + WebPath + "Sys/Resource/Template/" + Folder + Path), Server.MapPath("" + WebPath + Path))
+                FileCopy(Server.MapPath(WebPath + "Sys/Resource/Template/" + Folder + Path), Server.MapPath(WebPath + Path))
             End If
         End If
 

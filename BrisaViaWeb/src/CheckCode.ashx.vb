@@ -23,9 +23,9 @@ Public Class CheckCodeImage
         Using Bmp As New Bitmap(72, 26), G As Graphics = Graphics.FromImage(Bmp), Font As New Font(FontFamily.GenericSansSerif, 15, FontStyle.Bold, GraphicsUnit.Pixel)
             G.Clear(Color.White)
             For i As Integer = 0 To 5
-                G.DrawLine(Pens.LightGray, Rnd.Next(72), Rnd.Next(26), Rnd.Next(72), Rnd.Next(26))
+                G.DrawLine(Pens.LightGray, Rnd.Next(Bmp.Width), Rnd.Next(Bmp.Height), Rnd.Next(Bmp.Width), Rnd.Next(Bmp.Height))
             Next
-            For i As Integer = 0 To 3
+            For i As Integer = 0 To Code.Length - 1
                 G.DrawString(Code(i).ToString(), Font, Brushes.DarkBlue, 4 + i * 16, 3)
             Next
             context.Response.ContentType = "image/png"

@@ -1,5 +1,5 @@
 Imports System.Web.UI
-Imports BrisaVia.bll
+Imports BrisaVia.BLL
 Partial Public Class UploadPage
     Inherits System.Web.UI.Page
 
