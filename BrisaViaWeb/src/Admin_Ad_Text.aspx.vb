@@ -41,10 +41,10 @@ Public Class Admin_Ad_Text
 
     Public Sub BindData(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim dt As DataTable
-        Dim DataRow As DataRow
+        Dim row As DataRow
         dt = WebCache.Category.Read("AdText").Clone
-        For Each DataRow In WebCache.Category.Read("AdText").Select("A_OrderId>" & BrisaViaPage.PageSize * (BrisaViaPage.CurrentPageIndex - 1) & " And A_OrderId<" & BrisaViaPage.PageSize * BrisaViaPage.CurrentPageIndex + 1)
-            dt.ImportRow(DataRow)
+        For Each row In WebCache.Category.Read("AdText").Select("A_OrderId>" & BrisaViaPage.PageSize * (BrisaViaPage.CurrentPageIndex - 1) & " And A_OrderId<" & BrisaViaPage.PageSize * BrisaViaPage.CurrentPageIndex + 1)
+            dt.ImportRow(row)
         Next
         Repeater.DataSource = dt
         Repeater.DataBind()

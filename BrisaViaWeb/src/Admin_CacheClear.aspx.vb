@@ -5,13 +5,13 @@ Public Class Admin_CacheClear
     Protected WithEvents form1 As System.Web.UI.HtmlControls.HtmlForm
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        Dim CacheKey As DictionaryEntry
+        Dim Entry As DictionaryEntry
         Dim enu As IDictionaryEnumerator = Cache.GetEnumerator()
         While enu.MoveNext
-            CacheKey = enu.Current
-            If CacheKey.Key.ToString.StartsWith(ConfigurationManager.AppSettings("TECacheName")) Then
-                Cache.Remove(CacheKey.Key)
-                Response.Write(CacheKey.Key & "<br>")
+            Entry = enu.Current
+            If Entry.Key.ToString.StartsWith(ConfigurationManager.AppSettings("TECacheName")) Then
+                Cache.Remove(Entry.Key)
+                Response.Write(Entry.Key & "<br>")
             End If
         End While
     End Sub

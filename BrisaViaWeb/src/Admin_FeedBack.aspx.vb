@@ -20,12 +20,12 @@ Public Class Admin_FeedBack
         Type.SelectedValue = TypeStr
         KeyStr = StringExt.FilterStr(Request.QueryString("Key"), False)
         Key.Text = KeyStr
-        Dim Tmp As New System.Text.StringBuilder
-        If TypeStr <> "" Then Tmp.Append(" And F_Type='").Append(TypeStr.Replace("'", "''")).Append("'")
-        If KeyStr <> "" Then Tmp.Append(" And F_Text Like '%").Append(KeyStr.Replace("'", "''")).Append("%'")
-        If Tmp.ToString <> "" Then Tmp.Remove(0, 5)
-        Where = Tmp.ToString
-        Tmp = Nothing
+        Dim WhereSql As New System.Text.StringBuilder
+        If TypeStr <> "" Then WhereSql.Append(" And F_Type='").Append(TypeStr.Replace("'", "''")).Append("'")
+        If KeyStr <> "" Then WhereSql.Append(" And F_Text Like '%").Append(KeyStr.Replace("'", "''")).Append("%'")
+        If WhereSql.ToString <> "" Then WhereSql.Remove(0, 5)
+        Where = WhereSql.ToString
+        WhereSql = Nothing
         BrisaViaPage.RecordCount = FeedBack.Count(Where)
     End Sub
 

@@ -222,51 +222,51 @@ Partial Class Admin_Hotel
         ' Runs before the hotel is saved and uses the same random number that Add stores.
         Upload.UpdateUp(Upload.Extraction(sRanNum, H_Text), sRanNum)
 
-        Dim re1 As StringBuilder, re2 As StringBuilder, re3 As StringBuilder,
-                re4 As StringBuilder, re5 As StringBuilder
-        re1 = New StringBuilder
-        re2 = New StringBuilder
-        re3 = New StringBuilder
-        re4 = New StringBuilder
-        re5 = New StringBuilder
+        Dim SupportCards As StringBuilder, ServicesProject As StringBuilder, CateringServices As StringBuilder,
+                Entertainment As StringBuilder, Facility As StringBuilder
+        SupportCards = New StringBuilder
+        ServicesProject = New StringBuilder
+        CateringServices = New StringBuilder
+        Entertainment = New StringBuilder
+        Facility = New StringBuilder
 
         ' Each selected value gets a leading comma, and the first one is removed afterwards. For
         ' example, selected A and C give ",A,C", which becomes "A,C". With nothing selected the
         ' result is empty.
         For i As Integer = 0 To H_SupportCards.Items.Count - 1
             If H_SupportCards.Items(i).Selected = True Then
-                re1.Append(",").Append(H_SupportCards.Items(i).Value)
+                SupportCards.Append(",").Append(H_SupportCards.Items(i).Value)
             End If
         Next
-        If re1.ToString.Length > 0 Then re1.Remove(0, 1)
+        If SupportCards.ToString.Length > 0 Then SupportCards.Remove(0, 1)
 
         For i As Integer = 0 To H_ServicesProject.Items.Count - 1
             If H_ServicesProject.Items(i).Selected = True Then
-                re2.Append(",").Append(H_ServicesProject.Items(i).Value)
+                ServicesProject.Append(",").Append(H_ServicesProject.Items(i).Value)
             End If
         Next
-        If re2.ToString.Length > 0 Then re2.Remove(0, 1)
+        If ServicesProject.ToString.Length > 0 Then ServicesProject.Remove(0, 1)
 
         For i As Integer = 0 To H_CateringServices.Items.Count - 1
             If H_CateringServices.Items(i).Selected = True Then
-                re3.Append(",").Append(H_CateringServices.Items(i).Value)
+                CateringServices.Append(",").Append(H_CateringServices.Items(i).Value)
             End If
         Next
-        If re3.ToString.Length > 0 Then re3.Remove(0, 1)
+        If CateringServices.ToString.Length > 0 Then CateringServices.Remove(0, 1)
 
         For i As Integer = 0 To H_Entertainment.Items.Count - 1
             If H_Entertainment.Items(i).Selected = True Then
-                re4.Append(",").Append(H_Entertainment.Items(i).Value)
+                Entertainment.Append(",").Append(H_Entertainment.Items(i).Value)
             End If
         Next
-        If re4.ToString.Length > 0 Then re4.Remove(0, 1)
+        If Entertainment.ToString.Length > 0 Then Entertainment.Remove(0, 1)
 
         For i As Integer = 0 To H_Facility.Items.Count - 1
             If H_Facility.Items(i).Selected = True Then
-                re5.Append(",").Append(H_Facility.Items(i).Value)
+                Facility.Append(",").Append(H_Facility.Items(i).Value)
             End If
         Next
-        If re5.ToString.Length > 0 Then re5.Remove(0, 1)
+        If Facility.ToString.Length > 0 Then Facility.Remove(0, 1)
 
         ' UpDate and Add take their arguments by position. Add also takes sRanNum before H_Video,
         ' so keep both calls in the same order when adding a field.
@@ -274,29 +274,29 @@ Partial Class Admin_Hotel
             HotelData.UpDate(ThisID, H_Name, H_CityId, H_CategoryId, H_BrandId, H_BrandName, H_Text,
                              StringExt.FilterStr(Me.H_OpeningDate.Text, False), StringExt.FilterStr(Me.H_Add.Text, False), StringExt.FilterStr(Me.H_Nid.Value, False),
                              StringExt.FilterStr(Me.H_Traffic.Text, True), StringExt.FilterStr(Me.H_Environment.Text, True), StringExt.FilterStr(Me.H_Distance.Text, True), StringExt.FilterStr(Me.H_ContactWay.Text, False),
-                             StringExt.FilterStr(Me.H_Prompt.Text, True), re1.ToString, StringExt.FilterStr(Me.H_AdditionalServices.Text, True),
+                             StringExt.FilterStr(Me.H_Prompt.Text, True), SupportCards.ToString, StringExt.FilterStr(Me.H_AdditionalServices.Text, True),
                              IIf(Me.H_Restaurants.Checked = True, 1, 0), IIf(Me.H_Swimming.Checked = True, 1, 0), IIf(Me.H_Fitness.Checked = True, 1, 0),
                              IIf(Me.H_Airbus.Checked = True, 1, 0), IIf(Me.H_Internet.Checked = True, 1, 0), IIf(Me.H_Parking.Checked = True, 1, 0),
-                             re2.ToString, re3.ToString, re4.ToString, re5.ToString,
+                             ServicesProject.ToString, CateringServices.ToString, Entertainment.ToString, Facility.ToString,
                              IIf(Me.H_TJ.Checked = True, 1, 0), H_Video, H_OrderId
                          )
         Else
             HotelData.Add(H_Name, H_CityId, H_CategoryId, H_BrandId, H_BrandName, H_Text,
                           StringExt.FilterStr(Me.H_OpeningDate.Text, False), StringExt.FilterStr(Me.H_Add.Text, False), StringExt.FilterStr(Me.H_Nid.Value, False),
                           StringExt.FilterStr(Me.H_Traffic.Text, True), StringExt.FilterStr(Me.H_Environment.Text, True), StringExt.FilterStr(Me.H_Distance.Text, True), StringExt.FilterStr(Me.H_ContactWay.Text, False),
-                          StringExt.FilterStr(Me.H_Prompt.Text, True), re1.ToString, StringExt.FilterStr(Me.H_AdditionalServices.Text, True),
+                          StringExt.FilterStr(Me.H_Prompt.Text, True), SupportCards.ToString, StringExt.FilterStr(Me.H_AdditionalServices.Text, True),
                           IIf(Me.H_Restaurants.Checked = True, 1, 0), IIf(Me.H_Swimming.Checked = True, 1, 0), IIf(Me.H_Fitness.Checked = True, 1, 0),
                           IIf(Me.H_Airbus.Checked = True, 1, 0), IIf(Me.H_Internet.Checked = True, 1, 0), IIf(Me.H_Parking.Checked = True, 1, 0),
-                          re2.ToString, re3.ToString, re4.ToString, re5.ToString,
+                          ServicesProject.ToString, CateringServices.ToString, Entertainment.ToString, Facility.ToString,
                           IIf(Me.H_TJ.Checked = True, 1, 0), sRanNum, H_Video, H_OrderId
                          )
         End If
 
-        re1 = Nothing
-        re2 = Nothing
-        re3 = Nothing
-        re4 = Nothing
-        re5 = Nothing
+        SupportCards = Nothing
+        ServicesProject = Nothing
+        CateringServices = Nothing
+        Entertainment = Nothing
+        Facility = Nothing
 
         ' Returns to the hotel list after saving. Response.End stops any further output.
         Response.Write("<script>location='Admin_HotelList.aspx';</script>")

@@ -34,23 +34,23 @@ Partial Class Admin_HotelList
                 Response.End()
             ElseIf StringExt.FilterStr(Request.QueryString("act"), False) = "edit" Then
                 Admin.CheckPermissions("9")
-                Dim fhid() As String, id As Integer
+                Dim HotelIds() As String, i As Integer
                 Dim EditOrderId As Integer
-                Dim website As Integer
+                Dim HotelId As Integer
                 ' H_ID holds a comma-separated list of ids; spaces are removed before splitting.
                 ' For example "3, 7" gives "3" and "7", and the new order is read from H_OrderID_3
                 ' and H_OrderID_7.
-                fhid = Split(StringExt.FilterStr(Request.Form("H_ID"), False).Replace(" ", ""), ",")
-                For id = 0 To UBound(fhid)
-                    website = Val(fhid(id))
+                HotelIds = Split(StringExt.FilterStr(Request.Form("H_ID"), False).Replace(" ", ""), ",")
+                For i = 0 To UBound(HotelIds)
+                    HotelId = Val(HotelIds(i))
                     ' A missing or non-numeric order field gives Val = 0. A non-numeric id also
                     ' gives 0, and the check below skips it.
-                    EditOrderId = Val(Request.Form("H_OrderID_" & website))
-                    If website > 0 Then
-                        DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "Hotel] Set H_OrderID=" & EditOrderId & " Where H_ID=" & website)
+                    EditOrderId = Val(Request.Form("H_OrderID_" & HotelId))
+                    If HotelId > 0 Then
+                        DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "Hotel] Set H_OrderID=" & EditOrderId & " Where H_ID=" & HotelId)
                     End If
                 Next
-                fhid = Nothing
+                HotelIds = Nothing
 
                 Response.Write("<script language=""javascript"">location.href=""Admin_HotelList.aspx"";</script>")
                 Response.End()

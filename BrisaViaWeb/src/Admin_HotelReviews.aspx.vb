@@ -36,9 +36,9 @@ Partial Public Class Admin_HotelReviews
             Me.R_Impression.DataValueField = "T_id"
             Me.R_Impression.DataBind()
 
-            Dim tempstr As String = "," & dt.Rows(0)("O_R_Impression").ToString() & ","
+            Dim StoredImpressions As String = "," & dt.Rows(0)("O_R_Impression").ToString() & ","
             For Each item As ListItem In R_Impression.Items
-                If tempstr.IndexOf("," & item.Value & ",") <> -1 Then item.Selected = True
+                If StoredImpressions.IndexOf("," & item.Value & ",") <> -1 Then item.Selected = True
             Next
 
             Me.R_Text.Text = dt.Rows(0)("O_R_Text")
@@ -61,7 +61,7 @@ Partial Public Class Admin_HotelReviews
             Response.End()
         End If
 
-        Dim tempstr As String = "," & dt.Rows(0)("O_R_Impression").ToString & ","
+        Dim StoredImpressions As String = "," & dt.Rows(0)("O_R_Impression").ToString & ","
         dt.Clear()
 
         'Rating
@@ -74,7 +74,7 @@ Partial Public Class Admin_HotelReviews
         'Impression
         Dim R_Impression As String : R_Impression = ""
         For Each item As ListItem In Me.R_Impression.Items
-            If item.Selected AndAlso tempstr.IndexOf("," & item.Value & ",") > -1 Then R_Impression += "," & item.Value
+            If item.Selected AndAlso StoredImpressions.IndexOf("," & item.Value & ",") > -1 Then R_Impression += "," & item.Value
         Next
 
         If rating0 < 1 OrElse rating1 < 1 OrElse rating2 < 1 OrElse rating3 < 1 OrElse rating0 > 5 OrElse rating1 > 5 OrElse rating2 > 5 OrElse rating3 > 5 OrElse R_Text = "" OrElse R_Impression = "" Then

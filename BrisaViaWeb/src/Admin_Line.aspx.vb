@@ -115,7 +115,7 @@ Partial Public Class Admin_Line
         Dim L_ChildrenPrice As Integer = Val(Me.L_ChildrenPrice.Text)
         Dim L_TravelDays As Integer = Val(Me.L_TravelDays.SelectedValue)
         Dim StartDate As String = Trim(L_StartDate.Text)
-        Dim BQ As Integer = Val(L_OrderId.Text)
+        Dim OrderId As Integer = Val(L_OrderId.Text)
 
         ' A trailing comma is added so every item ends in one. Accepted forms are the literal
         ' 天天发团, month-days like "5-1,5-15", the characters 一 to 日 like "一,三", or days of the month
@@ -169,10 +169,10 @@ Partial Public Class Admin_Line
 
 
         If ThisID > 0 Then
-            LineData.UpDate(ThisID, L_Name, L_CategoryId, L_Tree, L_TopicsId.ToString, L_Price, L_ChildrenPrice, StartDate, L_SpecialPrice, StringExt.FilterStr(L_Traffic.Text, False), StringExt.FilterStr(L_EarlyBird.Text, False), L_TravelDays, L_Text.ToString, StringExt.FilterStr(Me.L_SpecialServices.Text, True), StringExt.FilterStr(Me.L_BookNotes.Text, True), StringExt.FilterStr(Me.L_Reminder.Text, True), StringExt.FilterStr(Me.L_FeeIncludes.Text, True), StringExt.FilterStr(Me.L_FeeNoIncludes.Text, True), StringExt.FilterStr(Me.L_OptionalActivities.Text, True), StringExt.FilterStr(Me.L_Shop.Text, True), IIf(Me.L_TJ.Checked = True, 1, 0), Val(L_Bonus.Text), Val(L_ChildrenBonus.Text), Val(L_RackRate.Text), BQ)
+            LineData.UpDate(ThisID, L_Name, L_CategoryId, L_Tree, L_TopicsId.ToString, L_Price, L_ChildrenPrice, StartDate, L_SpecialPrice, StringExt.FilterStr(L_Traffic.Text, False), StringExt.FilterStr(L_EarlyBird.Text, False), L_TravelDays, L_Text.ToString, StringExt.FilterStr(Me.L_SpecialServices.Text, True), StringExt.FilterStr(Me.L_BookNotes.Text, True), StringExt.FilterStr(Me.L_Reminder.Text, True), StringExt.FilterStr(Me.L_FeeIncludes.Text, True), StringExt.FilterStr(Me.L_FeeNoIncludes.Text, True), StringExt.FilterStr(Me.L_OptionalActivities.Text, True), StringExt.FilterStr(Me.L_Shop.Text, True), IIf(Me.L_TJ.Checked = True, 1, 0), Val(L_Bonus.Text), Val(L_ChildrenBonus.Text), Val(L_RackRate.Text), OrderId)
             Response.Write("<script>location='Admin_LineList.aspx';</script>")
         Else
-            LineData.Add(L_Name, L_CategoryId, L_Tree, L_TopicsId.ToString, L_Price, L_ChildrenPrice, StartDate, L_SpecialPrice, StringExt.FilterStr(L_Traffic.Text, False), StringExt.FilterStr(L_EarlyBird.Text, False), L_TravelDays, L_Text.ToString, StringExt.FilterStr(Me.L_SpecialServices.Text, True), StringExt.FilterStr(Me.L_BookNotes.Text, True), StringExt.FilterStr(Me.L_Reminder.Text, True), StringExt.FilterStr(Me.L_FeeIncludes.Text, True), StringExt.FilterStr(Me.L_FeeNoIncludes.Text, True), StringExt.FilterStr(Me.L_OptionalActivities.Text, True), StringExt.FilterStr(Me.L_Shop.Text, True), IIf(Me.L_TJ.Checked = True, 1, 0), L_RanNum, Val(L_Bonus.Text), Val(L_ChildrenBonus.Text), Val(L_RackRate.Text), BQ)
+            LineData.Add(L_Name, L_CategoryId, L_Tree, L_TopicsId.ToString, L_Price, L_ChildrenPrice, StartDate, L_SpecialPrice, StringExt.FilterStr(L_Traffic.Text, False), StringExt.FilterStr(L_EarlyBird.Text, False), L_TravelDays, L_Text.ToString, StringExt.FilterStr(Me.L_SpecialServices.Text, True), StringExt.FilterStr(Me.L_BookNotes.Text, True), StringExt.FilterStr(Me.L_Reminder.Text, True), StringExt.FilterStr(Me.L_FeeIncludes.Text, True), StringExt.FilterStr(Me.L_FeeNoIncludes.Text, True), StringExt.FilterStr(Me.L_OptionalActivities.Text, True), StringExt.FilterStr(Me.L_Shop.Text, True), IIf(Me.L_TJ.Checked = True, 1, 0), L_RanNum, Val(L_Bonus.Text), Val(L_ChildrenBonus.Text), Val(L_RackRate.Text), OrderId)
         End If
         L_Text = Nothing
         L_TopicsId = Nothing

@@ -2,7 +2,7 @@ Imports BrisaVia.BLL
 
 Partial Public Class Admin_LineOrder
     Inherits System.Web.UI.Page
-    Dim SId, UId As Integer, Where As String = ""
+    Dim LineId, UId As Integer, Where As String = ""
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If Admin.CheckLogin() = 0 Then
@@ -11,7 +11,7 @@ Partial Public Class Admin_LineOrder
         End If
         Admin.CheckPermissions("56,57")
         ' UId from the query string may be replaced below when a member name is searched.
-        SId = Val(Request.QueryString("SId"))
+        LineId = Val(Request.QueryString("SId"))
         UId = Val(Request.QueryString("UId"))
         ' Unlike the other pages, the delete does not end the request; the list is still rendered
         ' afterwards.
@@ -33,7 +33,7 @@ Partial Public Class Admin_LineOrder
         End If
         Me.T.SelectedValue = T
         Me.Key.Text = Key
-        If SId > 0 Then Where &= " And O_LineId=" & SId
+        If LineId > 0 Then Where &= " And O_LineId=" & LineId
         If UId <> 0 Then Where &= " And O_UserId=" & UId
         ' Mid is 1-based, so it drops the first four characters: " And O_LineId=3" becomes "
         ' O_LineId=3", keeping a leading space.
@@ -45,7 +45,7 @@ Partial Public Class Admin_LineOrder
     Public Sub BindData(ByVal sender As Object, ByVal e As EventArgs)
         Repeater.DataSource = Procedure.CommonPage("U_ID,U_Name,O_ID,O_Number,O_LineId,L_Name,O_StartDate,o_children,o_adult,O_FeesCount,O_BonusCount,O_Mark", _
             "[" & StringExt.TablePrefix & "LineOrder] INNER JOIN [" & StringExt.TablePrefix & "Line]" & " On O_LineId=L_Id INNER JOIN [" _
-            & "" & StringExt.TablePrefix & "User] ON O_UserID=U_Id", Where, " Order By O_ID Desc", BrisaViaPage.PageSize, _
+            & StringExt.TablePrefix & "User] ON O_UserID=U_Id", Where, " Order By O_ID Desc", BrisaViaPage.PageSize, _
             BrisaViaPage.CurrentPageIndex, BrisaViaPage.RecordCount)
         Repeater.DataBind()
     End Sub

@@ -36,10 +36,10 @@ Partial Class Admin_LineReviews
             R_Impression.DataValueField = "T_id"
             R_Impression.DataBind()
 
-            Dim OrderIDS As String = "," & TempData.Rows(0)("O_R_Impression").ToString & ","
+            Dim StoredImpressions As String = "," & TempData.Rows(0)("O_R_Impression").ToString & ","
             Dim TempItem As System.Web.UI.WebControls.ListItem
             For Each TempItem In R_Impression.Items
-                If OrderIDS.IndexOf("," & TempItem.Value & ",") <> -1 Then
+                If StoredImpressions.IndexOf("," & TempItem.Value & ",") <> -1 Then
                     TempItem.Selected = True
                 End If
             Next

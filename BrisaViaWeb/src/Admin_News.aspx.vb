@@ -5,7 +5,6 @@ Imports System.Data
 Imports System.Data.OleDb
 Imports System.Data.SqlClient
 Imports System.IO
-Imports BrisaVia.DbHelpers.DBUtility
 Imports BrisaVia.BLL
 Partial Public Class Admin_News
     Inherits System.Web.UI.Page
@@ -52,41 +51,41 @@ Partial Public Class Admin_News
 
     Protected Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         Admin.CheckPermissions(If(ThisID > 0, "5", "4"))
-        Dim ThisU As Integer
-        Dim ThisR, ThisO, ThisPath, ThisPic, ThisTitle, ThisShuoming, ThisUrl, ThisText As String
+        Dim ThisCategoryId As Integer
+        Dim ThisRanNum, ThisOldPic, ThisPath, ThisFiles, ThisTitle, ThisPreviewPic, ThisUrl, ThisText As String
         If ThisID > 0 Then '判断是修改还是添加
             ' On edit the old picture and the RanNum come from the database, not from the posted
             ' form.
             Dim Dt As DataTable = NewsData.GetData(ThisID, "")
             If Dt.Rows.Count = 0 Then Dt.Dispose() : Response.Write("参数错误") : Response.End()
-            ThisO = Dt.Rows(0)("N_PreviewPic").ToString
-            ThisR = Dt.Rows(0)("N_RanNum").ToString
+            ThisOldPic = Dt.Rows(0)("N_PreviewPic").ToString
+            ThisRanNum = Dt.Rows(0)("N_RanNum").ToString
             Dt.Dispose()
         Else
-            ThisO = ""
-            ThisR = StringExt.FilterStr(RanNum.Value, False)
+            ThisOldPic = ""
+            ThisRanNum = StringExt.FilterStr(RanNum.Value, False)
         End If
         ThisPath = ""
         ThisTitle = StringExt.FilterStr(N_Title.Text, False)
-        ThisU = Val(N_CategoryID.Value)
-        Category.NewsCategory.GetData(ThisU, 0, ThisPath, "")
+        ThisCategoryId = Val(N_CategoryID.Value)
+        Category.NewsCategory.GetData(ThisCategoryId, 0, ThisPath, "")
         ThisUrl = StringExt.FilterStr(N_Url.Text, False)
         ThisText = Ubb.ubb2html(N_Text.Text)
         ' A link takes precedence: when one is given, the body text is dropped.
         If ThisUrl <> "" Then  ThisText = ""
         ' Rejects the post when the title is empty, no category is chosen, RanNum is missing, or
         ' there is neither a valid URL nor body text.
-        If ThisTitle = "" OrElse ThisU < 1 OrElse ThisR = "" OrElse (Not StringExt.ReTest(ThisUrl, "url") AndAlso ThisText = "") Then Response.Write("非法提交") : Response.End()
-        ThisShuoming = StringExt.FilterStr(N_PreviewPic.Value, False)
-        ThisPic = Upload.UpdateUp(Upload.Extraction(ThisR, ThisText + ThisShuoming), ThisR)
+        If ThisTitle = "" OrElse ThisCategoryId < 1 OrElse ThisRanNum = "" OrElse (Not StringExt.ReTest(ThisUrl, "url") AndAlso ThisText = "") Then Response.Write("非法提交") : Response.End()
+        ThisPreviewPic = StringExt.FilterStr(N_PreviewPic.Value, False)
+        ThisFiles = Upload.UpdateUp(Upload.Extraction(ThisRanNum, ThisText + ThisPreviewPic), ThisRanNum)
         ' The preview is kept only if it appears among the files returned by UpdateUp.
-        If InStr(ThisPic, ThisShuoming) = 0 Then ThisShuoming = ""
+        If InStr(ThisFiles, ThisPreviewPic) = 0 Then ThisPreviewPic = ""
         If ThisID > 0 Then
             ' The old preview and its processed copies, suffixed "a" to "k", are deleted. New
             ' copies are generated only when the picture changed.
-            If ThisO <> ThisShuoming Then   '图片修改
-                If ThisO <> "" Then
-                    Dim Imgs As String = Server.MapPath(StringExt.UpFolder & ThisO)
+            If ThisOldPic <> ThisPreviewPic Then   '图片修改
+                If ThisOldPic <> "" Then
+                    Dim Imgs As String = Server.MapPath(StringExt.UpFolder & ThisOldPic)
                     If File.Exists(Imgs) Then  '原缩略图
                         File.Delete(Imgs)
                     End If
@@ -96,13 +95,13 @@ Partial Public Class Admin_News
                         End If
                     Next
                 End If
-                If ThisShuoming <> "" Then AddShuiYin(ThisShuoming) '开始生成图片
+                If ThisPreviewPic <> "" Then AddShuiYin(ThisPreviewPic) '开始生成图片
             End If
-            NewsData.UpDate(ThisID, ThisTitle, ThisU, ThisPath, ThisShuoming, ThisUrl, ThisText, StringExt.FilterStr(N_Source.Text, False), StringExt.FilterStr(N_Author.Text, False), Val(N_OrderID.Text), IIf(N_Tj.Checked = True, 1, 0), IIf(N_Top.Checked = True, 1, 0))
+            NewsData.UpDate(ThisID, ThisTitle, ThisCategoryId, ThisPath, ThisPreviewPic, ThisUrl, ThisText, StringExt.FilterStr(N_Source.Text, False), StringExt.FilterStr(N_Author.Text, False), Val(N_OrderID.Text), IIf(N_Tj.Checked = True, 1, 0), IIf(N_Top.Checked = True, 1, 0))
             Response.Write("<script>location='Admin_NewsList.aspx';</script>")
         Else
-            If ThisShuoming <> "" Then AddShuiYin(ThisShuoming)
-            NewsData.Add(ThisTitle, ThisU, ThisPath, ThisShuoming, ThisUrl, ThisText, StringExt.FilterStr(N_Source.Text, False), StringExt.FilterStr(N_Author.Text, False), Val(N_OrderID.Text), IIf(N_Tj.Checked = True, 1, 0), IIf(N_Top.Checked = True, 1, 0), ThisR)
+            If ThisPreviewPic <> "" Then AddShuiYin(ThisPreviewPic)
+            NewsData.Add(ThisTitle, ThisCategoryId, ThisPath, ThisPreviewPic, ThisUrl, ThisText, StringExt.FilterStr(N_Source.Text, False), StringExt.FilterStr(N_Author.Text, False), Val(N_OrderID.Text), IIf(N_Tj.Checked = True, 1, 0), IIf(N_Top.Checked = True, 1, 0), ThisRanNum)
         End If
         Response.Write("<script>location='Admin_NewsList.aspx';</script>") : Response.End()
     End Sub
@@ -112,19 +111,19 @@ Partial Public Class Admin_News
     ''' watermarks the original last.
     ''' </summary>
     Public Sub AddShuiYin(Pic As String)
-        Dim ThisHighstr As String = WebCache.Sys.Read("WebSet")(29).ToString '加工处理的缩放比例（%），通过“|”符号分开
-        Dim HightArr() As String = ThisHighstr.Split("|")
+        Dim ThisScaleStr As String = WebCache.Sys.Read("WebSet")(29).ToString '加工处理的缩放比例（%），通过“|”符号分开
+        Dim ScaleArr() As String = ThisScaleStr.Split("|")
         Dim ThisDefaultWidth As Int16 = Val(WebCache.Sys.Read("WebSet")(27))
         Dim ThisDefaultHight As Int16 = Val(WebCache.Sys.Read("WebSet")(28))
         Dim ThisFilePath As String = Server.MapPath(StringExt.UpFolder)
         Dim UseNO, i As Int16
         Dim NewPic As String
         UseNO = 1
-        For i = 0 To HightArr.Length - 1
+        For i = 0 To ScaleArr.Length - 1
             ' Copies scale the default size from settings 27 and 28. For example, 800x600 at 50
             ' gives 400x300. The letter is added after each "/"; the first copy gets "a". Zero or
             ' non-numeric entries are skipped without using up a letter.
-            If Val(HightArr(i)) > 0 Then UseNO += 1 : NewPic = ThisFilePath & Pic.Replace("/", "\" + Chr(95 + UseNO)) : Upload.MakeThumbnail(ThisFilePath & Pic.Replace("/", "\"), NewPic, ThisDefaultWidth * Val(HightArr(i)) / 100, ThisDefaultHight * Val(HightArr(i)) / 100) : Upload.AddShuiYinPic(NewPic)
+            If Val(ScaleArr(i)) > 0 Then UseNO += 1 : NewPic = ThisFilePath & Pic.Replace("/", "\" + Chr(95 + UseNO)) : Upload.MakeThumbnail(ThisFilePath & Pic.Replace("/", "\"), NewPic, ThisDefaultWidth * Val(ScaleArr(i)) / 100, ThisDefaultHight * Val(ScaleArr(i)) / 100) : Upload.AddShuiYinPic(NewPic)
             ' At most 10 copies ("a" to "j") are made.
             If UseNO > 10 Then Exit For
         Next

@@ -89,9 +89,9 @@ Partial Public Class Admin_Scenery
         Admin.CheckPermissions(If(ThisID > 0, "22", "21"))
         Dim i As Integer
         Dim Name As String = FilterStr(S_Name.Text, False)
-        Dim CityID As Integer = Val(S_CityID.SelectedValue), Ip As String = ""
+        Dim CityID As Integer = Val(S_CityID.SelectedValue), ItemName As String = ""
         Dim CateID As New StringBuilder, FitCrowdID As New StringBuilder
-        City.GetData(CityID, Ip)
+        City.GetData(CityID, ItemName)
         Dim Video As String = FilterStr(S_Video.Text, False)
         Dim OrderID As Integer = Val(S_OrderId.Text)
         For i = 0 To S_Category.Items.Count - 1
@@ -105,13 +105,12 @@ Partial Public Class Admin_Scenery
                 FitCrowdID.Append(",").Append(S_FitCrowd.Items(i).Value)
             End If
         Next
-        ' IDate holds the selected level value, not a date.
-        Dim Text As String = Ubb.ubb2html(S_Text.Text), IDate As Integer = Val(S_Level.SelectedValue)
-        Dim CtRoom As String = "scenerylevel" : Ip = ""
-        OtherCategory.GetData(CtRoom, IDate, Ip)
+        Dim Text As String = Ubb.ubb2html(S_Text.Text), LevelId As Integer = Val(S_Level.SelectedValue)
+        Dim CategoryName As String = "scenerylevel" : ItemName = ""
+        OtherCategory.GetData(CategoryName, LevelId, ItemName)
         ' This runs before the trailing commas are appended. Otherwise an empty category list
         ' would already read "," and pass the empty test. A level below 1 is also rejected.
-        If Name = "" OrElse CityID = 0 OrElse CateID.ToString = "" OrElse Text = "" OrElse IDate < 1 Then
+        If Name = "" OrElse CityID = 0 OrElse CateID.ToString = "" OrElse Text = "" OrElse LevelId < 1 Then
             CateID = Nothing : FitCrowdID = Nothing : Response.Write("非法提交") : Response.End()
         End If
         Dim Dt As DataTable, RanNum As String
@@ -134,9 +133,9 @@ Partial Public Class Admin_Scenery
         ' stored as ",".
         CateID.Append(",") : FitCrowdID.Append(",")
         If ThisID > 0 Then
-            SceneryData.UpDate(ThisID, Name, IDate, CateID.ToString(), CityID, FilterStr(S_Add.Text, False), FilterStr(S_Nid.Value, False), FitCrowdID.ToString(), Text, FilterStr(S_TakeWay.Text, False), FilterStr(S_Traffic.Text, True), FilterStr(S_BuyNotes.Text, True), FilterStr(S_Shop.Text, True), FilterStr(S_Gourmet.Text, True), IIf(S_Tj.Checked, 1, 0), RanNum, Video, OrderID)
+            SceneryData.UpDate(ThisID, Name, LevelId, CateID.ToString(), CityID, FilterStr(S_Add.Text, False), FilterStr(S_Nid.Value, False), FitCrowdID.ToString(), Text, FilterStr(S_TakeWay.Text, False), FilterStr(S_Traffic.Text, True), FilterStr(S_BuyNotes.Text, True), FilterStr(S_Shop.Text, True), FilterStr(S_Gourmet.Text, True), IIf(S_Tj.Checked, 1, 0), RanNum, Video, OrderID)
         Else
-            SceneryData.Add(Name, IDate, CateID.ToString(), CityID, FilterStr(S_Add.Text, False), FilterStr(S_Nid.Value, False), FitCrowdID.ToString(), Text, FilterStr(S_TakeWay.Text, False), FilterStr(S_Traffic.Text, True), FilterStr(S_BuyNotes.Text, True), FilterStr(S_Shop.Text, True), FilterStr(S_Gourmet.Text, True), IIf(S_Tj.Checked, 1, 0), RanNum, Video, OrderID)
+            SceneryData.Add(Name, LevelId, CateID.ToString(), CityID, FilterStr(S_Add.Text, False), FilterStr(S_Nid.Value, False), FitCrowdID.ToString(), Text, FilterStr(S_TakeWay.Text, False), FilterStr(S_Traffic.Text, True), FilterStr(S_BuyNotes.Text, True), FilterStr(S_Shop.Text, True), FilterStr(S_Gourmet.Text, True), IIf(S_Tj.Checked, 1, 0), RanNum, Video, OrderID)
         End If
         CateID = Nothing
         Response.Write("<script>location='Admin_SceneryList.aspx';</script>")

@@ -39,19 +39,19 @@ Public Class Admin_SceneryList
             ElseIf DbHelpers.StringExt.FilterStr(Request.QueryString("act"), False) = "edit" Then '排序保存
                 BLL.Admin.CheckPermissions("22") '权限检查
 
-                Dim a() As String, i As Integer, i1 As Integer, i2 As Integer
+                Dim ArrID() As String, i As Integer, Id As Integer, OrderId As Integer
                 ' S_ID holds comma-separated spot IDs, and each ID's new order comes from the
                 ' field S_OrderID_<id>. For example, "3, 7" becomes ["3","7"], and the fields read
                 ' are S_OrderID_3 and S_OrderID_7.
-                a = Split(DbHelpers.StringExt.FilterStr(Request.Form("S_ID"), False).Replace(" ", ""), ",")
-                For i = 0 To UBound(a)
-                    i1 = Val(a(i))
-                    i2 = Val(Request.Form("S_OrderID_" & i1))
+                ArrID = Split(DbHelpers.StringExt.FilterStr(Request.Form("S_ID"), False).Replace(" ", ""), ",")
+                For i = 0 To UBound(ArrID)
+                    Id = Val(ArrID(i))
+                    OrderId = Val(Request.Form("S_OrderID_" & Id))
                     ' Empty or non-numeric entries give Val 0 and are skipped. A missing order
                     ' field saves 0.
-                    If i1 > 0 Then DbHelpers.DbHelper.ExecuteNonQuery("UpDate [" & DbHelpers.StringExt.TablePrefix & "Scenery] Set S_OrderID=" & i2 & " Where S_ID=" & i1)
+                    If Id > 0 Then DbHelpers.DbHelper.ExecuteNonQuery("UpDate [" & DbHelpers.StringExt.TablePrefix & "Scenery] Set S_OrderID=" & OrderId & " Where S_ID=" & Id)
                 Next
-                a = Nothing
+                ArrID = Nothing
                 Response.Write("<script language=""javascript"">location.href=""Admin_SceneryList.aspx"";</script>")
                 Response.End()
             End If

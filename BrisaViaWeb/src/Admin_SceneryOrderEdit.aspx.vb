@@ -29,8 +29,8 @@ Public Class Admin_SceneryOrderEdit
         End If
         BLL.Admin.CheckPermissions("48") '权限检查
 
-        Dim Id As Integer = Val(Request.QueryString("Id")), checks As Boolean = True
-        Dim CancelReason As String = Nothing, m As Integer
+        Dim Id As Integer = Val(Request.QueryString("Id")), Ok As Boolean = True
+        Dim CancelReason As String = Nothing, Mark As Integer
         Dim dt As DataTable = BLL.SceneryOrder.GetData(Id, "")
         ' A missing or non-numeric Id gives Val 0. If no row is found, the page stops here.
         If dt.Rows.Count = 0 Then Response.Write("参数错误") : Response.End()
@@ -39,15 +39,15 @@ Public Class Admin_SceneryOrderEdit
             ' The stored mark decides this, not the form. An order at 4 or above is saved again
             ' with its current mark, so a post cannot move it back.
             If dt.Rows(0)("O_Mark") < 4 Then
-                m = Val(O_Mark.SelectedValue)
+                Mark = Val(O_Mark.SelectedValue)
                 ' A mark outside 0–3 fails the check, and the user gets the alert below.
-                If m > 3 Or m < 0 Then checks = False
+                If Mark > 3 Or Mark < 0 Then Ok = False
                 ' Mark 1 is the only status that takes a reason. All others pass Nothing.
-                If m = 1 Then CancelReason = DbHelpers.StringExt.FilterStr(O_CancelReason.Text, False)
+                If Mark = 1 Then CancelReason = DbHelpers.StringExt.FilterStr(O_CancelReason.Text, False)
             Else
-                m = dt.Rows(0)("O_Mark")
+                Mark = dt.Rows(0)("O_Mark")
             End If
-            If checks = True AndAlso BLL.SceneryOrder.UpDate(Id, m, CancelReason) = True Then
+            If Ok = True AndAlso BLL.SceneryOrder.UpDate(Id, Mark, CancelReason) = True Then
                 Response.Write("<script language=""javascript"">location.href=""Admin_SceneryOrder.aspx"";</script>")
             Else
                 Response.Write("<script language=""javascript"">alert('非法提交！');location.href=""Admin_SceneryOrder.aspx"";</script>")

@@ -35,9 +35,9 @@ Partial Class Admin_SceneryReviews
             R_Impression.DataValueField = "T_id"
             R_Impression.DataBind()
 
-            Dim Str As String = "," & LoadTable.Rows(0)("O_R_Impression").ToString & ","
+            Dim StoredImpressions As String = "," & LoadTable.Rows(0)("O_R_Impression").ToString & ","
             For Each Li As ListItem In R_Impression.Items
-                If Str.IndexOf("," & Li.Value & ",") <> -1 Then Li.Selected = True
+                If StoredImpressions.IndexOf("," & Li.Value & ",") <> -1 Then Li.Selected = True
             Next
 
             R_Text.Text = LoadTable.Rows(0)("O_R_Text")
@@ -51,18 +51,18 @@ Partial Class Admin_SceneryReviews
     End Sub
 
     Protected Sub Submit1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Submit1.Click
-        Dim SceneryData As DataTable = SceneryOrder.GetData(ThisID, "O_Mark,S_Name,T_Name,O_R_Rating_0,O_R_Rating_1,O_R_Rating_2,O_R_Rating_3,O_R_Impression,O_R_Text")
-        If SceneryData.Rows.Count = 0 OrElse SceneryData.Rows(0)("O_Mark") <> 4 Then
-            SceneryData.Clear()
+        Dim OrderData As DataTable = SceneryOrder.GetData(ThisID, "O_Mark,S_Name,T_Name,O_R_Rating_0,O_R_Rating_1,O_R_Rating_2,O_R_Rating_3,O_R_Impression,O_R_Text")
+        If OrderData.Rows.Count = 0 OrElse OrderData.Rows(0)("O_Mark") <> 4 Then
+            OrderData.Clear()
             Response.Write("参数错误")
             Response.End()
         End If
-        Dim Str As String = "," & SceneryData.Rows(0)("O_R_Impression").ToString & ","
-        SceneryData.Clear()
+        Dim StoredImpressions As String = "," & OrderData.Rows(0)("O_R_Impression").ToString & ","
+        OrderData.Clear()
         Dim R_Rating_0 As UInt16 = CShort(Val(Me.R_Rating_0.Value)), R_Rating_1 As UInt16 = CShort(Val(Me.R_Rating_1.Value)), R_Rating_2 As UInt16 = CShort(Val(Me.R_Rating_2.Value)), R_Rating_3 As UInt16 = CShort(Val(Me.R_Rating_3.Value)), R_Impression As String, R_Text As String = StringExt.FilterStr(Me.R_Text.Text, False)
         R_Impression = ""
         For Each Li As ListItem In Me.R_Impression.Items
-            If Li.Selected AndAlso Str.IndexOf("," & Li.Value & ",") > -1 Then
+            If Li.Selected AndAlso StoredImpressions.IndexOf("," & Li.Value & ",") > -1 Then
                 R_Impression &= "," & Li.Value
             End If
         Next

@@ -148,14 +148,14 @@ Partial Class Admin_Sysset
 		
 		' Only whole numbers above zero are kept from the "|" list. For example "3|x|0|5" becomes
 		' "3|5", and blank input stays "".
-		Dim sArr() As String = HotelReviews_6.Text.Split("|"c),Reviews As String="",i As Int16
+		Dim sArr() As String = HotelReviews_6.Text.Split("|"c),ThumbRatios As String="",i As Int16
         For i = 0 To sArr.Length-1
             If CInt(Val(sArr(i))) > 0 Then
-				Reviews &="|"&CInt(Val(sArr(i)))
+				ThumbRatios &="|"&CInt(Val(sArr(i)))
             End If
         Next
 		' Each kept value was appended with a leading "|", so the first character is dropped.
-		If Reviews<>"" Then Reviews = Reviews.Substring (1)
+		If ThumbRatios<>"" Then ThumbRatios = ThumbRatios.Substring (1)
 		
 		' Any value below 2 is stored as 1. Threshold 9 is then pushed above threshold 10, so 0
 		' and 1 become 1 and 2.
@@ -174,39 +174,39 @@ Partial Class Admin_Sysset
 		End If
 		' Index 6 holds the filtered "|" list, not a number, and the thresholds are saved after
 		' any adjustment above.
-		WebCache.Sys.Write("HotelReviews", Val(HotelReviews_0.Text) & "§" & Val(HotelReviews_1.Text) & "§" & Val(HotelReviews_2.Text) & "§" & Val(HotelReviews_3.Text) & "§" & Val(HotelReviews_4.Text) & "§" & Val(HotelReviews_5.Text) & "§" & Reviews & "§" & Val(HotelReviews_7.Text) & "§" & Val(HotelReviews_8.Text) & "§" & Val(HotelReviews_9.Text) & "§" & Val(HotelReviews_10.Text))
+		WebCache.Sys.Write("HotelReviews", Val(HotelReviews_0.Text) & "§" & Val(HotelReviews_1.Text) & "§" & Val(HotelReviews_2.Text) & "§" & Val(HotelReviews_3.Text) & "§" & Val(HotelReviews_4.Text) & "§" & Val(HotelReviews_5.Text) & "§" & ThumbRatios & "§" & Val(HotelReviews_7.Text) & "§" & Val(HotelReviews_8.Text) & "§" & Val(HotelReviews_9.Text) & "§" & Val(HotelReviews_10.Text))
 		
 		sArr = SceneryReviews_6.Text.Split("|"c)
-		Reviews = ""
+		ThumbRatios = ""
 		For i = 0 To sArr.Length-1
             If CInt(Val(sArr(i))) > 0 Then
-				Reviews &="|"&CInt(Val(sArr(i)))
+				ThumbRatios &="|"&CInt(Val(sArr(i)))
             End If
         Next
-		If Reviews<>"" Then Reviews = Reviews.Substring (1)
+		If ThumbRatios<>"" Then ThumbRatios = ThumbRatios.Substring (1)
 		If Val(SceneryReviews_10.Text)<2 Then SceneryReviews_10.Text=1
 		If Val(SceneryReviews_9.Text) <= Val(SceneryReviews_10.Text) Then SceneryReviews_9.Text = Val(SceneryReviews_10.Text) + 1
 		If Not (Val(SceneryReviews_9.Text) = Val(WebCache.Sys.Read("SceneryReviews")(9)) AndAlso Val(SceneryReviews_10.Text) = Val(WebCache.Sys.Read("SceneryReviews")(10))) Then
 			' Same recount as for hotels, with all three updates in one batch.
 			DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "Scenery] Set S_Reviewss=(Select COUNT(*) From [" & StringExt.TablePrefix & "SceneryOrder] Where O_SceneryID=S_ID And O_Mark=5);UpDate [" & StringExt.TablePrefix & "Scenery] Set S_HaoPing=(Select COUNT(O_ID) From [" & StringExt.TablePrefix & "SceneryOrder] Where O_SceneryID=S_ID And O_Mark=5 And O_R_Count>" & Val(SceneryReviews_9.Text) - 1 & "),S_ZhongPing=(Select COUNT(O_ID) From [" & StringExt.TablePrefix & "SceneryOrder] Where O_SceneryID=S_ID And O_Mark=5 And O_R_Count>" & Val(SceneryReviews_10.Text) - 1 & " And O_R_Count<" & Val(SceneryReviews_9.Text) & ") Where S_Reviewss>0;UpDate [" & StringExt.TablePrefix & "Scenery] Set S_ChaPing=S_Reviewss-S_HaoPing-S_ZhongPing Where S_Reviewss>0")
 		End If
-		WebCache.Sys.Write("SceneryReviews", Val(SceneryReviews_0.Text) & "§" & Val(SceneryReviews_1.Text) & "§" & Val(SceneryReviews_2.Text) & "§" & Val(SceneryReviews_3.Text) & "§" & Val(SceneryReviews_4.Text) & "§" & Val(SceneryReviews_5.Text) & "§" & Reviews & "§" & Val(SceneryReviews_7.Text) & "§" & Val(SceneryReviews_8.Text) & "§" & Val(SceneryReviews_9.Text) & "§" & Val(SceneryReviews_10.Text))
+		WebCache.Sys.Write("SceneryReviews", Val(SceneryReviews_0.Text) & "§" & Val(SceneryReviews_1.Text) & "§" & Val(SceneryReviews_2.Text) & "§" & Val(SceneryReviews_3.Text) & "§" & Val(SceneryReviews_4.Text) & "§" & Val(SceneryReviews_5.Text) & "§" & ThumbRatios & "§" & Val(SceneryReviews_7.Text) & "§" & Val(SceneryReviews_8.Text) & "§" & Val(SceneryReviews_9.Text) & "§" & Val(SceneryReviews_10.Text))
 
 		sArr = LineReviews_6.Text.Split("|"c)
-		Reviews = ""
+		ThumbRatios = ""
 		For i = 0 To sArr.Length-1
             If CInt(Val(sArr(i))) > 0 Then
-				Reviews &="|"&CInt(Val(sArr(i)))
+				ThumbRatios &="|"&CInt(Val(sArr(i)))
             End If
         Next
-		If Reviews<>"" Then Reviews = Reviews.Substring (1)
+		If ThumbRatios<>"" Then ThumbRatios = ThumbRatios.Substring (1)
 		If Val(LineReviews_10.Text)<2 Then LineReviews_10.Text=1
 		If Val(LineReviews_9.Text) <= Val(LineReviews_10.Text) Then LineReviews_9.Text = Val(LineReviews_10.Text) + 1
 		If Not (Val(LineReviews_9.Text) = Val(WebCache.Sys.Read("LineReviews")(9)) AndAlso Val(LineReviews_10.Text) = Val(WebCache.Sys.Read("LineReviews")(10))) Then
 			' Same recount as for hotels, with all three updates in one batch.
 			DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "Line] Set L_Reviewss=(Select COUNT(*) From [" & StringExt.TablePrefix & "LineOrder] Where O_LineID=L_ID And O_Mark=5);UpDate [" & StringExt.TablePrefix & "Line] Set L_HaoPing=(Select COUNT(O_ID) From [" & StringExt.TablePrefix & "LineOrder] Where O_LineID=L_ID And O_Mark=5 And O_R_Count>" & Val(LineReviews_9.Text) - 1 & "),L_ZhongPing=(Select COUNT(O_ID) From [" & StringExt.TablePrefix & "LineOrder] Where O_LineID=L_ID And O_Mark=5 And O_R_Count>" & Val(LineReviews_10.Text) - 1 & " And O_R_Count<" & Val(LineReviews_9.Text) & ") Where L_Reviewss>0;UpDate [" & StringExt.TablePrefix & "Line] Set L_ChaPing=L_Reviewss-L_HaoPing-L_ZhongPing Where L_Reviewss>0")
 		End If
-		WebCache.Sys.Write("LineReviews", Val(LineReviews_0.Text) & "§" & Val(LineReviews_1.Text) & "§" & Val(LineReviews_2.Text) & "§" & Val(LineReviews_3.Text) & "§" & Val(LineReviews_4.Text) & "§" & Val(LineReviews_5.Text) & "§" & Reviews & "§" & Val(LineReviews_7.Text) & "§" & Val(LineReviews_8.Text) & "§" & Val(LineReviews_9.Text) & "§" & Val(LineReviews_10.Text))
+		WebCache.Sys.Write("LineReviews", Val(LineReviews_0.Text) & "§" & Val(LineReviews_1.Text) & "§" & Val(LineReviews_2.Text) & "§" & Val(LineReviews_3.Text) & "§" & Val(LineReviews_4.Text) & "§" & Val(LineReviews_5.Text) & "§" & ThumbRatios & "§" & Val(LineReviews_7.Text) & "§" & Val(LineReviews_8.Text) & "§" & Val(LineReviews_9.Text) & "§" & Val(LineReviews_10.Text))
 
         ' Order must match the UpSet indexes read in Page_Load, and the checkbox is stored as 1 or
         ' 0.

@@ -13,11 +13,11 @@ Public Class Admin_Upload1
             Exit Sub
         End If
 
-        Dim ret As String = StringExt.FilterStr(context.Request.QueryString.Item("r"), False)
+        Dim RanNum As String = StringExt.FilterStr(context.Request.QueryString.Item("r"), False)
         Dim msg As String
         Try
             ' Only the first posted file is used; any exception is returned in the err field.
-            msg = Upload.Up(context.Request.Files.Item(0), ret)
+            msg = Upload.Up(context.Request.Files.Item(0), RanNum)
         Catch ex As Exception
             context.Response.Write("{'err':'" & ex.Message & "','msg':''}")
             Exit Sub

@@ -67,7 +67,7 @@ Partial Class Admin_User
     End Sub
 
     Protected Sub Edit()
-        Dim oUPass As String, strUPass As String, strUMessage As String, strUYuanYin As String, strUTuJing As String, IsNewFace As Boolean
+        Dim oUPass As String, strValue As String, strUYuanYin As String, strUTuJing As String
         oUPass = FilterStr(U_Pass.Text)
         ' An empty password passes this check. Only 1 to 5 characters are rejected.
         If oUPass.Length > 0 And oUPass.Length < 6 Then
@@ -76,69 +76,68 @@ Partial Class Admin_User
             Response.End()
         End If
 
-        IsNewFace = False
-        strUMessage = FilterStr(U_Mobile.Text)
+        strValue = FilterStr(U_Mobile.Text)
         ' Checks run only when the value differs from the stored one. This keeps the member's own
         ' number from counting as a duplicate.
-        If strUMessage <> "" AndAlso strUMessage <> Dr("U_Mobile").ToString Then
-            If Not ReTest(strUMessage, "mobile") Then
+        If strValue <> "" AndAlso strValue <> Dr("U_Mobile").ToString Then
+            If Not ReTest(strValue, "mobile") Then
                 Dr = Nothing
                 Response.Write("<script>alert('手机号码不合法!');history.go(-1);</script>")
                 Response.End()
-            ElseIf Member.MobileIsRepeat(strUMessage) Then
+            ElseIf Member.MobileIsRepeat(strValue) Then
                 Dr = Nothing
                 Response.Write("<script>alert('手机号码已被占用!');history.go(-1);</script>")
                 Response.End()
             End If
         End If
-        strUMessage = FilterStr(U_Email.Text)
-        If strUMessage <> "" AndAlso strUMessage <> Dr("U_Email").ToString Then
-            If Not ReTest(strUMessage, "email") Then
+        strValue = FilterStr(U_Email.Text)
+        If strValue <> "" AndAlso strValue <> Dr("U_Email").ToString Then
+            If Not ReTest(strValue, "email") Then
                 Dr = Nothing
                 Response.Write("<script>alert('Email不合法!');history.go(-1);</script>")
                 Response.End()
-            ElseIf Member.EmailIsRepeat(strUMessage) Then
+            ElseIf Member.EmailIsRepeat(strValue) Then
                 Dr = Nothing
                 Response.Write("<script>alert('Email已被占用!');history.go(-1);</script>")
                 Response.End()
             End If
         End If
 
-        strUMessage = FilterStr(U_Phone.Text)
-        If strUMessage <> "" AndAlso strUMessage <> Dr("U_Phone").ToString AndAlso Not ReTest(strUMessage, "tel") Then
+        strValue = FilterStr(U_Phone.Text)
+        If strValue <> "" AndAlso strValue <> Dr("U_Phone").ToString AndAlso Not ReTest(strValue, "tel") Then
             Dr = Nothing
             Response.Write("<script>alert('电话号码不合法!');history.go(-1);</script>")
             Response.End()
         End If
 
-        strUMessage = FilterStr(U_Zip.Text)
+        strValue = FilterStr(U_Zip.Text)
         ' The zip code is checked even when unchanged.
-        If strUMessage <> "" AndAlso Not ReTest(strUMessage, "zipcode") Then
+        If strValue <> "" AndAlso Not ReTest(strValue, "zipcode") Then
             Dr = Nothing
             Response.Write("<script>alert('邮政编码不合法!');history.go(-1);</script>")
             Response.End()
         End If
 
-        strUMessage = FilterStr(U_CardId.Text)
-        If strUMessage <> "" AndAlso strUMessage <> Dr("U_CardId").ToString AndAlso Not CheckIDCard(strUMessage) Then
+        strValue = FilterStr(U_CardId.Text)
+        If strValue <> "" AndAlso strValue <> Dr("U_CardId").ToString AndAlso Not CheckIDCard(strValue) Then
             Dr = Nothing
             Response.Write("<script>alert('身份证号不合法!');history.go(-1);</script>")
             Response.End()
         End If
 
-        strUMessage = FilterStr(U_Face.Value)
+        strValue = FilterStr(U_Face.Value)
         ' The old file is deleted before the new one is confirmed. If no upload record matches,
         ' the avatar ends up empty.
-        If FilterStr(U_RanNum.Value) <> "" AndAlso Dr("U_Face").ToString <> strUMessage Then
+        If FilterStr(U_RanNum.Value) <> "" AndAlso Dr("U_Face").ToString <> strValue Then
             If Dr("U_Face").ToString <> "" AndAlso IO.File.Exists(Server.MapPath(UpFolder & Dr("U_Face").ToString)) Then
                 IO.File.Delete(Server.MapPath(UpFolder & Dr("U_Face").ToString))
             End If
-            If strUMessage <> "" Then
+            If strValue <> "" Then
                 ' The new avatar is accepted only if an UpFile row with F_Dy=0 matches this page's
                 ' random number and file name. That row is then removed. Quotes are doubled for
                 ' the SQL literals.
-                If Val(DbHelper.ExecuteScalar(CommandType.Text, "Select F_ID From [" & TablePrefix & "UpFile] Where F_Dy=0 And F_RanNum='" & FilterStr(U_RanNum.Value).Replace("'", "''") & "' And F_Name='" & strUMessage.Replace("'", "''") & "'").ToString) > 0 Then
-                    DbHelper.ExecuteNonQuery("Delete From [" & TablePrefix & "UpFile] Where F_Dy=0 And F_RanNum='" & FilterStr(U_RanNum.Value).Replace("'", "''") & "' And F_Name='" & strUMessage.Replace("'", "''") & "'")
+                If Val(DbHelper.ExecuteScalar(CommandType.Text, "Select F_ID From [" & TablePrefix & "UpFile] Where F_Dy=0 And F_RanNum='" & FilterStr(U_RanNum.Value).Replace("'", "''") & "' And F_Name='" & strValue.Replace("'", "''") & "'").ToString) > 0 Then
+                    DbHelper.ExecuteNonQuery("Delete From [" & TablePrefix & "UpFile] Where F_Dy=0 And F_RanNum='" & FilterStr(U_RanNum.Value).Replace("'", "''") & "' And F_Name='" & strValue.Replace("'", "''") & "'")
                 Else
                     U_Face.Value = ""
                 End If
@@ -164,7 +163,7 @@ Partial Class Admin_User
         Next
         If strUTuJing.Length > 0 Then strUTuJing = Mid(strUTuJing, 2)
 
-        strUMessage = Dr("U_Pass")
+        strValue = Dr("U_Pass")
         ' The mark is saved as 1 or 0.
         Member.AdminEdit(ThisID, oUPass, FilterStr(U_RealName.Text), FilterStr(U_Sex.Text), FilterStr(U_Phone.Text), FilterStr(U_Mobile.Text), FilterStr(U_Email.Text), FilterStr(U_Address.Text), FilterStr(U_Zip.Text), FilterStr(U_Working.SelectedValue), FilterStr(U_EDU.SelectedValue), FilterStr(U_ShouRu.SelectedValue), FilterStr(U_Marry.SelectedValue), strUYuanYin, strUTuJing, IIf(U_Mark.Checked, 1, 0), FilterStr(U_Face.Value), FilterStr(U_CardId.Text))
         Dr = Nothing

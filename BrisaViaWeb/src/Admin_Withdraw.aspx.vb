@@ -4,7 +4,7 @@ Partial Class Admin_Withdraw
     Inherits System.Web.UI.Page
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim Id As Integer
-        Dim Bl As Boolean
+        Dim Ok As Boolean
         Dim Mark As Integer
         Dim dt As DataTable
         Dim RejectReason As String
@@ -18,7 +18,7 @@ Partial Class Admin_Withdraw
         ' Val turns a missing or non-numeric Id into 0. If no row is found, the page stops with an
         ' error text.
         Id = Val(Request.QueryString("Id"))
-        Bl = True
+        Ok = True
         RejectReason = ""
         dt = WithdrawData.GetData(Id, "")
         If dt.Rows.Count = 0 Then
@@ -32,7 +32,7 @@ Partial Class Admin_Withdraw
                 Mark = Val(W_Mark.SelectedValue)
                 ' Only marks 0 to 2 are accepted.
                 If Mark > 2 OrElse Mark < 0 Then
-                    Bl = False
+                    Ok = False
                 End If
 
                 ' The reject reason is kept only for mark 1; any other mark saves an empty reason.
@@ -40,10 +40,10 @@ Partial Class Admin_Withdraw
                     RejectReason = FilterStr(W_RejectReason.Text, False)
                 End If
             Else
-                Bl = False
+                Ok = False
             End If
 
-            If Bl AndAlso WithdrawData.UpDate(Id, Val(W_Mark.SelectedValue), RejectReason) Then
+            If Ok AndAlso WithdrawData.UpDate(Id, Val(W_Mark.SelectedValue), RejectReason) Then
                 Response.Write("<script language=""javascript"">location.href=""Admin_WithdrawList.aspx"";</script>")
             Else
                 Response.Write("<script language=""javascript"">alert('非法提交！');history.go(-1);</script>")
@@ -65,9 +65,7 @@ Partial Class Admin_Withdraw
         ' A paid request (mark 2) hides the choice list and shows a fixed label instead.
         If dt.Rows(0).Item("W_Mark") = 2 Then
             W_Mark.Visible = False
-            If dt.Rows(0).Item("W_Mark") = 2 Then
-                MarkStr.Text = "已提现"
-            End If
+            MarkStr.Text = "已提现"
         Else
             W_Mark.SelectedValue = dt.Rows(0).Item("W_Mark")
         End If
