@@ -3,7 +3,7 @@ Imports System.Web
 Public Class FeedBack
 
     ''' <summary>
-    ''' Ìí¼ÓÒâ¼û·´À¡
+    ''' 添加意见反馈
     ''' </summary>
     Public Shared Function Add() As String
         Dim Type As String = StringExt.FilterStr(HttpContext.Current.Request.Form("F_Type"), False)
@@ -15,7 +15,7 @@ Public Class FeedBack
     End Function
 
     ''' <summary>
-    ''' »ñÈ¡IPµØÖ·ÉÏ´Î·´À¡ÈÕÆÚ
+    ''' 获取IP地址上次反馈日期
     ''' </summary>
     Public Shared Function IPGetLastDate() As String
         Dim str As String = Convert.ToString(DbHelpers.DbHelper.ExecuteScalar(CommandType.Text, "Select Top 1 F_Date From [" & StringExt.TablePrefix & "FeedBack] Where F_Ip='" & SqlLiteral(StringExt.GetIP()) & "' Order By F_ID Desc"))
@@ -25,7 +25,7 @@ Public Class FeedBack
 
 
     ''' <summary>
-    ''' É¾³ýÒâ¼û·´À¡
+    ''' 删除意见反馈
     ''' </summary>
     Public Shared Sub Del()
         Dim IDs() As String = Split(StringExt.FilterStr(HttpContext.Current.Request.QueryString("F_ID"), False).Replace(" ", ""), ",")
@@ -48,9 +48,9 @@ Public Class FeedBack
     End Sub
 
     ''' <summary>
-    ''' »ñÈ¡ÁôÑÔ×ÜÊý
+    ''' 获取留言总数
     ''' </summary>
-    ''' <param name="WhereStr">SQLÌõ¼þ´®(²»º¬WHERE)</param>
+    ''' <param name="WhereStr">SQL条件串(不含WHERE)</param>
     Public Shared Function Count(Optional ByVal WhereStr As String = "") As Integer
         If WhereStr <> "" Then WhereStr = " Where " & WhereStr
         Return Convert.ToInt32(DbHelpers.DbHelper.ExecuteScalar(Data.CommandType.Text, "Select Count(F_ID) From [" & StringExt.TablePrefix & "FeedBack]" & WhereStr))

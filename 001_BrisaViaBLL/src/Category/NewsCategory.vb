@@ -1,4 +1,4 @@
-Imports System.Web '//Ôö¼ÓWebPage×¢²áHttp,ÓÃÀ´Ö¸¶¨HttpContext»·¾³
+Imports System.Web '//增加WebPage注册Http,用来指定HttpContext环境
 Imports BrisaVia.DbHelpers
 Imports BrisaVia.BLL.WebCache
 
@@ -6,14 +6,14 @@ Namespace Category
 
 
     ''' <summary>
-    ''' ÎÄÕÂ·ÖÀà
+    ''' 文章分类
     ''' </summary>
     Public Class NewsCategory
         ''' <summary>
-        ''' Ìí¼ÓÎÄÕÂ·ÖÀà
+        ''' 添加文章分类
         ''' </summary>
-        ''' <param name="PID">ÊôÓÚ¸ù·ÖÀàÖµ</param>
-        ''' <param name="Path">ÊôÓÚ·ÖÀà×ª»»Î»ÖÃ·û´®</param>
+        ''' <param name="PID">属于根分类值</param>
+        ''' <param name="Path">属于分类转换位置符串</param>
         Public Shared Sub Add(ByVal PID As Integer, ByVal Path As String)
             Dim Count As Integer = Val(System.Web.HttpContext.Current.Request.Form("CountRows"))
             '=====================
@@ -49,7 +49,7 @@ Namespace Category
         End Sub
 
         ''' <summary>
-        ''' É¾³ýÎÄÕÂ·ÖÀà
+        ''' 删除文章分类
         ''' </summary>
         Public Shared Function Del() As Integer
             Dim IDs() As String = Split(StringExt.FilterStr(HttpContext.Current.Request.QueryString("T_ID"), False).Replace(" ", ""), ",")
@@ -88,7 +88,7 @@ Namespace Category
         End Function
 
         ''' <summary>
-        ''' ÐÞ¸ÄÎÄÕÂ·ÖÀà
+        ''' 修改文章分类
         ''' </summary>
         Public Shared Sub Edit()
             Dim str As String
@@ -118,12 +118,12 @@ Namespace Category
         End Sub
 
         ''' <summary>
-        ''' »ñÈ¡ÎÄÕÂ·ÖÀàÊý¾Ý
+        ''' 获取文章分类数据
         ''' </summary>
-        ''' <param name="ID">ÎÄÕÂ·ÖÀàID</param>
-        ''' <param name="PID">ÊôÓÚ¸ù·ÖÀàÖµ</param>
-        ''' <param name="Path">ÊôÓÚ·ÖÀà×ª»»Î»ÖÃ·û´®</param>
-        ''' <param name="Name">ÎÄÕÂ·ÖÀàÃû³Æ</param>
+        ''' <param name="ID">文章分类ID</param>
+        ''' <param name="PID">属于根分类值</param>
+        ''' <param name="Path">属于分类转换位置符串</param>
+        ''' <param name="Name">文章分类名称</param>
         Public Shared Sub GetData(ByRef ID As Integer, Optional ByRef PID As Integer = 0, Optional ByRef Path As String = "", Optional ByRef Name As String = "")
             Dim rows() As DataRow = Read("NewsCategory").Select("t_id=" & ID)
             If rows.Length = 0 Then

@@ -1,18 +1,18 @@
-Imports System.Web '//Ôö¼ÓWebPage×¢²áHttp,ÓÃÀ´Ö¸¶¨HttpContext»·¾³
+Imports System.Web '//增加WebPage注册Http,用来指定HttpContext环境
 Imports BrisaVia.DbHelpers
 Imports BrisaVia.BLL.WebCache
 
 Namespace Category
 
     ''' <summary>
-    ''' ÆäËû·ÖÀà
+    ''' 其他分类
     ''' </summary>
     Public Class OtherCategory
 
         ''' <summary>
-        ''' Ìí¼ÓÆäËû·ÖÀà
+        ''' 添加其他分类
         ''' </summary>
-        ''' <param name="CategoryName">·ÖÀàÃû³Æ</param>
+        ''' <param name="CategoryName">分类名称</param>
         Public Shared Sub Add(ByVal CategoryName As String)
             Dim str As String
             Dim Count As Integer = Val(System.Web.HttpContext.Current.Request.Form("CountRows"))
@@ -64,9 +64,9 @@ Namespace Category
         End Sub
 
         ''' <summary>
-        ''' É¾³ýÆäËû·ÖÀà
+        ''' 删除其他分类
         ''' </summary>
-        ''' <param name="CategoryName">·ÖÀàÃû³Æ</param>
+        ''' <param name="CategoryName">分类名称</param>
         Public Shared Sub Del(ByVal CategoryName As String)
             CategoryName = CategoryName.ToLower()
             Dim str As String = ",linetopics,helpcategory,hotelimpression,scenerycategory,sceneryimpression,sceneryfitcrowd,scenerylevel,lineimpression,"
@@ -138,9 +138,9 @@ Namespace Category
         End Sub
 
         ''' <summary>
-        ''' ÐÞ¸ÄÆäËû·ÖÀà
+        ''' 修改其他分类
         ''' </summary>
-        ''' <param name="CategoryName">·ÖÀàÃû³Æ</param>
+        ''' <param name="CategoryName">分类名称</param>
         Public Shared Sub Edit(ByVal CategoryName As String)
             Dim str As String
             Dim rows() As Data.DataRow
@@ -176,11 +176,11 @@ Namespace Category
         End Sub
 
         ''' <summary>
-        ''' »ñÈ¡ÆäËû·ÖÀàÊý¾Ý
+        ''' 获取其他分类数据
         ''' </summary>
-        ''' <param name="CategoryName">·ÖÀàÃû³Æ</param>
-        ''' <param name="ID">·ÖÀàID</param>
-        ''' <param name="Name">·ÖÀàÃû³Æ</param>
+        ''' <param name="CategoryName">分类名称</param>
+        ''' <param name="ID">分类ID</param>
+        ''' <param name="Name">分类名称</param>
         Public Shared Sub GetData(ByVal CategoryName As String, ByRef ID As Integer, Optional ByRef Name As String = "")
             CategoryName = CategoryName.ToLower()
             Dim str As String = ",linetopics,helpcategory,hotelimpression,scenerycategory,sceneryimpression,sceneryfitcrowd,scenerylevel,lineimpression,"
