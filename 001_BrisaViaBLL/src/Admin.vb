@@ -55,7 +55,7 @@ Public Class Admin
 	''' <returns>0未登入</returns>
 	Public Shared Function CheckLogin()
 		If Val(StringExt.GetSession("AdminID")) = 0 AndAlso StringExt.GetCookies("AdminName") IsNot Nothing Then
-			Admin.AdminLogin(Admin.FilterStr(CStr(StringExt.GetCookies("AdminName"))), Admin.FilterStr(CStr(StringExt.GetCookies("AdminPass"))), 1)
+			Admin.AdminLogin(Admin.FilterStr(StringExt.GetCookies("AdminName")), Admin.FilterStr(StringExt.GetCookies("AdminPass")), 1)
 		End If
 		Return Val(StringExt.GetSession("AdminID"))
 	End Function
@@ -106,7 +106,6 @@ Public Class Admin
 		Str = Replace(Str, "%20", "")
 		Str = Replace(Str, "'", ChrW(&H2019))
 		Str = Replace(Str, """", Chr(-24143))
-		Str = Replace(Str, " ", " ")
 		Str = Replace(Str, vbTab, " ")
 		If T Then
 			Str = Replace(Str, vbNewLine, "<br />")
@@ -143,7 +142,6 @@ Public Class Admin
         If Val(StringExt.GetSession("AdminID")) <> 1 Then Exit Sub
         Dim AdminArr As String() = Split(Admin.FilterStr(HttpContext.Current.Request.QueryString("ID")).Replace(" ", ""), ",")
         Dim AdminID As Integer
-        Dim Sqls As New StringBuilder
         For i As Integer = 0 To UBound(AdminArr)
             AdminID = CInt(Val(AdminArr(i)))
             If AdminID > 1 Then
@@ -186,8 +184,7 @@ Public Class Admin
     Public Shared Function Add(ByVal UserName As String, ByVal UserPass As String, ByVal Permissions As String) As String
         If UserName = "" Then Return "请填写用户名"
         If UserPass = "" Then Return "请填写密码"
-        Dim Ouery As Integer = 1
-        If Convert.ToInt32(DbHelper.ExecuteScalar(Ouery, "Select A_ID From [" & StringExt.TablePrefix & "Admin] Where A_UserName=@UserName", New SqlParameter("@UserName", UserName))) > 0 Then Return "用户名重复"
+        If Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select A_ID From [" & StringExt.TablePrefix & "Admin] Where A_UserName=@UserName", New SqlParameter("@UserName", UserName))) > 0 Then Return "用户名重复"
         DbHelper.ExecuteNonQuery("Insert into [" & StringExt.TablePrefix & "Admin] (A_UserName,A_UserPass,A_Permissions) values (" & _
                                     "@UserName,@UserPass,@Permissions)", New SqlParameter("@UserName", UserName), New SqlParameter("@UserPass", UserPass), New SqlParameter("@Permissions", Permissions))
         Return ""

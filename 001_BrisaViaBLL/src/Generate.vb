@@ -22,11 +22,11 @@ Public Class Generate
             Case "userviewmessage"
                 Return "<%" & PageCode.UserViewMessage() & "%>"
             Case "forgetpwd"
-                Return "<%" & PageCode.ForgetPwd() & "%" & ">"
+                Return "<%" & PageCode.ForgetPwd() & "%>"
             Case "reg"
-                Return "<%" & PageCode.Reg() & "%" & ">"
+                Return "<%" & PageCode.Reg() & "%>"
             Case "newsshow"
-                Return "<%" & PageCode.NewsShow() & "%" & ">"
+                Return "<%" & PageCode.NewsShow() & "%>"
             Case "hotelshow"
                 Return "<%" & PageCode.HotelShow() & "%>"
             Case "hotelfavorites"
@@ -183,12 +183,12 @@ Public Class Generate
         End If
         Erase Strs
 
-        Dim Templets As New StringBuilder
+        Dim AspxCode As New StringBuilder
 
-        Templets.AppendLine("<%@ Page Language=""vb"" AutoEventWireup=""true"" %>")
-        Templets.AppendLine("<%@ Import Namespace=""BrisaVia.BLL"" %>")
-        Templets.AppendLine("<%@ Import Namespace=""System.data"" %>")
-        Templets.AppendLine("<%@ Import Namespace=""System.data.SqlClient"" %>")
+        AspxCode.AppendLine("<%@ Page Language=""vb"" AutoEventWireup=""true"" %>")
+        AspxCode.AppendLine("<%@ Import Namespace=""BrisaVia.BLL"" %>")
+        AspxCode.AppendLine("<%@ Import Namespace=""System.data"" %>")
+        AspxCode.AppendLine("<%@ Import Namespace=""System.data.SqlClient"" %>")
 
         '格式化
         TagText = Regex.Replace(TagText, "\<(\/?)brisavia:(\w+)([\s\>]?)", AddressOf FormatTag, RegexOptions.IgnoreCase)
@@ -196,13 +196,13 @@ Public Class Generate
         ' Import tags become page directives in the header and are taken out of the body.
         ' Otherwise the main loop would hand them to ExeTag as an unknown tag.
         For Each m As Match In Regex.Matches(TagText, "\<brisavia:import namespace\=""([^""]+)""\/\>", RegexOptions.IgnoreCase)
-            Templets.AppendLine(Regex.Replace(m.Value, "\<brisavia:import namespace\=""([^""]+)""\/\>", "<%@ Import Namespace=""$1"" %>", RegexOptions.IgnoreCase))
+            AspxCode.AppendLine(Regex.Replace(m.Value, "\<brisavia:import namespace\=""([^""]+)""\/\>", "<%@ Import Namespace=""$1"" %>", RegexOptions.IgnoreCase))
             TagText = Replace(TagText, m.Value, "")
         Next
-        Templets.AppendLine("<script runat=""server"">")
-        Templets.AppendLine("    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs)")
-        Templets.AppendLine("        CloseWeb()")
-        Templets.AppendLine("        Dim BrisaViaStr As New StringBuilder")
+        AspxCode.AppendLine("<script runat=""server"">")
+        AspxCode.AppendLine("    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs)")
+        AspxCode.AppendLine("        CloseWeb()")
+        AspxCode.AppendLine("        Dim BrisaViaStr As New StringBuilder")
 
         Dim startP As Integer = 0
         Dim endP As Integer = 0
@@ -241,7 +241,7 @@ Public Class Generate
                             ' A line that is exactly one {$expr$}, with no second "{$", is emitted
                             ' as the bare expression rather than as a string literal.
                             If Strs(n).StartsWith("{$") AndAlso Strs(n).EndsWith("$}") AndAlso InStr(2, Strs(n), "{$") = 0 Then
-                                Templets.AppendLine("        BrisaViaStr." & Str1 & "(" & Mid(Strs(n), 3, Len(Strs(n)) - 4) & ")")
+                                AspxCode.AppendLine("        BrisaViaStr." & Str1 & "(" & Mid(Strs(n), 3, Len(Strs(n)) - 4) & ")")
                             Else
                                 ' Quotes are doubled to fit inside a VB string literal.
                                 ' "</script>" is split so it cannot close the generated server
@@ -250,8 +250,8 @@ Public Class Generate
                                 ' Each {$expr$} closes the literal, splices in the expression and
                                 ' reopens it. For example, <a href="{$Url$}"> becomes
                                 ' BrisaViaStr.AppendLine("<a href=""" & Url & """>").
-                                Strs(n) = Regex.Replace(Strs(n), "\{\$([^$]+)\$\}", AddressOf ReplaceRegex)
-                                Templets.AppendLine("        BrisaViaStr." & Str1 & "(""" & Strs(n) & """)")
+                                Strs(n) = Regex.Replace(Strs(n), "\{\$([^$]+)\$\}", AddressOf SpliceVariable)
+                                AspxCode.AppendLine("        BrisaViaStr." & Str1 & "(""" & Strs(n) & """)")
                             End If
                         End If
                     Next
@@ -290,7 +290,7 @@ Public Class Generate
                     Str1 = Left(TagText, endP)
                     Strs = Split(Mid(Str1, 16, Len(Str1) - 31), vbCrLf)
                     For n = 0 To UBound(Strs)
-                        Templets.AppendLine("        " & Strs(n))
+                        AspxCode.AppendLine("        " & Strs(n))
                     Next
                     Erase Strs
                     TagText = Mid(TagText, endP + 1)
@@ -316,11 +316,11 @@ Public Class Generate
                             Str1 = "AppendLine"
                         End If
                         If Strs(n).StartsWith("{$") AndAlso Strs(n).EndsWith("$}") AndAlso InStr(2, Strs(n), "{$") = 0 Then
-                            Templets.AppendLine("        BrisaViaStr." & Str1 & "(" & Mid(Strs(n), 3, Len(Strs(n)) - 4) & ")")
+                            AspxCode.AppendLine("        BrisaViaStr." & Str1 & "(" & Mid(Strs(n), 3, Len(Strs(n)) - 4) & ")")
                         Else
                             Strs(n) = Strs(n).Replace("""", """""").Replace("</script>", "</"" & ""script>")
-                            Strs(n) = Regex.Replace(Strs(n), "\{\$([^$]+)\$\}", AddressOf ReplaceRegex1)
-                            Templets.AppendLine("        BrisaViaStr." & Str1 & "(""" & Strs(n) & """)")
+                            Strs(n) = Regex.Replace(Strs(n), "\{\$([^$]+)\$\}", AddressOf SpliceVariable)
+                            AspxCode.AppendLine("        BrisaViaStr." & Str1 & "(""" & Strs(n) & """)")
                         End If
                     End If
                 Next
@@ -329,13 +329,13 @@ Public Class Generate
             End If
         Loop
 
-        Templets.AppendLine("        Response.Write(BrisaViaStr.ToString)")
-        Templets.AppendLine("        BrisaViaStr = NoThing")
-        Templets.AppendLine("   End Sub")
-        Templets.AppendLine("</script>")
+        AspxCode.AppendLine("        Response.Write(BrisaViaStr.ToString)")
+        AspxCode.AppendLine("        BrisaViaStr = NoThing")
+        AspxCode.AppendLine("   End Sub")
+        AspxCode.AppendLine("</script>")
 
-        Dim Str As String = Templets.ToString()
-        Templets = Nothing
+        Dim Str As String = AspxCode.ToString()
+        AspxCode = Nothing
         ' WebPath and UpFolder are baked into the generated string literals at generation time.
         ' For example, "a" & WebPath & "b" becomes one literal that holds the current value.
         Str = Regex.Replace(Str, "\"" \& WebPath \& \""", StringExt.WebPath)
@@ -346,7 +346,7 @@ Public Class Generate
             ' created above.
             Call StringExt.WriteFile(Mid(FileName, InStr(FileName, "/") + 1) & ".aspx", Str)
         End SyncLock
-        Templets = Nothing
+        AspxCode = Nothing
     End Sub
 #End Region
 #Region "处理标签"
@@ -365,7 +365,7 @@ Public Class Generate
     ''' <returns></returns>
     ''' <remarks></remarks>
     Protected Function ExeTag(ByVal TagName As String, ByVal TagText As String)
-        Dim startP As Integer, midP As Integer, endP As Integer, Tag1 As String, endTagText As String
+        Dim startP As Integer, midP As Integer, endP As Integer, Tag1 As String, OpenTag As String
         Dim Tags As New ArrayList
         Dim i As Integer
         If TagText.EndsWith("/>") = False Then
@@ -375,7 +375,7 @@ Public Class Generate
                 System.Web.HttpContext.Current.Response.Write(TagText & "错误")
                 System.Web.HttpContext.Current.Response.End()
             End If
-            endTagText = Left(TagText, startP)
+            OpenTag = Left(TagText, startP)
             TagText = Mid(TagText, startP + 1, Len(TagText) - startP - Len(TagName) - 12)
             startP = 0
             ' Each nested brisavia tag body is hidden behind a {TagArray(n)} placeholder. This
@@ -398,14 +398,14 @@ Public Class Generate
                         endP = InStr(endP + 1, TagText, "<brisavia:" & Tag1 & " ")
                         If (endP = 0) OrElse (endP > midP) Then
                             Tags.Add(Mid(TagText, startP + 1, midP - startP - 1))
-                            TagText = Left(TagText, startP) & "{TagArray(" & CStr(Tags.Count - 1) & ")}" & Mid(TagText, midP)
+                            TagText = Left(TagText, startP) & "{TagArray(" & Tags.Count - 1 & ")}" & Mid(TagText, midP)
                             startP = InStr(startP, TagText, "</brisavia:" & Tag1 & ">")
                             Exit Do
                         End If
                     Loop
                 End If
             Loop
-            TagText = endTagText & TagText & "</brisavia:" & TagName & ">"
+            TagText = OpenTag & TagText & "</brisavia:" & TagName & ">"
         End If
         Select Case TagName
             Case "category"
@@ -465,14 +465,14 @@ Public Class Generate
             End If
         Else
             '-------不带<item></item>标签
-            Dim endTagText As String = Left(TagText, InStr(TagText, ">"))
+            Dim OpenTag As String = Left(TagText, InStr(TagText, ">"))
             '替换{$chr(34)$}
-            endTagText = Regex.Replace(endTagText, "\{\$([^$\n\r]+)\$\}", AddressOf ReplaceRegex2)
+            OpenTag = Regex.Replace(OpenTag, "\{\$([^$\n\r]+)\$\}", AddressOf PackVariable)
             ' Only the opening tag, up to its first ">", is searched, so a ">" in a value must be
             ' written as &gt;. Quotes inside {$ $} were swapped for a marker first, so they do not
             ' end the value early. The leading space keeps the match from hitting the end of a
             ' longer attribute name. An empty value does not match and yields "".
-            Match = Regex.Match(endTagText, " " & AttributeName & "\=""([^""]+)""", RegexOptions.IgnoreCase)
+            Match = Regex.Match(OpenTag, " " & AttributeName & "\=""([^""]+)""", RegexOptions.IgnoreCase)
             If Match.Success Then
                 Strs = Match.Groups(1).Value
                 ' Entity escapes and the quote marker are turned back into characters.
@@ -497,7 +497,7 @@ Public Class Generate
     ''' <remarks></remarks>
     Protected Function GStr(ByVal Str As String) As String
         Dim Str1 As String = Str.Replace("""", """""")
-        Str1 = Regex.Replace(Str1, "\{\$([^$\n\r]+)\$\}", AddressOf ReplaceRegex4)
+        Str1 = Regex.Replace(Str1, "\{\$([^$\n\r]+)\$\}", AddressOf MarkVariable)
         ' Line breaks become chr(13)/chr(10) concatenations, because a VB string literal cannot
         ' span lines.
         Str1 = Str1.Replace(vbCr, "<brisavia:Variable> & chr(13) & </brisavia:Variable>").Replace(vbLf, "<brisavia:Variable> & chr(10) & </brisavia:Variable>")
@@ -526,7 +526,6 @@ Public Class Generate
     ''' <returns></returns>
     ''' <remarks></remarks>
     Protected Function GInt(ByVal Str As String) As String
-        Dim Str1 As String = Str.Replace(vbCr, "").Replace(vbLf, "").Trim
         ' {$expr$} is converted with Val when the page runs. Anything else is converted now, so ""
         ' or "abc" gives "0" and "12px" gives "12".
         If Str.StartsWith("{$") AndAlso Str.EndsWith("$}") Then
@@ -828,22 +827,22 @@ Public Class Generate
         ContentFoot = GetTagAttr(TagText, "Footer")
         ContentNotFound = GetTagAttr(TagText, "NotFound")
         Separated = GetTagAttr(TagText, "Separated")
-        Dim SqlDataReader As String = "Dr_" & Variable
+        Dim ReaderName As String = "Dr_" & Variable
         Dim Sql As String = "SqlStr_" & Variable
         TempStr.Append("<brisavia:code>")
         TempStr.Append("Dim ").Append(Sql).Append(" As String = ").AppendLine(GStr(GetTagAttr(TagText, "Sql")))
-        TempStr.Append("Dim ").Append(SqlDataReader).Append(" As SqlDataReader = Procedure.DataList(").Append(Sql).Append(",").Append(GInt(GetTagAttr(TagText, "Start"))).AppendLine(")")
+        TempStr.Append("Dim ").Append(ReaderName).Append(" As SqlDataReader = Procedure.DataList(").Append(Sql).Append(",").Append(GInt(GetTagAttr(TagText, "Start"))).AppendLine(")")
         ' The first Read decides between the list and NotFound. Each loop pass prints the current
         ' row and then reads the next one.
-        TempStr.Append("If ").Append(SqlDataReader).AppendLine(".Read Then")
+        TempStr.Append("If ").Append(ReaderName).AppendLine(".Read Then")
         If ContentHead <> "" Then
             TempStr.Append("</brisavia:code>").Append(ContentHead).Append("<brisavia:code>")
         End If
         TempStr.Append("  Do")
         TempStr.Append("</brisavia:code>")
-        TempStr.Append(Regex.Replace(AttributeName, "\{\@(\w+)\@\}", Function(m As Match) SqlDataReader & "(""" & m.Groups(1).Value & """).ToString()", RegexOptions.IgnoreCase))
+        TempStr.Append(Regex.Replace(AttributeName, "\{\@(\w+)\@\}", Function(m As Match) ReaderName & "(""" & m.Groups(1).Value & """).ToString()", RegexOptions.IgnoreCase))
         TempStr.Append("<brisavia:code>")
-        TempStr.Append("    If ").Append(SqlDataReader).AppendLine(".Read = false Then")
+        TempStr.Append("    If ").Append(ReaderName).AppendLine(".Read = false Then")
         TempStr.AppendLine("    Exit Do")
         TempStr.AppendLine("    End If")
         If Separated <> "" Then
@@ -861,7 +860,7 @@ Public Class Generate
         End If
         TempStr.AppendLine("End If")
         ' The reader is closed on both branches.
-        TempStr.Append(SqlDataReader).AppendLine(".Close()")
+        TempStr.Append(ReaderName).AppendLine(".Close()")
         TempStr.Append("</brisavia:code>")
 
         Return TempStr.ToString()
@@ -900,7 +899,6 @@ Public Class Generate
         Dim loopi As String = "i_" & Variable
         Dim TemplateStr As New StringBuilder
         TemplateStr.Append("<brisavia:code>")
-        Dim Url As String = System.Web.HttpContext.Current.Request.FilePath.ToLower()
         '定义各个变量
         TemplateStr.Append("Dim ").Append(PageCount).Append(" As Integer = ").AppendLine(GInt(GetTagAttr(TagText, "PageCount")))
         TemplateStr.Append("Dim ").Append(AlwaysShow).Append(" As String = ").AppendLine(GStr(GetTagAttr(TagText, "AlwaysShow")))
@@ -1117,11 +1115,7 @@ Public Class Generate
     ''' <summary>
     ''' The quote doubling done for the literal is undone inside the expression.
     ''' </summary>
-    Private Shared Function ReplaceRegex(ByVal m As Match) As String
-        Return """ & " & m.Groups(1).Value.Replace("""""", """") & " & """
-    End Function
-
-    Private Shared Function ReplaceRegex1(ByVal m As Match) As String
+    Private Shared Function SpliceVariable(ByVal m As Match) As String
         Return """ & " & m.Groups(1).Value.Replace("""""", """") & " & """
     End Function
 
@@ -1131,7 +1125,7 @@ Public Class Generate
     ''' <param name="m1"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Shared Function ReplaceRegex2(ByVal m1 As Match) As String
+    Private Shared Function PackVariable(ByVal m1 As Match) As String
         ' Quotes in the whole {$ $} match are replaced by a marker that GetTagAttr turns back into
         ' quotes.
         Return m1.Groups(0).Value.Replace("""", "<brisavia:Symbol/>")
@@ -1143,7 +1137,7 @@ Public Class Generate
     ''' <param name="m"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Shared Function ReplaceRegex4(ByVal m As Match) As String
+    Private Shared Function MarkVariable(ByVal m As Match) As String
         ' The markers become quote boundaries in GStr, which splices the expression between
         ' literal parts.
         Return "<brisavia:Variable> & " & m.Groups(1).Value.Replace("""""", """") & " & </brisavia:Variable>"

@@ -115,9 +115,7 @@ End Class
 Namespace WebCache
     Public Class Template
         Public Shared Function Folder() As String
-            ' ToLower binds to the literal only, so the key is the configured prefix followed
-            ' by "_template_folder", and the prefix keeps its own case.
-            Dim Key As String = ConfigurationManager.AppSettings("TECacheName") & "_Template_Folder".ToLower()
+            Dim Key As String = ConfigurationManager.AppSettings("TECacheName") & "_template_folder"
             If HttpContext.Current.Cache(Key) Is Nothing Then
                 Dim odata As DataTable = Category.Read("Template")
                 Dim drs() As DataRow = odata.Select("t_default=1")
@@ -186,7 +184,7 @@ Namespace WebCache
                         ' Any other name is taken as a table name after the prefix, and that
                         ' table must have a T_OrderId column. A "]" in the name is doubled so
                         ' the name stays inside the brackets.
-                        _Sql = "Select * From [" & TablePrefix & "" & Replace(CategoryName, "]", "]]") & "] Order By T_OrderId"
+                        _Sql = "Select * From [" & TablePrefix & Replace(CategoryName, "]", "]]") & "] Order By T_OrderId"
                 End Select
                 HttpContext.Current.Cache(Key) = DbHelper.ExecuteDataset(_Sql).Tables(0)
             End If

@@ -9,9 +9,9 @@ Public Class HotelOrder
             HttpContext.Current.Response.Write("已达免费版订单数量上限!")
             HttpContext.Current.Response.End()
         End If
-        Dim Tm1 As String = FilterStr(HttpContext.Current.Request.Form("Tm1"), 0)
-        Dim Tm2 As String = FilterStr(HttpContext.Current.Request.Form("Tm2"), 0)
-        Dim rooms As UInt16 = Val(HttpContext.Current.Request.Form("Rooms")), ComeNames As String = FilterStr(HttpContext.Current.Request.Form("ComeNames"), 0), Mobile As String = FilterStr(HttpContext.Current.Request.Form("Mobile"), 0), Email As String = FilterStr(HttpContext.Current.Request.Form("Email"), 0), Contact As String = FilterStr(HttpContext.Current.Request.Form("Contact"), 0), OText As String = FilterStr(HttpContext.Current.Request.Form("OText"), 0)
+        Dim Tm1 As String = FilterStr(HttpContext.Current.Request.Form("Tm1"), False)
+        Dim Tm2 As String = FilterStr(HttpContext.Current.Request.Form("Tm2"), False)
+        Dim rooms As UInt16 = Val(HttpContext.Current.Request.Form("Rooms")), ComeNames As String = FilterStr(HttpContext.Current.Request.Form("ComeNames"), False), Mobile As String = FilterStr(HttpContext.Current.Request.Form("Mobile"), False), Email As String = FilterStr(HttpContext.Current.Request.Form("Email"), False), Contact As String = FilterStr(HttpContext.Current.Request.Form("Contact"), False), OText As String = FilterStr(HttpContext.Current.Request.Form("OText"), False)
         If Not IsDate(Tm1) OrElse Not IsDate(Tm2) Then Return 0
         Tm1 = CDate(Tm1).ToString("yyyy-MM-dd")
         Dim Tm4 As String = DateAdd(DateInterval.Day, 1, CDate(Tm1)).ToString("yyyy-MM-dd"), Tm5 As String, ArrivelatetimeOption As Double = Val(HttpContext.Current.Request.Form("Arrivelatetime"))
@@ -67,16 +67,16 @@ Public Class HotelOrder
             rsRoom.Clear()
             Return 0
         End If
-        Dim HId As Integer = rsRoom.Rows(0)("R_HotelID"), room_price As Integer, Order_Fees As Integer, Order_Bonus As Integer, P As Integer, Mark As String
-        Mark = "|" & rsRoom.Rows(0)("R_SpecialPrice") & "|"
+        Dim HId As Integer = rsRoom.Rows(0)("R_HotelID"), room_price As Integer, Order_Fees As Integer, Order_Bonus As Integer, P As Integer, SpecialPrice As String
+        SpecialPrice = "|" & rsRoom.Rows(0)("R_SpecialPrice") & "|"
         Dim WeekNum As Integer, ThisDate As DateTime, I As Integer
         For I = 0 To Days - 1
             room_price = rsRoom.Rows(0)("R_Price")
             ThisDate = DateAdd(DateInterval.Day, I, StartDate)
-            P = InStr(Mark, "|" & ThisDate.Month & "-" & ThisDate.Day & ":")
+            P = InStr(SpecialPrice, "|" & ThisDate.Month & "-" & ThisDate.Day & ":")
             WeekNum = ThisDate.DayOfWeek
             If P > 0 Then
-                Tm4 = Mid(Mark, InStr(P, Mark, ":") + 1)
+                Tm4 = Mid(SpecialPrice, InStr(P, SpecialPrice, ":") + 1)
                 room_price = Val(Left(Tm4, InStr(Tm4, "|")))
             ElseIf WeekNum > 4 OrElse WeekNum < 1 Then
                 If WeekNum = 5 Then
@@ -134,46 +134,46 @@ Public Class HotelOrder
     End Function
     Public Shared Sub Del(ByVal OID As String)
         Dim OIDs As String() = Split(OID.Replace(" ", ""), ",")
-        Dim ddd As Integer, IsPic As String = "", Mark As String = ""
-        Dim rs As DataTable, rsDR As SqlDataReader, Added As String = ""
+        Dim Id As Integer, PicIds As String = "", SetSql As String = ""
+        Dim rs As DataTable, rsDR As SqlDataReader, OrderIds As String = ""
         Dim I As Integer
         For I = 0 To UBound(OIDs)
-            ddd = Val(OIDs(I))
-            rs = DbHelpers.DbHelper.ExecuteDataset("Select O_ID,O_HotelID,O_R_Count,O_Mark From [" & TablePrefix & "HotelOrder] Where O_ID=" & ddd).Tables(0)
+            Id = Val(OIDs(I))
+            rs = DbHelpers.DbHelper.ExecuteDataset("Select O_ID,O_HotelID,O_R_Count,O_Mark From [" & TablePrefix & "HotelOrder] Where O_ID=" & Id).Tables(0)
             If rs.Rows.Count > 0 Then
-                Added = Added & "," & ddd
+                OrderIds = OrderIds & "," & Id
                 '删除订单的时候判断是否评论过的，如果评论过则连同评论一起删除(以前订单删除时不删除点评，现在加上删除点评，并重新计算酒店的点评)
                 If rs.Rows(0)("O_R_Count") > 0 Then
                     '修改酒店点评数，点评的图片成为无主状态
-                    IsPic = ""
+                    PicIds = ""
                     '1表示点评的图片是无主状态
-                    DbHelpers.DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "HotelPic] Set P_UserId=1 Where P_Mark=1 And P_O_Id=" & ddd)
+                    DbHelpers.DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "HotelPic] Set P_UserId=1 Where P_Mark=1 And P_O_Id=" & Id)
                     'O_R_Count表示酒店订单是否评论
-                    rsDR = DbHelpers.DbHelper.ExecuteReader(CommandType.Text, "Select P_ID From [" & TablePrefix & "HotelPic] Where P_Mark=0 And P_O_Id=" & ddd)
+                    rsDR = DbHelpers.DbHelper.ExecuteReader(CommandType.Text, "Select P_ID From [" & TablePrefix & "HotelPic] Where P_Mark=0 And P_O_Id=" & Id)
                     Do While rsDR.Read
-                        IsPic = IsPic & "," & rsDR("P_ID")
+                        PicIds = PicIds & "," & rsDR("P_ID")
                     Loop
                     rsDR.Close()
-                    If IsPic <> "" Then HotelPic.Del(IsPic.Substring(1))
+                    If PicIds <> "" Then HotelPic.Del(PicIds.Substring(1))
                     If rs.Rows(0)("O_Mark") = 5 Then
-                        Mark = "H_Reviewss=H_Reviewss-1"
+                        SetSql = "H_Reviewss=H_Reviewss-1"
                         If rs.Rows(0)("O_R_Count") >= Val(WebCache.Sys.Read("HotelReviews")(9)) Then
-                            Mark = Mark & ",H_HaoPing=H_HaoPing-1"
+                            SetSql = SetSql & ",H_HaoPing=H_HaoPing-1"
                         ElseIf rs.Rows(0)("O_R_Count") >= Val(WebCache.Sys.Read("HotelReviews")(10)) Then
-                            Mark = Mark & ",H_ZhongPing=H_ZhongPing-1"
+                            SetSql = SetSql & ",H_ZhongPing=H_ZhongPing-1"
                         Else
-                            Mark = Mark & ",H_ChaPing=H_ChaPing-1"
+                            SetSql = SetSql & ",H_ChaPing=H_ChaPing-1"
                         End If
-                        DbHelpers.DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "Hotel] Set " & Mark & " Where H_ID=" & rs.Rows(0)("O_HotelID"))
+                        DbHelpers.DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "Hotel] Set " & SetSql & " Where H_ID=" & rs.Rows(0)("O_HotelID"))
                     End If
                 End If
                 rs.Clear()
-                DbHelpers.DbHelper.ExecuteNonQuery("Delete From [" & TablePrefix & "HotelOrder] Where O_ID=" & ddd)
+                DbHelpers.DbHelper.ExecuteNonQuery("Delete From [" & TablePrefix & "HotelOrder] Where O_ID=" & Id)
             Else
                 rs.Clear()
             End If
         Next I
-        If Added <> "" AndAlso BrisaVia.BLL.WebCache.NewOrder.Hotel().Select("O_ID In (" & Added.Substring(1) & ")").Length > 0 Then System.Web.HttpContext.Current.Cache.Remove(ConfigurationManager.AppSettings("TECacheName") & "_hotelneworder")
+        If OrderIds <> "" AndAlso BrisaVia.BLL.WebCache.NewOrder.Hotel().Select("O_ID In (" & OrderIds.Substring(1) & ")").Length > 0 Then System.Web.HttpContext.Current.Cache.Remove(ConfigurationManager.AppSettings("TECacheName") & "_hotelneworder")
         OIDs = Nothing
     End Sub
 End Class

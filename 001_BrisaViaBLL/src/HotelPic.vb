@@ -144,10 +144,10 @@ Public Class HotelPic
     ''' <param name="Pic">源图片地址</param>
     Public Shared Function AddShuiYin(ByVal Pic As String) As Integer
         ' Item 6 of the cached settings is a "|"-separated list of percentages. Items 4 and 5 are
-        ' the base height and width.
+        ' the base width and height.
         Dim thumb() As String = WebCache.Sys.Read("HotelReviews")(6).ToString.Split("|"c)
-        Dim ShowHeight As Short = Val(WebCache.Sys.Read("HotelReviews")(4))
-        Dim ShowWidth As Short = Val(WebCache.Sys.Read("HotelReviews")(5))
+        Dim ShowWidth As Short = Val(WebCache.Sys.Read("HotelReviews")(4))
+        Dim ShowHeight As Short = Val(WebCache.Sys.Read("HotelReviews")(5))
         Dim webpath As String = System.Web.HttpContext.Current.Server.MapPath(StringExt.UpFolder)
         Dim sPic As String
         Dim Num As Short = 1
@@ -159,8 +159,8 @@ Public Class HotelPic
                 ' Num reaches 2 before first use, so the first thumbnail gets Chr(97)='a' after
                 ' each slash: "hotel/x.jpg" becomes "hotel\ax.jpg".
                 sPic = webpath & Pic.Replace("/", "\" & Chr(95 + Num))
-                ' Sizes are percentages of the base: height 600 at 50 gives 300.
-                Upload.MakeThumbnail(webpath & Pic.Replace("/", "\"), sPic, ShowHeight * Val(thumb(i)) / 100, ShowWidth * Val(thumb(i)) / 100)
+                ' Sizes are percentages of the base: width 600 at 50 gives 300.
+                Upload.MakeThumbnail(webpath & Pic.Replace("/", "\"), sPic, ShowWidth * Val(thumb(i)) / 100, ShowHeight * Val(thumb(i)) / 100)
                 Upload.AddShuiYinPic(sPic)
                 ' Stops after ten thumbnails, 'a' to 'j'.
                 If Num > 10 Then Exit For

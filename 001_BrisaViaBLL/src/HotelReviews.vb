@@ -36,37 +36,37 @@ Public Class HotelReviews
                 Pics = Nothing
                 Return "最多上传" & Sys.Read("HotelReviews")(0) & "张图片"
             End If
-            Dim FId, Count As Integer
+            Dim FId, OrderId As Integer
             Dim CPreview As Short
-            Dim FPic, FIDs, sql As String
-            Count = Val(DbHelpers.DbHelper.ExecuteScalar(CommandType.Text, "Select Max(P_OrderId) From [" & StringExt.TablePrefix & "HotelPic] Where P_H_Id = " & HId).ToString)
+            Dim PicTitle, FIDs, sql As String
+            OrderId = Val(DbHelpers.DbHelper.ExecuteScalar(CommandType.Text, "Select Max(P_OrderId) From [" & StringExt.TablePrefix & "HotelPic] Where P_H_Id = " & HId).ToString)
             FIDs = ""
             CPreview = 0
-            Dim Max As Single = Val(Sys.Read("HotelReviews")(4))
-            Dim Max2 As Single = Val(Sys.Read("HotelReviews")(5))
+            Dim ThumbnailWidth As Single = Val(Sys.Read("HotelReviews")(4))
+            Dim ThumbnailHeight As Single = Val(Sys.Read("HotelReviews")(5))
             Dim PicImg As Drawing.Image
             Dim PicW, PicH As Single
             For k As Short = 0 To Pics.Length - 1
                 If Pics(k) <> "" Then
                     If HttpContext.Current.Request.Form("R_Pic_Title_" & k) IsNot Nothing Then
-                        FPic = StringExt.FilterStr(HttpContext.Current.Request.Form("R_Pic_Title_" & k), False)
+                        PicTitle = StringExt.FilterStr(HttpContext.Current.Request.Form("R_Pic_Title_" & k), False)
                         FId = Val(DbHelpers.DbHelper.ExecuteScalar(CommandType.Text, "Select F_ID From [" & StringExt.TablePrefix & "UpFile] Where F_RanNum = @RanNum And F_Dy=0 And F_Name=@Pic", New SqlClient.SqlParameter("@RanNum", R_RanNum), New SqlClient.SqlParameter("@Pic", Pics(k))).ToString)
-                        If FPic <> "" AndAlso FId > 0 Then
+                        If PicTitle <> "" AndAlso FId > 0 Then
                             FIDs &= "," & FId
-                            Count += 1
+                            OrderId += 1
                             PicImg = Drawing.Image.FromFile(HttpContext.Current.Server.MapPath(StringExt.UpFolder & Pics(k)))
                             PicW = PicImg.Width : PicH = PicImg.Height
                             PicImg.Dispose()
                             CPreview = 0
-                            If Max * CInt(Max2) > 0 Then
-                                If (PicW / PicH) = (Max / Max2) Then
-                                    Upload.MakeThumbnail(HttpContext.Current.Server.MapPath(StringExt.UpFolder & Pics(k)), HttpContext.Current.Server.MapPath(StringExt.UpFolder & Pics(k)), CInt(Max), CInt(Max2))
+                            If ThumbnailWidth * CInt(ThumbnailHeight) > 0 Then
+                                If (PicW / PicH) = (ThumbnailWidth / ThumbnailHeight) Then
+                                    Upload.MakeThumbnail(HttpContext.Current.Server.MapPath(StringExt.UpFolder & Pics(k)), HttpContext.Current.Server.MapPath(StringExt.UpFolder & Pics(k)), CInt(ThumbnailWidth), CInt(ThumbnailHeight))
                                     CPreview = 1
                                 End If
                             End If
                             sql = "Insert Into [" & StringExt.TablePrefix & "HotelPic] (P_H_Id,P_UserId,P_O_Id,P_Pic,P_Title,P_OrderId,P_Preview) values (" & _
-                                              HId & "," & UserID & "," & OId & ",@Pic,@Title," & Count & "," & CPreview & ")"
-                            DbHelpers.DbHelper.ExecuteNonQuery(sql, New SqlClient.SqlParameter("@Pic", Pics(k)), New SqlClient.SqlParameter("@Title", FPic))
+                                              HId & "," & UserID & "," & OId & ",@Pic,@Title," & OrderId & "," & CPreview & ")"
+                            DbHelpers.DbHelper.ExecuteNonQuery(sql, New SqlClient.SqlParameter("@Pic", Pics(k)), New SqlClient.SqlParameter("@Title", PicTitle))
                         End If
                     End If
                 End If

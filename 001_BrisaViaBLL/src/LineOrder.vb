@@ -16,11 +16,11 @@ Public Class LineOrder
             HttpContext.Current.Response.Write("已达免费版订单数量上限!")
             HttpContext.Current.Response.End()
         End If
-        Dim NowDate As Date, m_Contact, m_MoneyObject As String
+        Dim StartDate As Date, m_Contact, m_SpecialPrice As String
         Dim m_bonusCount, m_feesCount As Integer, GroupCount As UShort
         Dim m_childrenbonus, m_bonus, m_childrenprice, m_price, m_adult, m_children As UShort
         Dim tmpST, tmpSD, m_Visitor As String
-        Dim MSCol As MatchCollection
+        Dim PriceMatch As MatchCollection
 
         tmpSD = FilterStr(HttpContext.Current.Request.Form("o_date"), False)
         m_Contact = FilterStr(HttpContext.Current.Request.Form("o_contact"), False)
@@ -41,7 +41,7 @@ Public Class LineOrder
 
 StartAddOrder:
         m_Visitor = "" '临时出游人信息
-        For i As Integer = 1 To CType(m_children + m_adult, UShort)
+        For i As Integer = 1 To m_children + m_adult
             '依次为名字、性别、证件类型、证件号码
             tmpST = FilterStr(HttpContext.Current.Request.Form("o_realname_" & i), False)
             If ReTest(tmpST, "realname") = False Then Exit Function
@@ -59,45 +59,45 @@ StartAddOrder:
             m_Visitor &= "," & tmpST
         Next
 
-        NowDate = CDate(tmpSD)
+        StartDate = CDate(tmpSD)
         Dim ldt As DataTable = LineData.GetData(ThisId, "L_SpecialPrice,L_StartDate,L_Price,L_ChildrenPrice,L_Bonus,L_ChildrenBonus")
         If ldt.Rows.Count = 0 Then
             ldt.Clear()
             Return 0
         End If
-        m_MoneyObject = ldt.Rows(0)("L_SpecialPrice")
-        Dim m_state As String = ldt.Rows(0)("L_StartDate")
+        m_SpecialPrice = ldt.Rows(0)("L_SpecialPrice")
+        Dim m_Schedule As String = ldt.Rows(0)("L_StartDate")
         m_price = CType(ldt.Rows(0)("L_Price"), UShort)
         m_childrenprice = CType(ldt.Rows(0)("L_ChildrenPrice"), UShort)
         m_bonus = CType(ldt.Rows(0)("L_Bonus"), UShort)
         m_childrenbonus = CType(ldt.Rows(0)("L_ChildrenBonus"), UShort)
         ldt.Clear()
 
-        If m_state <> "天天发团" Then
-            If ReTest(m_state & ",", "^(((0?[1-9])|(1[0-2]))-((0?[1-9])|([0-2][0-9])|(3[0-1])),)+$") Then
-                tmpST = Replace(Replace("," & m_state & ",", ",0", ","), "-0", "-")
-                If InStr(tmpST, "," & NowDate.Month & "-" & NowDate.Day & ",") = 0 Then Return 0
+        If m_Schedule <> "天天发团" Then
+            If ReTest(m_Schedule & ",", "^(((0?[1-9])|(1[0-2]))-((0?[1-9])|([0-2][0-9])|(3[0-1])),)+$") Then
+                tmpST = Replace(Replace("," & m_Schedule & ",", ",0", ","), "-0", "-")
+                If InStr(tmpST, "," & StartDate.Month & "-" & StartDate.Day & ",") = 0 Then Return 0
                 GroupCount = 1
-            ElseIf ReTest(m_state & ",", "^([一二三四五六日],)+$") Then
+            ElseIf ReTest(m_Schedule & ",", "^([一二三四五六日],)+$") Then
                 Dim DayArr() As String = {"日", "一", "二", "三", "四", "五", "六"}
-                If InStr(m_state, DayArr(NowDate.DayOfWeek)) = 0 Then Return 0
+                If InStr(m_Schedule, DayArr(StartDate.DayOfWeek)) = 0 Then Return 0
                 GroupCount = 2
-            ElseIf ReTest(m_state & ",", "^(((0?[1-9])|([0-2][0-9])|(3[01])),)+$") Then
-                If InStr("," & m_state & ",", "," & NowDate.Day & ",") = 0 Then Return 0
+            ElseIf ReTest(m_Schedule & ",", "^(((0?[1-9])|([0-2][0-9])|(3[01])),)+$") Then
+                If InStr("," & m_Schedule & ",", "," & StartDate.Day & ",") = 0 Then Return 0
                 GroupCount = 3
             End If
         End If
 
-        MSCol = Regex.Matches("|" & m_MoneyObject & "|", "(\|)(0?)" & NowDate.Month & "-(0?)" & NowDate.Day & "\:([0-9]+)\:([0-9]+)(\|)", RegexOptions.IgnoreCase)
-        If MSCol.Count > 0 Then
-            m_price = Val(MSCol(0).Groups(4).Value)
-            m_childrenprice = Val(MSCol(0).Groups(5).Value)
+        PriceMatch = Regex.Matches("|" & m_SpecialPrice & "|", "(\|)(0?)" & StartDate.Month & "-(0?)" & StartDate.Day & "\:([0-9]+)\:([0-9]+)(\|)", RegexOptions.IgnoreCase)
+        If PriceMatch.Count > 0 Then
+            m_price = Val(PriceMatch(0).Groups(4).Value)
+            m_childrenprice = Val(PriceMatch(0).Groups(5).Value)
         End If
         If m_price = 0 Then Return 0
 
         m_feesCount = CInt(m_price) * m_adult
         m_bonusCount = CInt(m_bonus) * m_adult
-        If CType(m_children, UShort) > 0 Then
+        If m_children > 0 Then
             m_feesCount += CInt(m_childrenprice) * m_children
             m_bonusCount += CInt(m_childrenbonus) * m_children
         End If
@@ -131,12 +131,12 @@ StartAddOrder:
     End Function
 
     Public Shared Function UpDate(ByVal OId As Integer, ByVal Mark As Integer, Optional ByVal CancelReason As String = Nothing) As Boolean
-        Dim m_oldstate As UShort = Val(DbHelper.ExecuteScalar(CommandType.Text, "Select O_Mark From [" & TablePrefix & "LineOrder] Where O_ID=" & OId))
-        Dim tmpSt As String = "UpDate [" & TablePrefix & "LineOrder] Set O_Mark=" & Mark
+        Dim OldMark As UShort = Val(DbHelper.ExecuteScalar(CommandType.Text, "Select O_Mark From [" & TablePrefix & "LineOrder] Where O_ID=" & OId))
+        Dim Sql As String = "UpDate [" & TablePrefix & "LineOrder] Set O_Mark=" & Mark
         If Mark > 5 OrElse Mark < 0 Then Return False
-        If Mark = 1 AndAlso CancelReason IsNot Nothing Then tmpSt &= ",O_CancelReason='" & Replace(CancelReason, "'", "''") & "'"
-        DbHelper.ExecuteNonQuery(tmpSt & " Where O_Id=" & OId)
-        If m_oldstate <> Mark Then
+        If Mark = 1 AndAlso CancelReason IsNot Nothing Then Sql &= ",O_CancelReason='" & Replace(CancelReason, "'", "''") & "'"
+        DbHelper.ExecuteNonQuery(Sql & " Where O_Id=" & OId)
+        If OldMark <> Mark Then
             If Mark = 1 Then
                 If WebCache.NewOrder.Line.Select("O_ID=" & OId).Length > 0 Then HttpContext.Current.Cache.Remove(ConfigurationManager.AppSettings("TECacheName") & "_lineneworder")
             End If

@@ -64,7 +64,6 @@ Public Class LinePic
     End Sub
     Public Shared Sub Del(ByVal PID As String)
         PID = PID.Replace(" ", "")
-        Dim Pic As String
         Dim P_L_Id As Integer
         Dim P_OrderId As Integer
         Dim ID() As String=Split(PID,",")
@@ -110,27 +109,27 @@ Public Class LinePic
     
     '给照片批量加水印
     Public Shared Function AddShuiYin(ByVal Pic As String) As Integer
-        Dim st,Width_Old, Height_Old As Short'源图片的大小
+        Dim Num,Width, Height As Short'源图片的大小
         Dim Path_Pic As String  '保存的路径
         Dim Path_Upload As String
         
-        Dim LineReviews() As String = WebCache.Sys.Read("LineReviews")(6).ToString.Split("|") '获取限制上传大小
-        Width_Old = Val(WebCache.Sys.Read("LineReviews")(4))
-        Height_Old = Val(WebCache.Sys.Read("LineReviews")(5)) '图片限制的大小没有必要写入到缓存，
+        Dim ImgSet() As String = WebCache.Sys.Read("LineReviews")(6).ToString.Split("|") '获取限制上传大小
+        Width = Val(WebCache.Sys.Read("LineReviews")(4))
+        Height = Val(WebCache.Sys.Read("LineReviews")(5)) '图片限制的大小没有必要写入到缓存，
         
         Path_Pic = HttpContext.Current.Server.MapPath(StringExt.UpFolder)
-        st=1
+        Num=1
         Dim I As Short
-        For I = 0 To LineReviews.Length - 1
-            If Val(LineReviews(I)) > 0 Then
-                st=st+1
-                Path_Upload = Path_Pic & Pic.Replace("/", "\" & Chr(95 + st))
-                Upload.MakeThumbnail(Path_Pic & Pic.Replace("/", "\"), Path_Upload, Width_Old * Val(LineReviews(I)) / 100, Height_Old * Val(LineReviews(I)) / 100)
+        For I = 0 To ImgSet.Length - 1
+            If Val(ImgSet(I)) > 0 Then
+                Num=Num+1
+                Path_Upload = Path_Pic & Pic.Replace("/", "\" & Chr(95 + Num))
+                Upload.MakeThumbnail(Path_Pic & Pic.Replace("/", "\"), Path_Upload, Width * Val(ImgSet(I)) / 100, Height * Val(ImgSet(I)) / 100)
                 Upload.AddShuiYinPic(Path_Upload)
-                If st>10 Then Exit For
+                If Num>10 Then Exit For
             End If
         Next
         Upload.AddShuiYinPic( Path_Pic & Pic)
-        Return st
+        Return Num
     End Function
 End Class

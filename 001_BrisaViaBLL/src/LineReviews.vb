@@ -27,7 +27,7 @@ Public Class LineReviews
         Odr.Dispose()
         '上传图片
         Dim RPic As String = FilterStr(HttpContext.Current.Request.Form("R_Pic"))
-        Dim ArrPic() As String, PicTitle As String, PicID As Integer, n As Integer, PicID0 As String
+        Dim ArrPic() As String, PicTitle As String, PicID As Integer, n As Integer, FileIds As String
         If RPic <> "" Then
             ArrPic = RPic.Split(",")
             If ArrPic.Length > Val(WebCache.Sys.Read("LineReviews")(0)) Then
@@ -35,31 +35,31 @@ Public Class LineReviews
                 Return "最多上传" & WebCache.Sys.Read("LineReviews")(0) & "张图片"
             End If
             n = Val(DbHelper.ExecuteScalar(CommandType.Text, "Select Max(P_OrderId) From [" & TablePrefix & "LinePic] Where P_L_Id = " & lineID).ToString)
-            PicID0 = ""
-            Dim MiaoshouPic As Short = 0
+            FileIds = ""
+            Dim Preview As Short = 0
             Dim FileImg As System.Drawing.Image, FileWidth, FileHeight As Single, ThumbnailWidth As Single = Val(WebCache.Sys.Read("LineReviews")(4)), ThumbnailHeight As Single = Val(WebCache.Sys.Read("LineReviews")(5))
             For i As Short = 0 To ArrPic.Length - 1
                 If ArrPic(i) <> "" AndAlso HttpContext.Current.Request.Form("R_Pic_Title_" & i) IsNot Nothing Then
                     PicTitle = FilterStr(HttpContext.Current.Request.Form("R_Pic_Title_" & i))
                     PicID = Val(DbHelper.ExecuteScalar(CommandType.Text, "Select F_ID From [" & TablePrefix & "UpFile] Where F_RanNum = '" & RanNum & "' And F_Dy=0 And F_Name='" & ArrPic(i) & "'").ToString)
                     If PicTitle <> "" AndAlso PicID > 0 Then
-                        PicID0 &= "," & PicID
+                        FileIds &= "," & PicID
                         n += 1
                         FileImg = System.Drawing.Image.FromFile(HttpContext.Current.Server.MapPath(UpFolder & ArrPic(i)))
                         FileWidth = FileImg.Width
                         FileHeight = FileImg.Height
                         FileImg.Dispose()
-                        MiaoshouPic = 0
+                        Preview = 0
                         '生成缩略图，裁切后存储
                         If ThumbnailWidth * CInt(ThumbnailHeight) > 0 AndAlso FileWidth / FileHeight = ThumbnailWidth / ThumbnailHeight Then
                             Upload.MakeThumbnail(HttpContext.Current.Server.MapPath(UpFolder & ArrPic(i)), HttpContext.Current.Server.MapPath(UpFolder & ArrPic(i)), ThumbnailWidth, ThumbnailHeight)
-                            MiaoshouPic = 1
+                            Preview = 1
                         End If
-                        DbHelper.ExecuteNonQuery("Insert Into [" & TablePrefix & "LinePic] (P_L_Id,P_UserId,P_O_Id,P_Pic,P_Title,P_OrderId,P_Preview) values (" & lineID & "," & UserID & "," & OId & ",'" & ArrPic(i) & "','" & PicTitle & "'," & n & "," & MiaoshouPic & ")")
+                        DbHelper.ExecuteNonQuery("Insert Into [" & TablePrefix & "LinePic] (P_L_Id,P_UserId,P_O_Id,P_Pic,P_Title,P_OrderId,P_Preview) values (" & lineID & "," & UserID & "," & OId & ",'" & ArrPic(i) & "','" & PicTitle & "'," & n & "," & Preview & ")")
                     End If
                 End If
             Next
-            If PicID0 <> "" Then DbHelper.ExecuteNonQuery("Delete From [" & TablePrefix & "UpFile] Where F_ID in (" & PicID0.Substring(1) & ")")
+            If FileIds <> "" Then DbHelper.ExecuteNonQuery("Delete From [" & TablePrefix & "UpFile] Where F_ID in (" & FileIds.Substring(1) & ")")
             ArrPic = Nothing
         End If
         DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "LineOrder] Set O_R_Rating_0=" & Rating0 & ",O_R_Rating_1=" & Rating1 & ",O_R_Rating_2=" & Rating2 & ",O_R_Rating_3=" & Rating3 & ",O_R_Text ='" & RText & "',O_R_Impression ='," & RImpression & ",',O_Mark=4,O_R_Date=GetDate(),O_R_Count=" & Rating0 + Rating1 + Rating2 + Rating3 & " Where O_ID=" & OId)
@@ -89,13 +89,13 @@ Public Class LineReviews
         DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "Line] Set " & LineStr & ",L_Reviewss=L_Reviewss+1 Where L_ID=" & LineID)
 
         '图片
-        Dim UPicCount As UInteger, PicID As SqlDataReader, ArrPIcID As String = ""
-        PicID = Procedure.DataList("Select P_ID From [" & TablePrefix & "LinePic] Where P_Mark=0 And P_O_ID=" & OID, 0)
-        While PicID.Read
-            ArrPIcID &= "," & PicID("P_ID")
+        Dim UPicCount As UInteger, PicReader As SqlDataReader, PicIds As String = ""
+        PicReader = Procedure.DataList("Select P_ID From [" & TablePrefix & "LinePic] Where P_Mark=0 And P_O_ID=" & OID, 0)
+        While PicReader.Read
+            PicIds &= "," & PicReader("P_ID")
         End While
-        PicID.Close()
-        If ArrPIcID <> "" Then LinePic.Del(ArrPIcID.Substring(1))
+        PicReader.Close()
+        If PicIds <> "" Then LinePic.Del(PicIds.Substring(1))
         UPicCount = Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select Count(P_ID) From [" & TablePrefix & "LinePic] Where P_Mark=1 And P_O_ID=" & OID))
         Dim PointBonus As Integer
         If UPicCount > 0 AndAlso Val(WebCache.Sys.Read("LineReviews")(3)) > 0 Then

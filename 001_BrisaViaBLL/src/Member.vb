@@ -77,8 +77,7 @@ Public Class Member
             Throw New BrisaViaException(2, "验证码错误")
         End If
 
-        Dim strSql As StringBuilder
-        Dim Page As String = FilterStr(HttpContext.Current.Request.QueryString("Page"), False)
+        Dim Fields As StringBuilder
         Dim Value, U_RanNum, U_Email, U_Mobile As String
         Dim U_Name As String = FilterStr(HttpContext.Current.Request.Form("U_Name"), False)
         Dim U_Pass As String = FilterStr(HttpContext.Current.Request.Form("U_Pass"), False)
@@ -105,19 +104,19 @@ Public Class Member
             End If
         End If
 
-        strSql = New StringBuilder()
+        Fields = New StringBuilder()
         Dim InsertId As Integer
         Dim Values As New StringBuilder()
-        strSql.Append("u_name,u_pass,u_email,u_mobile,u_randcode,u_lastloginip,U_Mark")
+        Fields.Append("u_name,u_pass,u_email,u_mobile,u_randcode,u_lastloginip,U_Mark")
         Values.Append("'" & U_Name & "','" & MD5(U_Pass, 32) & "','" & U_Email & "','" & U_Mobile & "','','" & GetIP() & "',1")
         Value = HttpContext.Current.Request.Form("U_RealName")
         If Not Value Is Nothing Then
-            strSql.Append(",U_RealName")
+            Fields.Append(",U_RealName")
             Values.Append(",'" & FilterStr(Value, False) & "'")
         End If
         Value = HttpContext.Current.Request.Form("U_Sex")
         If Not Value Is Nothing Then
-            strSql.Append(",U_Sex")
+            Fields.Append(",U_Sex")
             Values.Append(",'" & FilterStr(Value, False) & "'")
         End If
         Value = HttpContext.Current.Request.Form("U_Phone")
@@ -125,7 +124,7 @@ Public Class Member
             If Value <> "" AndAlso Not ReTest(Value, "tel") Then
                 Throw New BrisaViaException(12, "电话号码不合法")
             End If
-            strSql.Append(",U_Phone")
+            Fields.Append(",U_Phone")
             Values.Append(",'" & FilterStr(Value, False) & "'")
         End If
         Value = HttpContext.Current.Request.Form("U_CardId")
@@ -133,7 +132,7 @@ Public Class Member
             If Value <> "" AndAlso Not CheckIDCard(Value) Then
                 Throw New BrisaViaException(13, "身份证号不合法")
             End If
-            strSql.Append(",U_CardId")
+            Fields.Append(",U_CardId")
             Values.Append(",'" & FilterStr(Value, False) & "'")
         End If
         Value = HttpContext.Current.Request.Form("U_Zip")
@@ -141,42 +140,42 @@ Public Class Member
             If Value <> "" AndAlso Not ReTest(Value, "zipcode") Then
                 Throw New BrisaViaException(14, "邮政编码不合法")
             End If
-            strSql.Append(",U_Zip")
+            Fields.Append(",U_Zip")
             Values.Append(",'" & FilterStr(Value, False) & "'")
         End If
         Value = HttpContext.Current.Request.Form("U_Address")
         If Not Value Is Nothing Then
-            strSql.Append(",U_Address")
+            Fields.Append(",U_Address")
             Values.Append(",'" & FilterStr(Value, False) & "'")
         End If
         Value = HttpContext.Current.Request.Form("U_Working")
         If Not Value Is Nothing Then
-            strSql.Append(",U_Working")
+            Fields.Append(",U_Working")
             Values.Append(",'" & FilterStr(Value, False) & "'")
         End If
         Value = HttpContext.Current.Request.Form("U_EDU")
         If Not Value Is Nothing Then
-            strSql.Append(",U_EDU")
+            Fields.Append(",U_EDU")
             Values.Append(",'" & FilterStr(Value, False) & "'")
         End If
         Value = HttpContext.Current.Request.Form("U_ShouRu")
         If Not Value Is Nothing Then
-            strSql.Append(",U_ShouRu")
+            Fields.Append(",U_ShouRu")
             Values.Append(",'" & FilterStr(Value, False) & "'")
         End If
         Value = HttpContext.Current.Request.Form("U_Marry")
         If Not Value Is Nothing Then
-            strSql.Append(",U_Marry")
+            Fields.Append(",U_Marry")
             Values.Append(",'" & FilterStr(Value, False) & "'")
         End If
         Value = HttpContext.Current.Request.Form("U_YuanYin")
         If Not Value Is Nothing Then
-            strSql.Append(",U_YuanYin")
+            Fields.Append(",U_YuanYin")
             Values.Append(",'" & FilterStr(Value, False) & "'")
         End If
         Value = HttpContext.Current.Request.Form("U_TuJing")
         If Not Value Is Nothing Then
-            strSql.Append(",U_TuJing")
+            Fields.Append(",U_TuJing")
             Values.Append(",'" & FilterStr(Value, False) & "'")
         End If
         Value = HttpContext.Current.Request.Form("U_Face")
@@ -189,16 +188,16 @@ Public Class Member
                     Value = ""
                 End If
             End If
-            strSql.Append(",U_Face")
+            Fields.Append(",U_Face")
             Values.Append(",'" & Value & "'")
         End If
-        DbHelper.ExecuteNonQuery(InsertId, "Insert into [" & TablePrefix & "User] (" & strSql.ToString() & ") values (" & Values.ToString() & ")")
+        DbHelper.ExecuteNonQuery(InsertId, "Insert into [" & TablePrefix & "User] (" & Fields.ToString() & ") values (" & Values.ToString() & ")")
         If Val(WebCache.Sys.Read("WebSet")(19)) > 0 Then
             DbHelper.ExecuteNonQuery("Insert into [" & TablePrefix & "BonusDetails] (B_UserId,B_Type,B_BonusCount) values (" & InsertId & ",7," & Val(WebCache.Sys.Read("WebSet")(19)) & ")")
             DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "User] Set U_Bonus=U_Bonus+" & Val(WebCache.Sys.Read("WebSet")(19)) & " Where U_ID=" & InsertId)
         End If
 
-        strSql = Nothing
+        Fields = Nothing
         Values = Nothing
         Login(U_Name, MD5(U_Pass, 32), True)
         Return InsertId
@@ -358,15 +357,15 @@ Public Class Member
     Public Shared Function Edit() As Boolean
         Dim strSql As StringBuilder
         Dim OldInfo As DataTable
-        Dim NewPass, OldRanNum As String
+        Dim NewPass, RanNum As String
         Dim Value As String
         Dim UserID As Integer = Val(GetSession("UserID"))
         Dim OldEmail As String
-        Dim OldFace, OldTrueName As String
+        Dim OldFace, OldName As String
         Dim OldMobile As String
         Dim OldPhone As String
         Dim IsPerfect As Boolean
-        Dim PassChanged As String
+        Dim OldPass As String
 
         OldInfo = DbHelper.ExecuteDataset("Select U_Name,U_Pass,U_Email,U_Mobile,U_Perfect,U_Face,U_Phone,U_CardId From [" & TablePrefix & "User] Where U_ID=" & UserID).Tables(0)
         If OldInfo.Rows.Count = 0 Then
@@ -374,24 +373,24 @@ Public Class Member
             Throw New BrisaViaException(1, "用户不存在")
         End If
         IsPerfect = OldInfo.Rows(0)("U_Perfect")
-        PassChanged = OldInfo.Rows(0)("U_Pass").ToString()
+        OldPass = OldInfo.Rows(0)("U_Pass").ToString()
         OldEmail = OldInfo.Rows(0)("U_Email").ToString()
         OldMobile = OldInfo.Rows(0)("U_Mobile").ToString()
         OldFace = OldInfo.Rows(0)("U_Face").ToString()
-        OldTrueName = OldInfo.Rows(0)("U_Name").ToString()
+        OldName = OldInfo.Rows(0)("U_Name").ToString()
         OldPhone = OldInfo.Rows(0)("U_Phone").ToString()
         OldInfo.Dispose()
 
 
-        OldRanNum = FilterStr(HttpContext.Current.Request.Form("U_RanNum"), False)
+        RanNum = FilterStr(HttpContext.Current.Request.Form("U_RanNum"), False)
         strSql = New StringBuilder()
 
         NewPass = HttpContext.Current.Request.Form("U_Pass")
         strSql.Append("UpDate [" & TablePrefix & "User] Set ")
-        If Not NewPass Is Nothing AndAlso NewPass <> "" AndAlso NewPass <> PassChanged Then
+        If Not NewPass Is Nothing AndAlso NewPass <> "" AndAlso NewPass <> OldPass Then
             strSql.Append("U_Pass='" & MD5(NewPass, 32) & "'")
         Else
-            strSql.Append("U_Pass='" & PassChanged & "'")
+            strSql.Append("U_Pass='" & OldPass & "'")
         End If
 
         Value = HttpContext.Current.Request.Form("U_Phone")
@@ -480,12 +479,12 @@ Public Class Member
         End If
 
         Value = HttpContext.Current.Request.Form("U_Face")
-        If Not Value Is Nothing AndAlso OldRanNum <> "" AndAlso OldFace <> Value Then
+        If Not Value Is Nothing AndAlso RanNum <> "" AndAlso OldFace <> Value Then
             If OldFace <> "" AndAlso System.IO.File.Exists(HttpContext.Current.Server.MapPath(UpFolder & OldFace)) Then System.IO.File.Delete(HttpContext.Current.Server.MapPath(UpFolder & OldFace))
             Value = FilterStr(Value, False)
             If Value <> "" Then
-                If Val(DbHelper.ExecuteScalar(CommandType.Text, "Select F_ID From [" & TablePrefix & "UpFile] Where F_Dy=0 And F_RanNum='" & OldRanNum & "' And F_Name='" & Value & "'").ToString()) > 0 Then
-                    DbHelper.ExecuteNonQuery("Delete From [" & TablePrefix & "UpFile] Where F_Dy=0 And F_RanNum='" & OldRanNum & "' And F_Name='" & Value & "'")
+                If Val(DbHelper.ExecuteScalar(CommandType.Text, "Select F_ID From [" & TablePrefix & "UpFile] Where F_Dy=0 And F_RanNum='" & RanNum & "' And F_Name='" & Value & "'").ToString()) > 0 Then
+                    DbHelper.ExecuteNonQuery("Delete From [" & TablePrefix & "UpFile] Where F_Dy=0 And F_RanNum='" & RanNum & "' And F_Name='" & Value & "'")
                 Else
                     Value = ""
                 End If
@@ -501,8 +500,8 @@ Public Class Member
             DbHelper.ExecuteNonQuery("Insert into [" & TablePrefix & "BonusDetails] (B_UserId,B_Type,B_BonusCount) values (" & UserID & ",8," & Val(WebCache.Sys.Read("WebSet")(20)) & ")")
             DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "User] Set U_Bonus=U_Bonus+" & Val(WebCache.Sys.Read("WebSet")(20)) & " Where U_ID=" & UserID)
         End If
-        If (Not NewPass Is Nothing AndAlso NewPass <> "" AndAlso NewPass <> PassChanged) Then
-            Login(OldTrueName, NewPass, False)
+        If (Not NewPass Is Nothing AndAlso NewPass <> "" AndAlso NewPass <> OldPass) Then
+            Login(OldName, NewPass, False)
         End If
         Return Not IsPerfect
     End Function
@@ -548,10 +547,9 @@ Public Class Member
         Dim Da As SqlDataReader
         Dim UserID As Integer
 
-        Dim OrderID, WhereUser, UploadFile As String
+        Dim OrderID, WhereUser As String
         OrderID = ""
         WhereUser = ""
-        UploadFile = ""
         For i As Integer = 0 To UBound(temp)
             UserID = Val(temp(i))
             If UserID > 0 Then WhereUser &= "," & UserID
@@ -614,15 +612,15 @@ Public Class Member
     '''<remarks></remarks>
     Public Shared Sub UpDateMark()
         Dim Temp() As String = Split(FilterStr(HttpContext.Current.Request.Form("U_ID"), False).Replace(" ", ""), ",")
-        Dim i, RanNum As Integer
+        Dim i, UserID As Integer
         Dim Mark As Integer
         Dim Result As DataTable
         For i = 0 To UBound(Temp)
-            RanNum = Val(Temp(i))
-            Mark = Val(HttpContext.Current.Request.Form("U_Mark_" & RanNum))
-            Result = DbHelper.ExecuteDataset("Select U_Mark,U_DzUserId From [" & TablePrefix & "User] Where U_ID=" & RanNum).Tables(0)
+            UserID = Val(Temp(i))
+            Mark = Val(HttpContext.Current.Request.Form("U_Mark_" & UserID))
+            Result = DbHelper.ExecuteDataset("Select U_Mark,U_DzUserId From [" & TablePrefix & "User] Where U_ID=" & UserID).Tables(0)
             If Result.Rows.Count > 0 Then
-                DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "User] Set U_RandCode='',U_Mark=" & Mark & " Where U_ID=" & RanNum)
+                DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "User] Set U_RandCode='',U_Mark=" & Mark & " Where U_ID=" & UserID)
 
             End If
             Result.Clear()

@@ -5,24 +5,24 @@ Imports BrisaVia.DbHelpers
 
 Public Class NewsReviews
     Public Shared Function Add(ByVal NewsID As Integer, ByVal R_Text As String) As String
-        Dim LID As Integer = Member.CheckLogin()
-        If LID < 1 Then LID = 1
+        Dim UserID As Integer = Member.CheckLogin()
+        If UserID < 1 Then UserID = 1
         If CType(DbHelper.ExecuteScalar(CommandType.Text, "Select N_ID From [" & TablePrefix & "News] Where N_ID=" & NewsID), Integer) = 0 Then Return "参数错误"
         If R_Text = "" Then Return "非法提交"
         Dim IP As String = GetIP()
         Dim LTime As String
         If Val(WebCache.Sys.Read("WebSet")(13)) > 0 Then
-            If LID > 1 Then
-                LTime = Convert.ToString(DbHelper.ExecuteScalar(CommandType.Text, "Select R_AddDate From [" & TablePrefix & "NewsReviews] Where R_NewsID=" & NewsID & " And R_UserID=" & LID & " Order By R_ID Desc"))
+            If UserID > 1 Then
+                LTime = Convert.ToString(DbHelper.ExecuteScalar(CommandType.Text, "Select R_AddDate From [" & TablePrefix & "NewsReviews] Where R_NewsID=" & NewsID & " And R_UserID=" & UserID & " Order By R_ID Desc"))
             Else
                 LTime = Convert.ToString(DbHelper.ExecuteScalar(CommandType.Text, "Select R_AddDate From [" & TablePrefix & "NewsReviews] Where R_NewsID=" & NewsID & " And R_IP='" & IP.Replace("'", "''") & "' Order By R_ID Desc"))
             End If
             If LTime <> "" Then
-                Dim Time1 As Double = DateDiff(DateInterval.Second, CDate(LTime), Now())
-                If Time1 < Val(WebCache.Sys.Read("WebSet")(13)) Then Return "请" & WebCache.Sys.Read("WebSet")(13) & "秒后再点评。"
+                Dim Seconds As Double = DateDiff(DateInterval.Second, CDate(LTime), Now())
+                If Seconds < Val(WebCache.Sys.Read("WebSet")(13)) Then Return "请" & WebCache.Sys.Read("WebSet")(13) & "秒后再点评。"
             End If
         End If
-        DbHelper.ExecuteNonQuery("Insert Into [" & TablePrefix & "NewsReviews] (R_UserID,R_NewsID,R_Text,R_Ip) Values (" & LID & "," & NewsID & ",'" & R_Text.Replace("'", "''") & "','" & IP.Replace("'", "''") & "')")
+        DbHelper.ExecuteNonQuery("Insert Into [" & TablePrefix & "NewsReviews] (R_UserID,R_NewsID,R_Text,R_Ip) Values (" & UserID & "," & NewsID & ",'" & R_Text.Replace("'", "''") & "','" & IP.Replace("'", "''") & "')")
         Return ""
     End Function
 

@@ -6,7 +6,7 @@ Public Class Procedure
     '公共分页
     Public Shared Function CommonPage(ByVal Fieldstr As String, ByVal tblName As String, ByVal Where As String, ByVal Orderby As String, ByVal pageSize As Integer, ByVal CurrentPageIndex As Integer, ByVal RecordCount As Integer) As SqlDataReader
         Dim cmdType As CommandType = CommandType.StoredProcedure
-        Dim cmdText As String = "" & StringExt.TablePrefix & "CommonPage"
+        Dim cmdText As String = StringExt.TablePrefix & "CommonPage"
         Dim Params(6) As DbParameter
         Params(0) = New SqlParameter("@Fieldstr", Fieldstr)
         Params(1) = New SqlParameter("@tblName", tblName)

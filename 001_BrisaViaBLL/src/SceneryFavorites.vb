@@ -12,7 +12,7 @@ Public Class SceneryFavorites
         If UId > 0 Then
             If Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select S_ID From [" & StringExt.TablePrefix & "Scenery] Where S_ID=" & SId)) = 0 Then Return 1
 
-            If Convert.ToInt32(DbHelper.ExecuteScalar(1, "Select F_ID From [" & StringExt.TablePrefix & "Favorites] Where F_UserId=" & UId & " And F_Adid=" & SId & " And F_Type=1")) > 0 Then Return 2
+            If Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select F_ID From [" & StringExt.TablePrefix & "Favorites] Where F_UserId=" & UId & " And F_Adid=" & SId & " And F_Type=1")) > 0 Then Return 2
 
             DbHelper.ExecuteNonQuery("Insert into [" & StringExt.TablePrefix & "Favorites] (F_Adid,F_UserId,F_Type) values (" & SId & "," & UId & ",1)")
 
@@ -27,10 +27,10 @@ Public Class SceneryFavorites
     ''' </summary>
     Public Shared Sub Del(Optional ByVal UserId As Integer = 0)
         Dim Arr() As String = Split(StringExt.FilterStr(HttpContext.Current.Request.QueryString("ID"), False).Replace(" ", ""), ",")
-        Dim RStr As New Text.StringBuilder(), Sql As String = "", i As Integer, num As Integer
+        Dim RStr As New Text.StringBuilder(), Sql As String = "", i As Integer, ThisID As Integer
         For i = 0 To UBound(Arr)
-            num = Val(Arr(i))
-            If num > 0 Then RStr.Append(",").Append(num)
+            ThisID = Val(Arr(i))
+            If ThisID > 0 Then RStr.Append(",").Append(ThisID)
         Next
         Arr = Nothing
 

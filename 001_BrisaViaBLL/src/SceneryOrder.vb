@@ -99,7 +99,7 @@ Public Class SceneryOrder
     ''' <param name="Mark">状态标识</param>
     ''' <param name="CancelReason">取消原因</param>
     Public Shared Function UpDate(ByVal OId As Integer, ByVal Mark As Integer, Optional ByVal CancelReason As String = Nothing) As Boolean
-        Dim Value As UShort = Val(DbHelper.ExecuteScalar(CommandType.Text, "Select O_Mark From [" & StringExt.TablePrefix & "SceneryOrder] Where O_ID=" & OId)), Sql As String = "UpDate [" & StringExt.TablePrefix & "SceneryOrder] Set O_Mark=" & Mark
+        Dim OldMark As UShort = Val(DbHelper.ExecuteScalar(CommandType.Text, "Select O_Mark From [" & StringExt.TablePrefix & "SceneryOrder] Where O_ID=" & OId)), Sql As String = "UpDate [" & StringExt.TablePrefix & "SceneryOrder] Set O_Mark=" & Mark
 
         If Mark > 5 OrElse Mark < 0 Then Return False
 
@@ -107,7 +107,7 @@ Public Class SceneryOrder
 
         DbHelper.ExecuteNonQuery(Sql & " Where O_Id=" & OId)
 
-        If Value <> Mark AndAlso Mark = 1 AndAlso WebCache.NewOrder.Scenery.Select("O_ID=" & OId).Length > 0 Then Current.Cache.Remove(ConfigurationManager.AppSettings("TECacheName") & "_sceneryneworder")
+        If OldMark <> Mark AndAlso Mark = 1 AndAlso WebCache.NewOrder.Scenery.Select("O_ID=" & OId).Length > 0 Then Current.Cache.Remove(ConfigurationManager.AppSettings("TECacheName") & "_sceneryneworder")
 
         Return True
     End Function

@@ -39,18 +39,18 @@ Public Class SceneryPic
     Public Shared Sub Edit()
         Dim PID As Int32 = Val(System.Web.HttpContext.Current.Request.Form("P_ID"))
         Dim PTitle As String = StringExt.FilterStr(System.Web.HttpContext.Current.Request.Form("P_Title"), False).Replace("&nbsp;", "")
-        Dim Oid As Int32 = Val(System.Web.HttpContext.Current.Request.Form("P_OrderId"))
+        Dim OrderId As Int32 = Val(System.Web.HttpContext.Current.Request.Form("P_OrderId"))
 
-        If Oid > 0 AndAlso PID > 0 AndAlso PTitle <> "" Then
+        If OrderId > 0 AndAlso PID > 0 AndAlso PTitle <> "" Then
             Dim Dt As DataTable = DbHelper.ExecuteDataset("Select P_OrderId,P_Title,P_S_Id From [" & StringExt.TablePrefix & "SceneryPic] Where P_ID=" & PID).Tables(0)
             If Dt.Rows.Count > 0 Then
-                If Dt.Rows(0)("P_OrderId") <> Oid Then
-                    Dim ReOid As Int32 = Val(DbHelper.ExecuteScalar(CommandType.Text, "Select P_Id From [" & StringExt.TablePrefix & "SceneryPic] Where P_OrderID=" & Oid & " And P_S_Id=" & Dt.Rows(0)("P_S_Id")).ToString)
-                    If ReOid > 0 Then
-                        DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "SceneryPic] Set P_OrderId=" & Dt.Rows(0)("P_OrderId") & " Where P_ID=" & ReOid)
+                If Dt.Rows(0)("P_OrderId") <> OrderId Then
+                    Dim OtherId As Int32 = Val(DbHelper.ExecuteScalar(CommandType.Text, "Select P_Id From [" & StringExt.TablePrefix & "SceneryPic] Where P_OrderID=" & OrderId & " And P_S_Id=" & Dt.Rows(0)("P_S_Id")).ToString)
+                    If OtherId > 0 Then
+                        DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "SceneryPic] Set P_OrderId=" & Dt.Rows(0)("P_OrderId") & " Where P_ID=" & OtherId)
                     End If
                 End If
-                DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "SceneryPic] Set P_Title='" & PTitle & "',P_OrderId=" & Oid & " Where P_ID=" & PID)
+                DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "SceneryPic] Set P_Title='" & PTitle & "',P_OrderId=" & OrderId & " Where P_ID=" & PID)
 
             End If
             Dt.Dispose()
@@ -137,21 +137,21 @@ Public Class SceneryPic
         Dim SurePath As String = HttpContext.Current.Server.MapPath(StringExt.UpFolder)
         Dim PicPath As String
 
-        Dim Zt As Int16 = 1
+        Dim Num As Int16 = 1
 
         For n As Int16 = 0 To ImgSet.Length - 1
             If Val(ImgSet(n)) > 0 Then
-                Zt += 1
-                PicPath = SurePath & Pic.Replace("/", "\" & Chr(95 + Zt))
+                Num += 1
+                PicPath = SurePath & Pic.Replace("/", "\" & Chr(95 + Num))
                 Upload.MakeThumbnail(SurePath & Pic.Replace("/", "\"), PicPath, Width * Val(ImgSet(n)) / 100, Height * Val(ImgSet(n)) / 100)
                 Upload.AddShuiYinPic(PicPath)
-                If Zt > 10 Then
+                If Num > 10 Then
                     Exit For
                 End If
             End If
         Next
         Upload.AddShuiYinPic(SurePath & Pic)
-        Return Zt
+        Return Num
     End Function
 
 End Class

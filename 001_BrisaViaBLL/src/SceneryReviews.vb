@@ -25,7 +25,7 @@ Public Class SceneryReviews
         End If
 
         Dim SceneryID As Integer = tmpDt.Rows(0)("O_SceneryID")
-        Dim POID As Integer
+        Dim OrderId As Integer
         Dim FileID As Integer
         Dim PicId_Str As String
         Dim Pic_Title As String
@@ -37,9 +37,9 @@ Public Class SceneryReviews
             If SRPics.Length > Val(WebCache.Sys.Read("SceneryReviews")(0)) Then
                 SRPics = Nothing : Return "最多上传" & WebCache.Sys.Read("SceneryReviews")(0) & "张图片"
             End If
-            POID = Val(DbHelper.ExecuteScalar(CommandType.Text, "Select Max(P_OrderId) From [" & TablePrefix & "SceneryPic] Where P_S_Id = " & SceneryID).ToString)
-            Dim QueryPicSql As String = ""
-            Dim DbJActiveMark As Short = 0 '默认没有预览功能，预览功能为增加图片查看方式主要用于推荐组合的展现
+            OrderId = Val(DbHelper.ExecuteScalar(CommandType.Text, "Select Max(P_OrderId) From [" & TablePrefix & "SceneryPic] Where P_S_Id = " & SceneryID).ToString)
+            Dim FileIds As String = ""
+            Dim Preview As Short = 0 '默认没有预览功能，预览功能为增加图片查看方式主要用于推荐组合的展现
             Dim OldW, OldH As Single
             Dim NewW, NewH As Single
             Dim I As Short
@@ -51,22 +51,22 @@ Public Class SceneryReviews
                     Pic_Title = StringExt.FilterStr(HttpContext.Current.Request.Form("R_Pic_Title_" & I), False)
                     FileID = Val(DbHelper.ExecuteScalar(CommandType.Text, "Select F_ID From [" & TablePrefix & "UpFile] Where F_RanNum = '" & RanNum & "' And F_Dy=0 And F_Name='" & SRPics(I) & "'").ToString)
                     If Pic_Title <> "" AndAlso FileID > 0 Then
-                        QueryPicSql &= "," & FileID
-                        POID += 1
+                        FileIds &= "," & FileID
+                        OrderId += 1
                         Image = Drawing.Image.FromFile(HttpContext.Current.Server.MapPath(StringExt.UpFolder & SRPics(I)))
                         OldW = Image.Width : OldH = Image.Height
                         Image.Dispose()
 
-                        DbJActiveMark = 0
+                        Preview = 0
                         If NewW * CInt(NewH) > 0 AndAlso OldW / OldH = NewW / NewH Then
                             Upload.MakeThumbnail(HttpContext.Current.Server.MapPath(StringExt.UpFolder & SRPics(I)), HttpContext.Current.Server.MapPath(StringExt.UpFolder & SRPics(I)), NewW, NewH)
-                            DbJActiveMark = 1
+                            Preview = 1
                         End If
-                        DbHelper.ExecuteNonQuery("Insert Into [" & TablePrefix & "SceneryPic] (P_S_Id,P_UserId,P_O_Id,P_Pic,P_Title,P_OrderId,P_Preview) values (" & SceneryID & "," & Uid & "," & OId & ",'" & SRPics(I) & "','" & Pic_Title & "'," & POID & "," & DbJActiveMark & ")")
+                        DbHelper.ExecuteNonQuery("Insert Into [" & TablePrefix & "SceneryPic] (P_S_Id,P_UserId,P_O_Id,P_Pic,P_Title,P_OrderId,P_Preview) values (" & SceneryID & "," & Uid & "," & OId & ",'" & SRPics(I) & "','" & Pic_Title & "'," & OrderId & "," & Preview & ")")
                     End If
                 End If
             Next
-            If QueryPicSql <> "" Then DbHelper.ExecuteNonQuery("Delete From [" & TablePrefix & "UpFile] Where F_ID in (" & QueryPicSql.Substring(1) & ")")
+            If FileIds <> "" Then DbHelper.ExecuteNonQuery("Delete From [" & TablePrefix & "UpFile] Where F_ID in (" & FileIds.Substring(1) & ")")
             SRPics = Nothing
         End If
         DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "SceneryOrder] Set O_R_Rating_0=" & SR_R0 & ",O_R_Rating_1=" & SR_R1 & ",O_R_Rating_2=" & SR_R2 & ",O_R_Rating_3=" & SR_R3 & ",O_R_Text ='" & SR_Text & "',O_R_Impression ='," & SR_Impression & ",',O_Mark=4,O_R_Date=GetDate(),O_R_Count=" & SR_R0 + SR_R1 + SR_R2 + SR_R3 & " Where O_ID=" & OId)
@@ -85,15 +85,15 @@ Public Class SceneryReviews
         Dim T_O_Quantity As UInt16 = ScoreOrder.Rows(0)("O_Quantity"), BonusCount As Integer, OrderBonusCount As Integer = ScoreOrder.Rows(0)("O_BonusCount")
         ScoreOrder.Dispose()
 
-        Dim Vote As UInt16 = R0 + R1 + R2 + R3, CommonWhere As String = "S_SalesStatistics=S_SalesStatistics+" & T_O_Quantity
+        Dim Vote As UInt16 = R0 + R1 + R2 + R3, SetSql As String = "S_SalesStatistics=S_SalesStatistics+" & T_O_Quantity
         If Vote >= Val(WebCache.Sys.Read("SceneryReviews")(9)) Then '好评
-            CommonWhere &= ",S_HaoPing=S_HaoPing+1"
+            SetSql &= ",S_HaoPing=S_HaoPing+1"
         ElseIf Vote >= Val(WebCache.Sys.Read("SceneryReviews")(10)) Then
-            CommonWhere &= ",S_ZhongPing=S_ZhongPing+1"
+            SetSql &= ",S_ZhongPing=S_ZhongPing+1"
         Else
-            CommonWhere &= ",S_ChaPing=S_ChaPing+1"
+            SetSql &= ",S_ChaPing=S_ChaPing+1"
         End If
-        DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "Scenery] Set " & CommonWhere & ",S_Reviewss=S_Reviewss+1 Where S_ID=" & SceneryId)
+        DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "Scenery] Set " & SetSql & ",S_Reviewss=S_Reviewss+1 Where S_ID=" & SceneryId)
         DbHelper.ExecuteNonQuery("UpDate [" & TablePrefix & "Tickets] Set T_SalesStatistics=T_SalesStatistics+" & T_O_Quantity & " Where T_ID=" & TicketsId)
 
         '删除相关的非法图片并分别计算数量得到奖品积分等信息

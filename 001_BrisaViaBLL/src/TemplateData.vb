@@ -137,7 +137,7 @@ Public Class TemplateData
         If Not Directory.Exists(TargetPath) Then Directory.CreateDirectory(TargetPath)
         For Each FileItem As FileInfo In Dir.GetFiles("*.*", SearchOption.TopDirectoryOnly)
             If Not FileItem.Name.ToLower.EndsWith(".html") Then
-                IO.File.Copy(FileItem.FullName.ToString, TargetPath & FileItem.Name, True)
+                IO.File.Copy(FileItem.FullName, TargetPath & FileItem.Name, True)
             End If
         Next
         For Each Dir2 As DirectoryInfo In Dir.GetDirectories

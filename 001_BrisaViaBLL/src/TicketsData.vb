@@ -10,10 +10,10 @@ Public Class TicketsData
         Return DbHelper.ExecuteDataset("SELECT " & ReturnFields & " FROM [" & StringExt.TablePrefix & "Tickets] WHERE T_ID=" & ThisID).Tables(0)
     End Function
     Public Shared Function Add(ByVal SID As Integer, ByVal T_Name As String, ByVal T_RackRate As Integer, ByVal T_Price As Integer, ByVal T_DiscountPrice As Integer, ByVal T_Bonus As Integer, ByVal T_OrderId As Integer) As Integer
-        Dim k As Integer
-        DbHelper.ExecuteNonQuery(k, "Insert into [" & StringExt.TablePrefix & "Tickets] (T_SceneryID,T_Name,T_RackRate,T_Price,T_DiscountPrice,T_Bonus,T_OrderId) values (" & SID & ",'" & Replace(T_Name, "'", "''") & "'," & T_RackRate & "," & T_Price & "," & T_DiscountPrice & "," & T_Bonus & "," & T_OrderId & ")")
+        Dim InsertId As Integer
+        DbHelper.ExecuteNonQuery(InsertId, "Insert into [" & StringExt.TablePrefix & "Tickets] (T_SceneryID,T_Name,T_RackRate,T_Price,T_DiscountPrice,T_Bonus,T_OrderId) values (" & SID & ",'" & Replace(T_Name, "'", "''") & "'," & T_RackRate & "," & T_Price & "," & T_DiscountPrice & "," & T_Bonus & "," & T_OrderId & ")")
         UpDatePrice(SID)
-        Return k
+        Return InsertId
     End Function
     Public Shared Sub UpDatePrice(ByVal SID As Integer)
         DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "Scenery] Set S_MinPrice=(Select Min(T_Price) From [" & StringExt.TablePrefix & "Tickets] Where T_SceneryID=" & SID & "),S_MaxPrice=(Select Max(T_Price) From [" & StringExt.TablePrefix & "Tickets] Where T_SceneryID=" & SID & "),S_MinBonus=(Select Min(T_Bonus) From [" & StringExt.TablePrefix & "Tickets] Where T_SceneryID=" & SID & "),S_MaxBonus=(Select Max(T_Bonus) From [" & StringExt.TablePrefix & "Tickets] Where T_SceneryID=" & SID & "),S_MinDiscountPrice=(Select Min(T_DiscountPrice) From [" & StringExt.TablePrefix & "Tickets] Where T_SceneryID=" & SID & "),S_MaxDiscountPrice=(Select Max(T_DiscountPrice) From [" & StringExt.TablePrefix & "Tickets] Where T_SceneryID=" & SID & "),S_MinRackRate=(Select Min(T_RackRate) From [" & StringExt.TablePrefix & "Tickets] Where T_SceneryID=" & SID & "),S_MaxRackRate=(Select Max(T_RackRate) From [" & StringExt.TablePrefix & "Tickets] Where T_SceneryID=" & SID & ") Where S_ID=" & SID)
@@ -31,26 +31,26 @@ Public Class TicketsData
     Public Shared Function Del() As Integer
         Dim SID As Integer
         Dim tIDArr() As String = Split(StringExt.FilterStr(HttpContext.Current.Request.QueryString("ID"), False).Replace(" ", ""), ",")
-        Dim sIDStr As StringBuilder = New StringBuilder()
-        Dim tID As Integer
-        For tID = 0 To UBound(tIDArr)
-            Dim ThisID As Integer = Val(tIDArr(tID))
-            If ThisID > 0 Then sIDStr.Append(",").Append(ThisID)
+        Dim TicketIds As StringBuilder = New StringBuilder()
+        Dim i As Integer
+        For i = 0 To UBound(tIDArr)
+            Dim ThisID As Integer = Val(tIDArr(i))
+            If ThisID > 0 Then TicketIds.Append(",").Append(ThisID)
         Next
         tIDArr = Nothing
-        If sIDStr.ToString() <> "" Then
-            sIDStr = sIDStr.Remove(0, 1)
-            SID = Val(DbHelper.ExecuteScalarToStr(CommandType.Text, "Select T_SceneryID From [" & StringExt.TablePrefix & "Tickets] Where T_ID in (" & sIDStr.ToString() & ")"))
-            DbHelper.ExecuteNonQuery("Delete From [" & StringExt.TablePrefix & "Tickets] Where T_ID in (" & sIDStr.ToString() & ")")
-            Dim sqlData As SqlDataReader = DbHelper.ExecuteReader(CommandType.Text, "Select O_ID,O_SceneryID From [" & StringExt.TablePrefix & "SceneryOrder] Where O_TicketsID In (" & sIDStr.ToString() & ")")
+        If TicketIds.ToString() <> "" Then
+            TicketIds = TicketIds.Remove(0, 1)
+            SID = Val(DbHelper.ExecuteScalarToStr(CommandType.Text, "Select T_SceneryID From [" & StringExt.TablePrefix & "Tickets] Where T_ID in (" & TicketIds.ToString() & ")"))
+            DbHelper.ExecuteNonQuery("Delete From [" & StringExt.TablePrefix & "Tickets] Where T_ID in (" & TicketIds.ToString() & ")")
+            Dim sqlData As SqlDataReader = DbHelper.ExecuteReader(CommandType.Text, "Select O_ID,O_SceneryID From [" & StringExt.TablePrefix & "SceneryOrder] Where O_TicketsID In (" & TicketIds.ToString() & ")")
             Do While sqlData.Read
                 DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "SceneryPic] Set P_UserId=1,P_O_ID=0 Where P_O_ID=" & sqlData("O_ID"))
             Loop
             sqlData.Close()
-            DbHelper.ExecuteNonQuery("Delete From [" & StringExt.TablePrefix & "SceneryOrder] Where O_TicketsID in (" & sIDStr.ToString() & ")")
+            DbHelper.ExecuteNonQuery("Delete From [" & StringExt.TablePrefix & "SceneryOrder] Where O_TicketsID in (" & TicketIds.ToString() & ")")
             UpDatePrice(SID)
         End If
-        sIDStr = Nothing
+        TicketIds = Nothing
         Return SID
     End Function
 End Class

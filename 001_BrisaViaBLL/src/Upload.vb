@@ -25,16 +25,16 @@ Public Class Upload
         Dim IsImage As Boolean = ReTest(MyFile.FileName, "\.(jpg|jpeg|bmp|gif|png)$")
         Dim fileNewName As String = GetRanNum() & If(IsImage, ".jpg", LCase(Mid(MyFile.FileName, InStrRev(MyFile.FileName, "."))))
         Type = Type.ToLower
-        Dim ImgMx As Single, ImgMn As Single, ImgSmx As Single, ImgSmn As Single
+        Dim ThumbnailWidth As Single, ThumbnailHeight As Single, MinWidth As Single, MinHeight As Single
         Select Case Type
             Case "hotel", "scenery", "line"
-                ImgSmx = CSng(Val(WebCache.Sys.Read(Type & "Reviews")(1)))
-                ImgSmn = CSng(Val(WebCache.Sys.Read(Type & "Reviews")(2)))
-                ImgMx = CSng(Val(WebCache.Sys.Read(Type & "Reviews")(4)))
-                ImgMn = CSng(Val(WebCache.Sys.Read(Type & "Reviews")(5)))
+                MinWidth = CSng(Val(WebCache.Sys.Read(Type & "Reviews")(1)))
+                MinHeight = CSng(Val(WebCache.Sys.Read(Type & "Reviews")(2)))
+                ThumbnailWidth = CSng(Val(WebCache.Sys.Read(Type & "Reviews")(4)))
+                ThumbnailHeight = CSng(Val(WebCache.Sys.Read(Type & "Reviews")(5)))
             Case "news"
-                ImgMx = CSng(Val(WebCache.Sys.Read("WebSet")(27)))
-                ImgMn = CSng(Val(WebCache.Sys.Read("WebSet")(28)))
+                ThumbnailWidth = CSng(Val(WebCache.Sys.Read("WebSet")(27)))
+                ThumbnailHeight = CSng(Val(WebCache.Sys.Read("WebSet")(28)))
         End Select
         If ReTest(MyFile.FileName, "\.(" & AllowType.ToLower & ")$") = False Then
             Throw New Exception("只允许上传" & Chr(-24144) & Replace(AllowType, "|", ",") & Chr(-24143) & "类型文件")
@@ -50,14 +50,14 @@ Public Class Upload
             iHeight = myImage.Height
             myImage.Dispose()
         End If
-        If ImgSmx > 0 AndAlso ImgSmn > 0 AndAlso (iWidth < ImgSmx OrElse iHeight < ImgSmn) Then
+        If MinWidth > 0 AndAlso MinHeight > 0 AndAlso (iWidth < MinWidth OrElse iHeight < MinHeight) Then
             myImage.Dispose()
             If IO.File.Exists(MapPathImg & FloderName & "\" & fileNewName) Then File.Delete(MapPathImg & FloderName & "\" & fileNewName)
-            Throw New Exception("图片最小尺寸为" & ImgSmx & "×" & ImgSmn)
+            Throw New Exception("图片最小尺寸为" & MinWidth & "×" & MinHeight)
         End If
 
         DbHelper.ExecuteNonQuery("Insert Into [" & TablePrefix & "UpFile] (F_Name,F_IP,F_RanNum) values ('" & FloderName & "/" & fileNewName & "','" & Replace(GetIP(), "'", "''") & "','" & Replace(RanNum, "'", "''") & "')")
-        If Val(WebCache.Sys.Read("UpSet")(7)) = 1 AndAlso ImgMx * CInt(ImgMn) > 0 AndAlso (iWidth / iHeight) = (ImgMx / ImgMn) Then MakeThumbnail(MapPathImg & FloderName & "\" & fileNewName, MapPathImg & FloderName & "\" & fileNewName, CInt(ImgMx), CInt(ImgMn))
+        If Val(WebCache.Sys.Read("UpSet")(7)) = 1 AndAlso ThumbnailWidth * CInt(ThumbnailHeight) > 0 AndAlso (iWidth / iHeight) = (ThumbnailWidth / ThumbnailHeight) Then MakeThumbnail(MapPathImg & FloderName & "\" & fileNewName, MapPathImg & FloderName & "\" & fileNewName, CInt(ThumbnailWidth), CInt(ThumbnailHeight))
         Return FloderName & "/" & fileNewName
     End Function
     Public Shared Sub MakeThumbnail(ByVal originalImagePath As String, ByVal thumbnailPath As String, ByVal width As Int32, ByVal height As Int32)
@@ -172,14 +172,14 @@ Public Class Upload
             End If
             Dim MyFileInfo As New FileInfo(HttpContext.Current.Request.Files(0).FileName)
             MyFileName = GetRanNum() & MyFileInfo.Extension
-            Dim FileInfo As String() = New String() {FloderName & "/" & MyFileName, HttpContext.Current.Request.Files(0).ContentLength / 1024}
+            Dim Result As String() = New String() {FloderName & "/" & MyFileName, HttpContext.Current.Request.Files(0).ContentLength / 1024}
             Try
                 HttpContext.Current.Request.Files(0).SaveAs(MapPathImg & FloderName & "\" & MyFileName)
                 DbHelper.ExecuteNonQuery("Insert Into [" & TablePrefix & "UpFile] (F_Name,F_IP,F_RanNum) values ('" & FloderName & "/" & MyFileName & "','" & Replace(GetIP(), "'", "''") & "','" & Replace(RanNum, "'", "''") & "')")
             Catch er As Exception
-                Return (er.Message.ToString)
+                Return er.Message
             End Try
-            Return FileInfo
+            Return Result
         Else
             Return "请选择您要上传的文件"
         End If
@@ -189,7 +189,7 @@ Public Class Upload
     End Sub
     Public Shared Function Extraction(ByVal RanNum As String, ByVal Text As String) As String
         If Text = "" OrElse RanNum = "" Then Return ""
-        Dim myReader As SqlDataReader, Resault As String
+        Dim myReader As SqlDataReader
         Dim Newname As New StringBuilder
         myReader = DbHelper.ExecuteReader(CommandType.Text, "Select F_Name From [" & TablePrefix & "UpFile] Where F_RanNum = '" & Replace(RanNum, "'", "''") & "'")
         While myReader.Read
@@ -197,8 +197,7 @@ Public Class Upload
         End While
         myReader.Close()
         If Newname.ToString <> "" Then Newname.Remove(0, 1)
-        Resault = Newname.ToString
-        Return Resault
+        Return Newname.ToString
     End Function
 
     Public Sub UpDateFile(ByVal FileName As String, ByVal OFileName As String)

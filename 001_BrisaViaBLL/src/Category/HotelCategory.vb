@@ -50,7 +50,7 @@ Public Class HotelCategory
 		If DelIDStr.ToString <> "" Then
 			DelIDStr.Remove(0, 1)
 			ExecuteNonQuery("Delete From [" & StringExt.TablePrefix & "HotelCategory] Where T_ID in(" & DelIDStr.ToString & ")")
-			Dim Dr As SqlDataReader = DirectCast(ExecuteReader(CommandType.Text, "Select H_ID From [" & StringExt.TablePrefix & "Hotel] Where H_CategoryId in(" & DelIDStr.ToString & ")"), SqlDataReader)
+			Dim Dr As SqlDataReader = ExecuteReader(CommandType.Text, "Select H_ID From [" & StringExt.TablePrefix & "Hotel] Where H_CategoryId in(" & DelIDStr.ToString & ")")
 			DelIDStr.Remove(0, DelIDStr.Length)
 			While Dr.Read
 				DelIDStr.Append("," & Dr("h_id"))
