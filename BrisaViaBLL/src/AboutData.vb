@@ -3,8 +3,7 @@ Imports System.Web
 
 ''' <summary>
 ''' 关于我们数据操作: pages under a parent (A_PId, 0 for the top), cached as "About". Titles and
-''' URLs come through FilterStr, which doubles single quotes for SQL literals; the parameters
-''' here take them back as typed.
+''' URLs come through FilterStr and are stored as parameters.
 ''' </summary>
 Public Class AboutData
     '获取一条关于我们
@@ -17,7 +16,7 @@ Public Class AboutData
         Upload.UpdateUp(Upload.Extraction(A_RanNum, A_Text), A_RanNum)
         Dim ThisID As Integer
         DbHelper.ExecuteNonQuery(ThisID, "Insert into [" & StringExt.TablePrefix & "About] (A_PId,A_Title,A_Url,A_Text,A_OrderId,A_RanNum) values (@PId,@Title,@Url,@Text,@OrderId,@RanNum)",
-            New SqlParameter("@PId", A_PId), New SqlParameter("@Title", A_Title.Replace("''", "'")), New SqlParameter("@Url", A_Url.Replace("''", "'")),
+            New SqlParameter("@PId", A_PId), New SqlParameter("@Title", A_Title), New SqlParameter("@Url", A_Url),
             New SqlParameter("@Text", A_Text), New SqlParameter("@OrderId", A_OrderId), New SqlParameter("@RanNum", A_RanNum))
         WebCache.Category.Update("About")
         Return ThisID
@@ -28,7 +27,7 @@ Public Class AboutData
         If RanNum = "" Then Exit Sub
         Upload.UpdateUp(Upload.Extraction(RanNum, A_Text), RanNum)
         DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "About] Set A_Title=@Title,A_Url=@Url,A_Text=@Text,A_OrderId=@OrderId Where A_ID=@ID",
-            New SqlParameter("@Title", A_Title.Replace("''", "'")), New SqlParameter("@Url", A_Url.Replace("''", "'")), New SqlParameter("@Text", A_Text),
+            New SqlParameter("@Title", A_Title), New SqlParameter("@Url", A_Url), New SqlParameter("@Text", A_Text),
             New SqlParameter("@OrderId", A_OrderId), New SqlParameter("@ID", ThisID))
         WebCache.Category.Update("About")
     End Sub
@@ -37,7 +36,7 @@ Public Class AboutData
         Dim Form = HttpContext.Current.Request.Form
         For Each Item As String In Split(StringExt.FilterStr(Form("A_ID"), False).Replace(" ", ""), ",")
             Dim ThisID As Integer = Val(Item)
-            Dim Title As String = StringExt.FilterStr(Form("A_Title_" & ThisID), False).Replace("&nbsp;", "").Replace("''", "'")
+            Dim Title As String = StringExt.FilterStr(Form("A_Title_" & ThisID), False).Replace("&nbsp;", "")
             If ThisID > 0 AndAlso Title <> "" Then
                 DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "About] Set A_Title=@Title,A_OrderId=@OrderId Where A_ID=@ID",
                     New SqlParameter("@Title", Title), New SqlParameter("@OrderId", CInt(Val(Form("A_OrderID_" & ThisID)))), New SqlParameter("@ID", ThisID))

@@ -17,8 +17,11 @@ Public Class Ad
         If Text = "" Then Return 0
         Dim RanNum As String = Clean(Form("A_RanNum"))
         ' A picture advert needs a file uploaded under its A_RanNum.
-        If Type = 1 AndAlso Upload.Extraction(RanNum, Text) = "" Then Return 0
-        If Type = 1 Then Upload.UpdateUp(Upload.Extraction(RanNum, Text), RanNum)
+        If Type = 1 Then
+            Dim Files As String = Upload.Extraction(RanNum, Text)
+            If Files = "" Then Return 0
+            Upload.UpdateUp(Files, RanNum)
+        End If
         Dim OrderId As Integer = Convert.ToInt32(DbHelper.ExecuteScalar(CommandType.Text, "Select Count(A_ID) From [" & StringExt.TablePrefix & "AD] Where A_Type=@Type", New SqlParameter("@Type", Type))) + 1
         Dim ThisID As Integer
         DbHelper.ExecuteNonQuery(ThisID, "Insert into [" & StringExt.TablePrefix & "AD] (A_Type,A_OrderId,A_Text,A_Url,A_RanNum,A_Description) values (@Type,@OrderId,@Text,@Url,@RanNum,@Description)",
@@ -38,7 +41,8 @@ Public Class Ad
                 If Type = 1 Then
                     ' A picture uploaded with the advert's own A_RanNum replaces the old file.
                     Dim RanNum As String = Convert.ToString(DbHelper.ExecuteScalar(CommandType.Text, "Select A_RanNum From [" & StringExt.TablePrefix & "AD] Where A_ID=@ID", New SqlParameter("@ID", ThisID)))
-                    If Upload.Extraction(RanNum, Text) <> "" Then Upload.UpdateUp(Upload.Extraction(RanNum, Text), RanNum)
+                    Dim Files As String = Upload.Extraction(RanNum, Text)
+                    If Files <> "" Then Upload.UpdateUp(Files, RanNum)
                 End If
                 DbHelper.ExecuteNonQuery("UpDate [" & StringExt.TablePrefix & "AD] Set A_Text=@Text,A_Url=@Url,A_Description=@Description Where A_ID=@ID And A_Type=@Type",
                     New SqlParameter("@Text", Text), New SqlParameter("@Url", Clean(Form("A_Url_" & ThisID))), New SqlParameter("@Description", Clean(Form("A_Description_" & ThisID))),
@@ -65,8 +69,8 @@ Public Class Ad
         Return Clean(Text)
     End Function
 
-    ' FilterStr doubles single quotes for SQL literals; a parameter takes the text as it is.
+    ' Form values pass FilterStr, as every other form value on the site does.
     Private Shared Function Clean(ByVal Text As String) As String
-        Return StringExt.FilterStr(Text, False).Replace("''", "'")
+        Return StringExt.FilterStr(Text, False)
     End Function
 End Class
